@@ -1,0 +1,12 @@
+using solmetix.Utilities;
+
+namespace solmetix.Cloud
+{
+    /// <summary>
+    /// Reply with no payload of its own; every field it exposes comes from ApiResultBase.
+    /// </summary>
+    public class ApiResultForceDisconnectSrc : ApiResultBase
+    {
+        public ApiResultForceDisconnectSrc(string jstr) : base(jstr) { }
+    }
+}

@@ -1,0 +1,7 @@
+namespace solmetix.Cloud
+{
+    public interface ICloudServerListener
+    {
+        void OnUpdateInfraGenResult(int result, uint infraGenStatus, string url);
+    }
+}

@@ -1,0 +1,11 @@
+namespace solmetix.Cloud
+{
+    public enum LookupBuildMode
+    {
+        Internal = 0,
+        /// <summary>
+        /// Official takes the implicit value 1.
+        /// </summary>
+        Official
+    }
+}

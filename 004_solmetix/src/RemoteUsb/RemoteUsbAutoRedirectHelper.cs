@@ -1,0 +1,172 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.ServiceProcess;
+using System.Threading.Tasks;
+using solmetix.common;
+using solmetix.common.Utilities;
+using solmetix.Common;
+using solmetix.Flows;
+using solmetix.Log;
+using solmetix.Utilities;
+using solmetix.ViewModel;
+
+namespace solmetix.RemoteUsb
+{
+    public class RemoteUsbAutoRedirectHelper : BaseThread, ILogSource
+    {
+        public const string USB_SERVICE_NAME = "SelronoUsbService";
+
+        private bool _isAutoRedirected = false;
+
+        private List<string> _autoDevices;
+        private RemoteTask _remoteTask;
+
+        public string ModuleName
+        {
+            get
+            {
+                return "AutoRedirectHelper";
+            }
+        }
+
+        public RemoteUsbAutoRedirectHelper(RemoteTask task, List<string> autoDevices)
+        {
+            _remoteTask = task;
+            _autoDevices = autoDevices;
+        }
+
+        /// <summary>
+        /// Runs as async void, so exceptions are not seen by the caller. The 1 second delay happens
+        /// before the device list is read.
+        /// </summary>
+        protected override async void Run()
+        {
+            await Task.Delay(1000);
+
+            CLogger.LOG_DEBUG(this.ModuleName, "start remote usb auto redirect, show local device list");
+            foreach (var localDevice in _remoteTask.LocalDevices)
+            {
+                CLogger.LOG_DEBUG(this.ModuleName, "Device: " + localDevice.HardwareId);
+            }
+
+            foreach (var autoDevice in _autoDevices)
+            {
+                CLogger.LOG_DEBUG(this.ModuleName, "try to auto redirect device " + autoDevice);
+
+                // Devices are matched by exact hardware ID; an ID that is not present locally is
+                // logged and skipped.
+                var device = _remoteTask.LocalDevices.TryFinding(o => o.HardwareId == autoDevice, null);
+                if (device != null)
+                {
+                    CLogger.LOG_DEBUG(this.ModuleName, "remote usb auto redirect device: " + device.HardwareId);
+                    await _remoteTask.SendRemoteUsbAttach(device.HardwareId, false);
+                    _isAutoRedirected = true;
+                }
+                else
+                {
+                    CLogger.LOG_DEBUG(this.ModuleName, "remote usb auto redirect not found device: " + autoDevice);
+                }
+            }
+
+            // The device-change timer is started only if at least one attach was sent.
+            if (_isAutoRedirected)
+            {
+                this._remoteTask.SetDeviceChangeTimer(1000);
+            }
+        }
+
+        public bool IsAutoRedirected()
+        {
+            return _isAutoRedirected;
+        }
+
+        public static bool IsUsbServiceRunning()
+        {
+            var osVer = new Win32.OSVERSIONINFOEXW();
+            var res = Win32.GetOSVerEx(ref osVer);
+            // Returns false when the first value from GetOSVerEx is below 5.
+            if ((int)res < 5)
+            {
+                return false;
+            }
+
+            var services = ServiceController.GetServices();
+
+            // Checks that the service exists before building a controller, so reading Status is
+            // not done for a missing service.
+            if (!services.Any(s => s.ServiceName == USB_SERVICE_NAME))
+            {
+                return false;
+            }
+
+            var srv = new ServiceController(USB_SERVICE_NAME);
+
+            return srv.Status == ServiceControllerStatus.Running;
+        }
+
+        public static bool InstallUsbService(bool bAsync)
+        {
+            var osVer = new Win32.OSVERSIONINFOEXW();
+            var res = Win32.GetOSVerEx(ref osVer);
+            if ((int)res < 5)
+            {
+                return false;
+            }
+
+            var exePath = Path.GetDirectoryName(Assembly.GetEntryAssembly().Location);
+            Process process = null;
+            // The path goes through Elevator.exe, one directory above the entry assembly's folder,
+            // which runs the install batch file.
+            process = Process.Start(exePath + "\\..\\Elevator.exe",
+                "runascmd Driver\\STVirtualUSB\\install_service.bat");
+
+            if (process == null)
+            {
+                return false;
+            }
+
+            if (!bAsync)
+            {
+                // Waits at most 1 second and then returns whether the service is running; the
+                // script may still be running at that point.
+                process.WaitForExit(1000);
+                return IsUsbServiceRunning();
+            }
+
+            return true;
+        }
+
+        public static bool UninstallUsbService(bool bAsync)
+        {
+            var osVer = new Win32.OSVERSIONINFOEXW();
+            var res = Win32.GetOSVerEx(ref osVer);
+            if ((int)res < 5)
+            {
+                return false;
+            }
+
+            var exePath = Path.GetDirectoryName(Assembly.GetEntryAssembly().Location);
+            Process process = null;
+            process = Process.Start(exePath + "\\..\\Elevator.exe",
+                "runascmd Driver\\STVirtualUSB\\uninstall_service.bat");
+            if (process == null)
+            {
+                return false;
+            }
+
+            if (!bAsync)
+            {
+                process.WaitForExit(1000);
+                // Returns whether the service is still running after up to 1 second, so a
+                // completed uninstall returns false.
+                return IsUsbServiceRunning();
+            }
+
+            return true;
+        }
+    }
+}
