@@ -20,7 +20,7 @@ Module mGlobals
 
     Public MyDrive As String
 
-    Public LORVIROFolder As String
+    Public RASFolder As String
 
     Public gFilesToSend As String
     Public gFilesToSend2 As String
