@@ -29,7 +29,9 @@ namespace SyncClientLib
         /// The explicit values must stay in step with the native enumeration.
         /// </summary>
         Md5 = 0,
-        Sha1 = 1
+        Sha1 = 1,
+        MD4 = 2,
+        None = 3
     }
 
     /// <summary>

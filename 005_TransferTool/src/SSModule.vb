@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Runtime.CompilerServices
-Imports RASLibrary
+Imports LORVIROLibrary
 Module SSModule
 
     ''' <summary>
@@ -54,7 +54,15 @@ Module SSModule
         Desktop = 0
         Favorites = 6
         MyDocuments = 5
+        MyComputer = 17
     End Enum
+    ''' <summary>
+    ''' Folders that Environment.SpecialFolder has no member for, by the name of their folder in
+    ''' the user's profile.
+    ''' </summary>
+    Public Class SpecialNameNodeFolders
+        Public Const DOWNLOADS_UNIQUE_NAME As String = "Downloads"
+    End Class
     ''' <summary>
     ''' The "Folder" key is the generic image AddChildNodes uses for subfolders. The special folders
     ''' are keyed by full path so AddChildNodes can find them via dir.FullName. This must run before
@@ -116,6 +124,9 @@ Module SSModule
 
 
 
+    End Sub
+    Public Sub AddSpecialFolderRootNode(ByVal tv As System.Windows.Forms.TreeView, ByVal SpecialFolderName As String, ByRef iconList As System.Windows.Forms.ImageList)
+        AddRegularFolderRootNode(tv, Environment.GetFolderPath(Environment.SpecialFolder.UserProfile) & "\" & SpecialFolderName, iconList)
     End Sub
     Public Sub AddRegularFolderRootNode(ByVal tv As System.Windows.Forms.TreeView, ByVal FolderPath As String, ByRef iconList As System.Windows.Forms.ImageList)
         'after creating this for adding the Quick access main sub folders to the treeview

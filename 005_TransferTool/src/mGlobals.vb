@@ -56,7 +56,7 @@ Module mGlobals
     Public ReviewDir As String
     Public WorkDir As String
 
-    Public LORVIROFolder As String
+    Public RASFolder As String
     Public EmptyDir As String
     Public MyDrive
     Public rsyncProcessing As Boolean
@@ -77,9 +77,9 @@ Module mGlobals
     Sub Main()
         BuildDate = "Sept 2026"
         CompileDate = "9/18/2026"
-        ' Holds the first two characters of the program folder, for example "C:" from
-        ' "C:\Tools\Transfer".
-        MyDrive = Left(My.Application.Info.DirectoryPath, 2)
+        ' Holds the drive of the program folder, for example "C:" from "C:\Tools\Transfer", or ""
+        ' where paths have no drive letter, so that MyDrive & "\" is the root.
+        MyDrive = IO.Path.GetPathRoot(My.Application.Info.DirectoryPath).TrimEnd("\"c, "/"c)
         gDesktopDir = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\"
         Call getConfig()
 
@@ -144,22 +144,22 @@ Module mGlobals
                     gDirectory = Reader.ReadLine
                     gPortNumber = Reader.ReadLine
 
-                    ' The firm's directory line may start with "LORVIRO Folder=". Without that
+                    ' The firm's directory line may start with "RAS Folder=". Without that
                     ' prefix, gDirectory keeps the raw line and the backup and review paths stay
                     ' unset.
-                    If Left(gDirectory, Len("LORVIRO Folder=")) = "LORVIRO Folder=" Then
+                    If Left(gDirectory, Len("RAS Folder=")) = "RAS Folder=" Then
 
-                        LORVIROFolder = Right(gDirectory, Len(gDirectory) - Len("LORVIRO Folder="))
+                        RASFolder = Right(gDirectory, Len(gDirectory) - Len("RAS Folder="))
 
                         ' A root like "E:\" is cut to "E:" so that adding "\work" gives "E:\work"
                         ' and not "E:\\work".
-                        If Right(LORVIROFolder, 2) = ":\" Then
-                            LORVIROFolder = Left(LORVIROFolder, Len(LORVIROFolder) - 1)
+                        If Right(RASFolder, 2) = ":\" Then
+                            RASFolder = Left(RASFolder, Len(RASFolder) - 1)
                         End If
 
-                        gDirectory = LORVIROFolder & "\work"
-                        gBackupDirectory = LORVIROFolder & "\backup"
-                        gReviewDirectory = LORVIROFolder & "\review"
+                        gDirectory = RASFolder & "\work"
+                        gBackupDirectory = RASFolder & "\backup"
+                        gReviewDirectory = RASFolder & "\review"
                     End If
 
 

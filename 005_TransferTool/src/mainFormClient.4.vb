@@ -634,23 +634,23 @@ Partial Class mainFormClient
         Dim sState As String
 
         Select Case e.state
-            Case SyncClientLib.State.Complete
+            Case SyncClientLib.State.stateComplete
                 sState = "Complete"
-            Case SyncClientLib.State.Error
+            Case SyncClientLib.State.stateError
                 sState = "Error"
-            Case SyncClientLib.State.Generating
+            Case SyncClientLib.State.stateGenerating
                 sState = "Generating"
-            Case SyncClientLib.State.Receiving
+            Case SyncClientLib.State.stateReceiving
                 sState = "Receiving"
-            Case SyncClientLib.State.SendingCopy
+            Case SyncClientLib.State.stateSendingCopy
                 sState = "SendingCopy"
-            Case SyncClientLib.State.SendingUpdates
+            Case SyncClientLib.State.stateSendingUpdates
                 sState = "SendingUpdates"
-            Case SyncClientLib.State.Start
+            Case SyncClientLib.State.stateStart
                 sState = "Start"
-            Case SyncClientLib.State.UpdatesSent
+            Case SyncClientLib.State.stateUpdatesSent
                 sState = "UpdatesSent"
-            Case SyncClientLib.State.Warning
+            Case SyncClientLib.State.stateWarning
                 sState = "Warning"
             Case Else
                 sState = "Unknown state: " & e.state.ToString()
@@ -662,13 +662,13 @@ Partial Class mainFormClient
             WriteFileLog((DateTime.Now.ToString() & " (" & sState & ") File: " & e.filename & " Message: " & e.progressMessage & " Bytes: " & e.bytesTransferred.ToString()))
         End If
 
-        If e.state = SyncClientLib.State.Complete Then
+        If e.state = SyncClientLib.State.stateComplete Then
             WriteFileLog(("--------------- END ---------------"))
             WriteFileLog(("")) ' Stick another line in between instances.
         End If
 
         Select Case e.state
-            Case SyncClientLib.State.Generating
+            Case SyncClientLib.State.stateGenerating
                 ' Get the total file count
                 If e.totalBytes > 0 Then
                     ' For Generating, totalBytes carries the file count, as the message below
@@ -679,14 +679,14 @@ Partial Class mainFormClient
                 End If
                 AddMessage("Total number of files = " & e.totalBytes)
                 AddMessage(Message2)
-            Case SyncClientLib.State.SendingCopy
+            Case SyncClientLib.State.stateSendingCopy
                 ' The bar shows a percentage of the current file. For example, 250 of 1000 bytes
                 ' gives 25.
                 FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
-            Case SyncClientLib.State.UpdatesSent
+            Case SyncClientLib.State.stateUpdatesSent
                 ' Increment number of files transferred
                 TotalProgressBar.Value = TotalProgressBar.Value + 1
                 FileProgressBar.Value = 100
@@ -697,12 +697,12 @@ Partial Class mainFormClient
                 BadPasswordOrLogin = 0
                 TransferDisconnected = 0
                 VerifyClosed = 0
-            Case SyncClientLib.State.Receiving
+            Case SyncClientLib.State.stateReceiving
                 FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
-            Case SyncClientLib.State.Error
+            Case SyncClientLib.State.stateError
                 rsyncError = True
                 If e.progressMessage = "The Username and/or Password is invalid." Then
                     BadPasswordOrLogin = 1
@@ -725,7 +725,7 @@ Partial Class mainFormClient
                 If InStr(e.progressMessage, "Error opening file for reading") > 0 Then
                     VerifyClosed = 1
                 End If
-            Case SyncClientLib.State.Complete
+            Case SyncClientLib.State.stateComplete
                 TotalProgressBar.Value = 0
                 FileProgressBar.Value = 0
                 rsyncProcessing = False

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports RASLibrary
+Imports LORVIROLibrary
 
 
 Partial Class mainFormClient
@@ -68,7 +68,7 @@ Partial Class mainFormClient
     Private Sub SendLogin(ByVal strUsername As String, ByVal strPassword As String)
         Try
 
-            Dim objGovernance As New RASLibrary.Governance
+            Dim objGovernance As New LORVIROLibrary.Governance
 
             ' If login throws, objLogin and strToken keep their previous values. Callers decide
             ' success by checking strToken afterwards.
@@ -330,7 +330,7 @@ Partial Class mainFormClient
             sw.WriteLine(DateTime.Now.ToString("MM/dd/yyyy  HH:mm:ss") & " objDocuments.secureUploadUrls()")
             sw.WriteLine("")
 
-            Dim objDocuments As New RASLibrary.Documents
+            Dim objDocuments As New LORVIROLibrary.Documents
             Dim uploadFiles As List(Of uploadFilesData) = objDocuments.SS_secureUploadUrls(strToken, strPath.ToArray)
 
             ' Every file is checked for locks before any upload starts, so one open document stops
@@ -386,7 +386,7 @@ Partial Class mainFormClient
                 AddMessage("Number of Files=" & FilesSuccess)
 
                 ' Notify the appropriate firm or client that files are available
-                Dim objDocuments As New RASLibrary.Documents
+                Dim objDocuments As New LORVIROLibrary.Documents
                 objDocuments.SS_sendRasNotification(gUser)
                 AxRAClient1.SendFile(My.Application.Info.DirectoryPath & "\sender.log")
                 rsyncProcessing = True
@@ -441,7 +441,7 @@ Partial Class mainFormClient
         sw.WriteLine(DateTime.Now.ToString("MM/dd/yyyy  HH:mm:ss") & " objDocuments.secureDownloadUrls()")
         sw.WriteLine("")
 
-        Dim objDocuments As New RASLibrary.Documents
+        Dim objDocuments As New LORVIROLibrary.Documents
 
         '   Get Login credentials
         SendLogin(gUser, password.Text)

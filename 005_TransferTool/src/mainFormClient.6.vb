@@ -7,12 +7,6 @@ Imports System.Security.Cryptography
 Partial Class mainFormClient
     Inherits Form
 
-    Private Enum SpecialNodeFolders
-        Desktop = 0
-        Favorites = 6
-        MyDocuments = 5
-    End Enum
-
 #Region "MENU ITEMS"
     Public Sub TaskMgr_Click(eventSender As Object, eventArgs As EventArgs) Handles TaskMgr.Click
         RunThis("taskmgr.exe")

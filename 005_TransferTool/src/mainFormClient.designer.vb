@@ -44,7 +44,7 @@ Partial Class mainFormClient
         Me.btnSecureSend = New System.Windows.Forms.Button()
         Me.imgGlobalList = New System.Windows.Forms.ImageList(Me.components)
         Me.GroupBoxSideTabs = New System.Windows.Forms.Panel()
-        Me.tabGlobalRASControl = New RASClientTool.RASTabControl()
+        Me.tabGlobalRASControl = New LORVIROClientTool.LORVIROTabControl()
         Me.tabGlobalTransfer = New System.Windows.Forms.TabPage()
         Me.lblFileProgress = New System.Windows.Forms.Label()
         Me.FileProgressBar = New System.Windows.Forms.ProgressBar()

@@ -18,7 +18,7 @@ Partial Friend Class mainFormClient
     ''' </summary>
     Public ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents RASLogo As System.Windows.Forms.PictureBox
-    Friend WithEvents tabGlobalRASControl As RASClientTool.RASTabControl
+    Friend WithEvents tabGlobalRASControl As LORVIROClientTool.LORVIROTabControl
     Friend WithEvents ReconfigureToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents tabGlobalSecureRetrieve As TabPage
     Friend WithEvents tvMyDocuments As TreeView
@@ -28,7 +28,7 @@ Partial Friend Class mainFormClient
     Friend WithEvents NoComparesToolStripMenuItem As ToolStripMenuItem
 
 
-    Private objLogin As RASLibrary.loginData
+    Private objLogin As LORVIROLibrary.loginData
 
     ''' <summary>
     ''' Nothing until a selection is recorded, so check it before use.

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports System.IO
-Imports RASLibrary
+Imports LORVIROLibrary
 Imports SyncClientLib
 Imports Newtonsoft.Json
 Imports System.Environment
@@ -48,27 +48,27 @@ Partial Class mainFormFirm
         End Try
     End Sub
 
-    Private Sub AxRAClient1_Progress(sender As Object, e As AxSyncClientLib._IRAClientEvents_ProgressEvent)
+    Private Sub AxRAClient1_Progress(sender As Object, e As AxSyncClientLib._IRAClientEvents_ProgressEvent) Handles AxRAClient1.Progress
         Dim progressState As String
 
         Select Case e.state
-            Case SyncClientLib.State.Complete
+            Case SyncClientLib.State.stateComplete
                 progressState = "Complete"
-            Case SyncClientLib.State.Error
+            Case SyncClientLib.State.stateError
                 progressState = "Error"
-            Case SyncClientLib.State.Generating
+            Case SyncClientLib.State.stateGenerating
                 progressState = "Generating"
-            Case SyncClientLib.State.Receiving
+            Case SyncClientLib.State.stateReceiving
                 progressState = "Receiving"
-            Case SyncClientLib.State.SendingCopy
+            Case SyncClientLib.State.stateSendingCopy
                 progressState = "SendingCopy"
-            Case SyncClientLib.State.SendingUpdates
+            Case SyncClientLib.State.stateSendingUpdates
                 progressState = "SendingUpdates"
-            Case SyncClientLib.State.Start
+            Case SyncClientLib.State.stateStart
                 progressState = "Start"
-            Case SyncClientLib.State.UpdatesSent
+            Case SyncClientLib.State.stateUpdatesSent
                 progressState = "UpdatesSent"
-            Case SyncClientLib.State.Warning
+            Case SyncClientLib.State.stateWarning
                 progressState = "Warning"
             Case Else
                 progressState = "Unknown state: " & e.state.ToString
@@ -85,14 +85,14 @@ Partial Class mainFormFirm
 
         ' Complete ends the log block with a marker and a blank line, after the Complete line
         ' itself was written above.
-        If e.state = SyncClientLib.State.Complete Then
+        If e.state = SyncClientLib.State.stateComplete Then
             msg = "--------------- END ---------------"
             WriteFileLog((msg))
             msg = ""
             WriteFileLog((msg))
         End If
 
-        If e.state = SyncClientLib.State.Generating Then
+        If e.state = SyncClientLib.State.stateGenerating Then
             ' In the Generating state totalBytes carries the file count. The total bar therefore
             ' counts files: its Maximum is that count, and each UpdatesSent adds one.
             If e.totalBytes > 0 Then
@@ -101,13 +101,13 @@ Partial Class mainFormFirm
             End If
             AddMessage("Total number of files = " & e.totalBytes)
             AddMessage(Message2)
-        ElseIf e.state = SyncClientLib.State.SendingCopy Then
+        ElseIf e.state = SyncClientLib.State.stateSendingCopy Then
             ' This is the percent done of the current file, e.g. 512 of 2048 bytes gives 25.
             FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
             If Not bWroteFile Then
                 bWroteFile = True
             End If
-        ElseIf e.state = SyncClientLib.State.UpdatesSent Then
+        ElseIf e.state = SyncClientLib.State.stateUpdatesSent Then
             TotalProgressBar.Value = TotalProgressBar.Value + 1
             FileProgressBar.Value = 100
             bWroteFile = False
@@ -116,12 +116,12 @@ Partial Class mainFormFirm
             BadPasswordOrLogin = 0
             TransferDisconnected = 0
             VerifyClosed = 0
-        ElseIf e.state = SyncClientLib.State.Receiving Then
+        ElseIf e.state = SyncClientLib.State.stateReceiving Then
             FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
             If Not bWroteFile Then
                 bWroteFile = True
             End If
-        ElseIf e.state = SyncClientLib.State.Error Then
+        ElseIf e.state = SyncClientLib.State.stateError Then
             rsyncError = True
             ' The login failure is matched on the exact message. The connection and file-open
             ' failures are matched on substrings anywhere in the message.
@@ -140,7 +140,7 @@ Partial Class mainFormFirm
             If InStr(e.progressMessage, "Error opening file for reading") > 0 Then
                 VerifyClosed = 1
             End If
-        ElseIf e.state = SyncClientLib.State.Complete Then
+        ElseIf e.state = SyncClientLib.State.stateComplete Then
             TotalProgressBar.Value = 0
             FileProgressBar.Value = 0
             rsyncProcessing = False
@@ -216,7 +216,7 @@ Partial Class mainFormFirm
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
 
-    Private Sub btnRefresh_Click(sender As Object, e As System.EventArgs)
+    Private Sub btnRefresh_Click(sender As Object, e As System.EventArgs) Handles btnRefresh.Click
         If SS_LoggedIn Then
             RefreshClients()
         End If
@@ -337,7 +337,7 @@ Partial Class mainFormFirm
             targetFull.StartsWith(baseFull & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Private Sub btnDownload_Click(sender As Object, e As System.EventArgs)
+    Private Sub btnDownload_Click(sender As Object, e As System.EventArgs) Handles btnDownload.Click
         If (Not cboClients.Text = "Select a Pending Client ...") And (cboClients.Items.Count > 0) Then
             ClearMessageBox()
             ReceiveFiles()
@@ -385,7 +385,7 @@ Partial Class mainFormFirm
         tvAllLoad()
 
     End Sub
-    Private Sub tv_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub tv_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvAll.BeforeExpand, tvFavorites.BeforeExpand
         ' Get the node being expanded. '
         Dim DrivesAvailable = From d In DriveInfo.GetDrives() Where (d.IsReady)
         ' True when at least one drive reports ready. FirstOrDefault yields False when no drive is
@@ -413,13 +413,13 @@ Partial Class mainFormFirm
     ''' Collapsing discards the loaded children. The "Empty" placeholder keeps the expand glyph, so
     ''' BeforeExpand fires again and rebuilds the children from disk.
     ''' </summary>
-    Private Sub tv_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tv_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvAll.AfterCollapse, tvFavorites.AfterCollapse
         'Empty the subtree of the collapsed node to save memory.
         e.Node.Nodes.Clear()
         'Put a placeholder in the collapsed node.
         e.Node.Nodes.Add("Empty")
     End Sub
-    Private Sub btnFavorites_Click(sender As Object, e As EventArgs)
+    Private Sub btnFavorites_Click(sender As Object, e As EventArgs) Handles btnFavorites.Click
 
         ' 449 is the expanded height and 25 the collapsed one. Clicking swaps the two panels, and
         ' tvSelected records which tree is open. Keep these values in step with SSInitialize and
@@ -440,7 +440,7 @@ Partial Class mainFormFirm
 
         End If
     End Sub
-    Private Sub btnAll_Click(sender As Object, e As EventArgs)
+    Private Sub btnAll_Click(sender As Object, e As EventArgs) Handles btnAll.Click
 
         If panAll.Height = 449 Then
             panAll.Height = 25
@@ -460,10 +460,10 @@ Partial Class mainFormFirm
     Private Sub ClearSecureSendFolder()
         lvSecureSend.Items.Clear()
     End Sub
-    Private Sub btnClear_Click(sender As Object, e As EventArgs)
+    Private Sub btnClear_Click(sender As Object, e As EventArgs) Handles btnClear.Click
         ClearSecureSendFolder()
     End Sub
-    Private Sub btnDelete_Click(sender As Object, e As EventArgs)
+    Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
         Try
             For Each itm As ListViewItem In lvSecureSend.SelectedItems
                 lvSecureSend.Items.Remove(itm)
@@ -472,7 +472,7 @@ Partial Class mainFormFirm
         End Try
 
     End Sub
-    Private Sub tv_DoubleClick(sender As Object, e As EventArgs)
+    Private Sub tv_DoubleClick(sender As Object, e As EventArgs) Handles tvAll.DoubleClick, tvFavorites.DoubleClick
         Try
             Dim tv As TreeView = TryCast(sender, TreeView)
             ' Level > 0 skips root nodes, and File.Exists on the Tag path admits files only, not
@@ -484,7 +484,7 @@ Partial Class mainFormFirm
         End Try
     End Sub
 
-    Private Sub btnTransferRetrieveData_Click(sender As Object, e As EventArgs)
+    Private Sub btnTransferRetrieveData_Click(sender As Object, e As EventArgs) Handles btnTransferRetrieveData.Click
         If username.Text = "" Then
             MyMessageBox.ShowBox("Please enter a client ID")
             Exit Sub
@@ -509,11 +509,11 @@ Partial Class mainFormFirm
         NoClick = 0
         RefreshcbRetrieves()
     End Sub
-    Private Sub btnTransferExploreFolders_Click(sender As Object, e As EventArgs)
+    Private Sub btnTransferExploreFolders_Click(sender As Object, e As EventArgs) Handles btnTransferExploreFolders.Click
         RunThis(RASFolder)
     End Sub
 
-    Private Sub btnTransferSendToClient_Click(sender As Object, e As EventArgs)
+    Private Sub btnTransferSendToClient_Click(sender As Object, e As EventArgs) Handles btnTransferSendToClient.Click
         If username.Text = "" Then
             MyMessageBox.ShowBox("Please enter a client ID")
             Exit Sub
@@ -537,7 +537,7 @@ Partial Class mainFormFirm
         RefreshcbSends()
     End Sub
 
-    Private Sub btnTransferSendToOffice_Click(sender As Object, e As EventArgs)
+    Private Sub btnTransferSendToOffice_Click(sender As Object, e As EventArgs) Handles btnTransferSendToOffice.Click
         If username.Text = "" Then
             MyMessageBox.ShowBox("Please enter a client ID")
             Exit Sub
@@ -562,14 +562,14 @@ Partial Class mainFormFirm
         NoClick = 0
         RefreshcbSends()
     End Sub
-    Private Sub btnSupportTicket_Click(sender As Object, e As EventArgs)
+    Private Sub btnSupportTicket_Click(sender As Object, e As EventArgs) Handles btnSupportTicket.Click
         If RASAPI_LoggedIn Then
             Process.Start("https://firms.portal.example/ClientsAndFirms/Firms/LoginPage/" & _strUsername & "/" & _strPassword & "/OpenTicket")
         Else
             MyMessageBox.ShowBox("Click Login button above")
         End If
     End Sub
-    Private Sub btnSupportSpeedTest_Click(sender As Object, e As EventArgs)
+    Private Sub btnSupportSpeedTest_Click(sender As Object, e As EventArgs) Handles btnSupportSpeedTest.Click
         OpenWebPage("https://www.speedtest.net")
     End Sub
 End Class

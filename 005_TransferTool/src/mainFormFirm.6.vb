@@ -65,7 +65,7 @@ Partial Class mainFormFirm
         End If
     End Sub
 
-    Private Sub btnLORVIROMgmt_Click(sender As Object, e As EventArgs) Handles btnLORVIROMgmt.Click
+    Private Sub btnLORVIROMgmt_Click(sender As Object, e As EventArgs) Handles btnRASMgmt.Click
         If RASAPI_LoggedIn Then
             Process.Start("https://firms.vendorhost.example/ClientsAndFirms/Firms/LoginPage/" & _strUsername & "/" & _strPassword & "/Home")
         Else
@@ -201,7 +201,7 @@ Partial Class mainFormFirm
 
 
     Private Sub btnTransferExploreFolders2_Click(sender As Object, e As EventArgs) Handles btnTransferExploreFolders2.Click
-        RunThis(LORVIROFolder & "\documents")
+        RunThis(RASFolder & "\documents")
     End Sub
 
     Public Sub Firm_Login()

@@ -26,7 +26,7 @@ Partial Class mainFormFirm
         Me.cboClients = New System.Windows.Forms.ComboBox()
         Me.imgGlobalList = New System.Windows.Forms.ImageList(Me.components)
         Me.GroupBoxSideTabs = New System.Windows.Forms.Panel()
-        Me.tabGlobalRASControl = New RASClientTool.RASTabControl()
+        Me.tabGlobalRASControl = New LORVIROClientTool.LORVIROTabControl()
         Me.tabGlobalTransfer = New System.Windows.Forms.TabPage()
         Me.lblTotalProgress = New System.Windows.Forms.Label()
         Me.TotalProgressBar = New System.Windows.Forms.ProgressBar()

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports Newtonsoft.Json
-Imports RASLibrary
+Imports LORVIROLibrary
 Imports System.ComponentModel
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
@@ -15,7 +15,7 @@ Partial Class mainFormFirm
     ''' the assembly can also reach it, unlike the Friend fields below.
     ''' </summary>
     Public ToolTip1 As System.Windows.Forms.ToolTip
-    Friend WithEvents tabGlobalRASControl As RASClientTool.RASTabControl
+    Friend WithEvents tabGlobalRASControl As LORVIROClientTool.LORVIROTabControl
     Friend WithEvents gbRASMgmt As Panel
     Friend WithEvents txtRASMgmt As Label
     Friend WithEvents btnRASMgmt As Button
@@ -35,7 +35,7 @@ Partial Class mainFormFirm
     ' Our Secure Send Data List
 
     ' List of all clients in the account
-    Dim FullClientList As List(Of RASLibrary.Client)
+    Dim FullClientList As List(Of LORVIROLibrary.Client)
 
     ' Username we'll be using for the RAS and Secure Send logins, this is saved as a string data type
     Dim SRusername As String
@@ -54,7 +54,7 @@ Partial Class mainFormFirm
     Dim strDownloadFolder As String
 
     ' Login Data from RASAPI
-    Dim objLogin As RASLibrary.loginData
+    Dim objLogin As LORVIROLibrary.loginData
 
     ''' <summary>
     ''' This field starts as Nothing rather than an empty string. VB's = operator treats Nothing and

@@ -25,7 +25,7 @@ Friend Class mainFormRemote
             AxRAClient1.CertificateName = "SelriNix"
             AxRAClient1.Username = gUser
             AxRAClient1.BlockSize = 5000 ' maybe speeds up transfer for large files
-            AxRAClient1.Algorithm = SyncClientLib.StrongAlgorithm.ALGORITHM_MD4
+            AxRAClient1.Algorithm = SyncClientLib.StrongAlgorithm.MD4
             AxRAClient1.ReceiveTimeout = 600000 ' 10 minutes
             AxRAClient1.SyncDirectory = "C:\Accounting Data" ' Set this to some empty dir before doing a push
             AxRAClient1.PullDirectory = "C:\Accounting Data"
@@ -738,23 +738,23 @@ Friend Class mainFormRemote
 
         Select Case e.state
 
-            Case SyncClientLib.State.STATE_COMPLETE
+            Case SyncClientLib.State.stateComplete
                 state = "Complete"
-            Case SyncClientLib.State.STATE_ERROR
+            Case SyncClientLib.State.stateError
                 state = "Error"
-            Case SyncClientLib.State.STATE_GENERATING
+            Case SyncClientLib.State.stateGenerating
                 state = "Generating"
-            Case SyncClientLib.State.STATE_RECEIVING
+            Case SyncClientLib.State.stateReceiving
                 state = "Receiving"
-            Case SyncClientLib.State.STATE_SENDING_COPY
+            Case SyncClientLib.State.stateSendingCopy
                 state = "SendingCopy"
-            Case SyncClientLib.State.STATE_SENDING_UPDATES
+            Case SyncClientLib.State.stateSendingUpdates
                 state = "SendingUpdates"
-            Case SyncClientLib.State.STATE_START
+            Case SyncClientLib.State.stateStart
                 state = "Start"
-            Case SyncClientLib.State.STATE_UPDATES_SENT
+            Case SyncClientLib.State.stateUpdatesSent
                 state = "UpdatesSent"
-            Case SyncClientLib.State.STATE_WARNING
+            Case SyncClientLib.State.stateWarning
                 state = "Warning"
 
             Case Else
@@ -768,11 +768,11 @@ Friend Class mainFormRemote
             WriteFileLog(DateTime.Now.ToString & " (" & state & ") File: " & e.filename & " Message: " & e.progressMessage & " Bytes: " & e.bytesTransferred.ToString)
         End If
 
-        If e.state = SyncClientLib.State.STATE_COMPLETE Then
+        If e.state = SyncClientLib.State.stateComplete Then
             WriteFileLog("--------------- END ---------------")
             WriteFileLog("")
         End If
-        If e.state = SyncClientLib.State.STATE_GENERATING Then
+        If e.state = SyncClientLib.State.stateGenerating Then
             ' During Generating, totalBytes carries the file count. ProgressBar1 counts finished
             ' files, one step per UpdatesSent. Example: 4 files gives a maximum of 4. A count of 0
             ' leaves the previous maximum in place.
@@ -781,7 +781,7 @@ Friend Class mainFormRemote
             AddMessage("Total number of files = " & e.totalBytes) 'print total number of files
             AddMessage(Message2)
         Else
-            If e.state = SyncClientLib.State.STATE_SENDING_COPY Then
+            If e.state = SyncClientLib.State.stateSendingCopy Then
                 ' This is the percentage of the current file. Example: 2,500,000 of 10,000,000
                 ' bytes gives 25.
                 ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
@@ -789,7 +789,7 @@ Friend Class mainFormRemote
                     bWroteFile = True
                 End If
             Else
-                If e.state = SyncClientLib.State.STATE_UPDATES_SENT Then
+                If e.state = SyncClientLib.State.stateUpdatesSent Then
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     ProgressBar2.Value = 100
                     bWroteFile = False
@@ -799,13 +799,13 @@ Friend Class mainFormRemote
                     TransferDisconnected = 0
                     VerifyClosed = 0
                 Else
-                    If e.state = SyncClientLib.State.STATE_RECEIVING Then
+                    If e.state = SyncClientLib.State.stateReceiving Then
                         ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
                         If bWroteFile = False Then
                             bWroteFile = True
                         End If
                     Else
-                        If e.state = SyncClientLib.State.STATE_ERROR Then
+                        If e.state = SyncClientLib.State.stateError Then
                             rsyncError = True
                             ' This compares the whole message exactly. The connection and
                             ' file-lock checks below match substrings with InStr instead.
@@ -832,7 +832,7 @@ Friend Class mainFormRemote
                             End If
 
                         Else
-                            If e.state = SyncClientLib.State.STATE_COMPLETE Then
+                            If e.state = SyncClientLib.State.stateComplete Then
                                 ProgressBar1.Value = 0
                                 ProgressBar2.Value = 0
                                 ' Every DoEvents wait in this form ends when this line runs on a
