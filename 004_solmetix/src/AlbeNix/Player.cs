@@ -62,7 +62,7 @@ namespace AlbeNix
         /// <param name="cbLog"></param>
         /// <param name="cbDecodedData"></param>
         /// <param name="cbError"></param>
-        public Player(bool exMode, Action<string> cbLog, Action<IntPtr, VIDEO_DATA_FORMAT_TYPE, uint, IntPtr, uint, uint, uint> cbDecodedData, Action<IntPtr, RESULT> cbError) :
+        public Player(bool exMode, Action<string> cbLog = null, Action<IntPtr, VIDEO_DATA_FORMAT_TYPE, uint, IntPtr, uint, uint, uint> cbDecodedData = null, Action<IntPtr, RESULT> cbError = null) :
             base(exMode, cbLog, null, cbDecodedData, cbError) { }
         /// <summary>
         /// release
@@ -636,7 +636,7 @@ namespace AlbeNix
         /// <param name="target">render target, it's a HWND if under WinForm/WPF application</param>
         /// <param name="forceGDIRender">output on GDI desktop or not</param> 
         /// <returns>error code</returns>
-        public RESULT AttachRenderTarget(IntPtr objHandle, uint monitorIndex, IntPtr target, byte forceGDIRender)
+        public RESULT AttachRenderTarget(IntPtr objHandle, uint monitorIndex, IntPtr target, byte forceGDIRender = 0)
         {
             RESULT rtn = RESULT.ERROR;
             _mutex.WaitOne();

@@ -833,7 +833,7 @@ namespace AlbeNix
 
                 lock (_lockPlayerCommand)
                 {
-                    if (_queuePlayerCommands.TryDequeue(out PlayerCommandPacket pkt) && pkt.Cmd == PLAYER_CMD.RESOLUTION_CHANGE)
+                    if (_queuePlayerCommands.TryDequeue(out PlayerCommandPacket pkt) && pkt.Cmd == PlayerCommand.RDPResolutionChange)
                     {
                         // wParam holds the height in the low word and the width in the high word,
                         // so HiWord is passed as width.

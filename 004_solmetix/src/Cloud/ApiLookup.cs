@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.Net.Http;
 using System.Web;
+using solmetix.Utilities;
 
 namespace solmetix.Cloud
 {

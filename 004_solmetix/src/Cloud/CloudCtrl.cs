@@ -1,11 +1,9 @@
 namespace solmetix.Cloud;
 
-using Common;
+using solmetix.Common;
 using Iris;
 using Log;
 using Sessions;
-using SQLite;
-using Support;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
@@ -1044,9 +1042,9 @@ public class CloudCtrl : ILogSource
 
     public async Task<(int, int, string)> SosInvitationTemplate(ApiSosInvitation.Function func, SosInviteTemplate? template)
     {
-        // Only List may run without a template. The other functions return (0, 0, "") without
-        // sending anything.
-        if (template == null && func != ApiSosInvitation.Function.List)
+        // Only Get (the list) may run without a template. The other functions return (0, 0, "")
+        // without sending anything.
+        if (template == null && func != ApiSosInvitation.Function.Get)
         {
             CLogger.LOG_ERR(ModuleName, "Arg error!!");
             return (0, 0, string.Empty);

@@ -1,8 +1,6 @@
-using SPPCVDALib;
 using System.Threading.Tasks;
 using solmetix.Log;
 using solmetix.definitions;
-using solmetix.src.includes;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 
@@ -163,7 +161,7 @@ namespace solmetix.Cloud
 
             // The credential key pair is tied to the device UUID. If generation fails, the
             // previous keys stay in CloudSettings and only the error is logged.
-            if (solmetix.common.SensitiveDataEndec.GenerateKeyPair(solmetix.common.SensitiveDataEndec.SensitiveDataType.Credential, CloudSettings.DeviceUUID, out string privateKey, out string publicKey))
+            if (common.SensitiveDataEndec.GenerateKeyPair(common.SensitiveDataEndec.SensitiveDataType.Credential, CloudSettings.DeviceUUID, out string privateKey, out string publicKey))
             {
                 CloudSettings.PrivateKey = privateKey;
                 CloudSettings.PublicKey = publicKey;
@@ -180,7 +178,7 @@ namespace solmetix.Cloud
             long unix_seconds = cur.ToUnixTimeSeconds();
             long millisecond = cur.Millisecond;
             var src = string.Format("{0}-{1}", unix_seconds, millisecond);
-            solmetix.common.SensitiveDataEndec.MySha(System.Text.Encoding.UTF8.GetBytes(src), out byte[] aesKey);
+            common.SensitiveDataEndec.MySha(System.Text.Encoding.UTF8.GetBytes(src), out byte[] aesKey);
             CloudSettings.ByAesKey = aesKey;
 
             // verify server import is correct!

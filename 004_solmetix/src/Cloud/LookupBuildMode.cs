@@ -6,6 +6,9 @@ namespace solmetix.Cloud
         /// <summary>
         /// Official takes the implicit value 1.
         /// </summary>
-        Official
+        Official,
+        // CloudManager picks RTM for release builds and GL (global lookup, internal) otherwise.
+        RTM = Official,
+        GL = Internal,
     }
 }

@@ -23,5 +23,14 @@ namespace solmetix.Cloud
             // Null is written as a JSON null, keeping the key.
             set => this._jsonNode["enforce_telbelor_relay_url"] = value;
         }
+
+        /// <summary>
+        /// The enforced relay url for the source side (key as in SessionJsonDef.EnforceSrcRelayUrl).
+        /// </summary>
+        public string EnforceSrcRelayUrl
+        {
+            get => this._jsonNode["enforce_src_relay_url"]?.GetValue<string>();
+            set => this._jsonNode["enforce_src_relay_url"] = value;
+        }
     }
 }

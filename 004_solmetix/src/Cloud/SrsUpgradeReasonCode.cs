@@ -5,6 +5,9 @@ namespace solmetix.Cloud
         /// <summary>
         /// Counting up from -2 gives NullData = -1 and Success = 0.
         /// </summary>
+        // Failure and DpNotFound are reported by SrsUpdateReport; their numbers aren't in the tree.
+        DpNotFound = -4,
+        Failure = -3,
         Timeout = -2,
         NullData,
         Success,

@@ -4,13 +4,10 @@ using System.Windows.Controls;
 using solmetix;
 using solmetix.Cloud;
 using solmetix.Common;
-using solmetix.Dialogs;
 using solmetix.Iris;
-using solmetix.Profile;
 using solmetix.Utilities;
 
 using solmetix.Log;
-using solmetix.Html;
 
 namespace solmetix.Common
 {

@@ -10,6 +10,10 @@ namespace solmetix.Common
         /// </summary>
         Unknown = 0,
         SPID = 1,
+        /// <summary>
+        /// Login with an e-mail or account name and a password: the SPID method.
+        /// </summary>
+        EmailOrAccount = SPID,
         SSO = 2,
         AD = 3
     };

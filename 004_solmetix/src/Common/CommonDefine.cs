@@ -136,6 +136,11 @@ namespace solmetix.Common
         ERROR_COMMON_CLOUD_API_ERROR = -5,
         ERROR_COMMON_INVALID_OBJECT = -6,
         ERROR_COMMON_THREAD_ABORTED = -7,
+        /// <summary>
+        /// The numbers of ERROR_NULL_OBJECT, ERROR_SOCKET_SEND and the ERROR_FM_ / ERROR_FT_ names
+        /// from -1610 on are not in the tree; they take the next free slot of their range.
+        /// </summary>
+        ERROR_NULL_OBJECT = -8,
 
         ERROR_PROBE_UNKNOWN = -100,
         ERROR_PROBE_INVALID_INFO = -101,
@@ -157,6 +162,7 @@ namespace solmetix.Common
         ERROR_SOCKET_SRS_UNKONWN_ACK = -212,
         ERROR_SOCKET_SSL_CREATE_TUNNEL = -213,
         ERROR_SOCKET_LOST_CONNECT = -214,
+        ERROR_SOCKET_SEND = -215,
 
         ERROR_AUTH_UNKNOWN = -300,
         ERROR_AUTH_INVALID_OBJECT = -301,
@@ -179,6 +185,12 @@ namespace solmetix.Common
         ERROR_SESSION_SOCKET_CREATE_OBJ_FAILED = -323,
         ERROR_SESSION_SOCKET_SEND_DATA_FAILED = -326,
         ERROR_SESSION_SOCKET_RECEIVE_DATA_FAILED = -327,
+        /// <summary>
+        /// The virtual channel errors run from SET_FAILED down to ENABLE_H264 (callers test the
+        /// range). Their numbers are not in the tree; they take the free slots -328 to -332.
+        /// </summary>
+        ERROR_VIRTUAL_CHANNEL_SET_FAILED = -328,
+        ERROR_VIRTUAL_CHANNEL_ENABLE_H264 = -332,
         ERROR_SESSION_SOCKET_DATACH_NOT_EXIST = -333,
         ERROR_SESSION_SOCKET_SUCCESS_DATACH_NEW_FILE_RECEIVED = -334,
         ERROR_SESSION_SOCKET_SUCCESS_DATACH_NEW_COMMAND = -335,
@@ -292,6 +304,13 @@ namespace solmetix.Common
         ERROR_FM_UNPACK_ICON = -1607,    // アイコン読込故障す（FileDragWrapperDLL）
         ERROR_FM_FILEOP_INUSED = -1608, // recursive copy & move中Fileがロックされた
         ERROR_FM_UNKNOWN = -1609,    // 不明エラー
+        ERROR_FM_PATH = -1610,
+        ERROR_FM_USING = -1611,
+        ERROR_FM_NEWFOLDER_FOLDER_EXIST = -1612,
+        ERROR_FM_ERROR_CHANGE_PATH = -1613,
+        ERROR_FT_FILE_NOT_EXIST = -1614,
+        ERROR_FT_CANCELED = -1615,
+        ERROR_FT_NOT_READY = -1616,
 
         // Terminal Inf
         // 正常
@@ -403,6 +422,12 @@ namespace solmetix.Common
         NewSosPlus = 14,
         UnifyAccessSolo = 15,
         UnifyAccessPro = 16,
+        /// <summary>
+        /// Business team types for which session notes are off. The backend's numbers for them
+        /// are not in the tree; they follow UnifyAccessPro.
+        /// </summary>
+        Base = 17,
+        ManagedSecurity = 18,
 
     };
 

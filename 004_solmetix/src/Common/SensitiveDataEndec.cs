@@ -1,6 +1,6 @@
 using System;
 using System.Text;
-using JalbeLio;
+using solmetix.JalbeLio;
 using solmetix.Log;
 using solmetix.Utilities;
 

@@ -3,7 +3,6 @@ using System.Net.Sockets;
 using System.Runtime.InteropServices;
 using solmetix.Log;
 using solmetix.Utilities;
-using solmetix.CustomTabbedBrowser;
 using System.Text.Json.Nodes;
 using solmetix.Sessions;
 using solmetix.DragDrop;

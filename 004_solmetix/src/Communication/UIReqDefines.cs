@@ -10,6 +10,7 @@ namespace solmetix.Communication
         TabWinEvent,
         Log,
         Relay,
+        JSON,
     };
 
     public enum V4_CONN_TYPE

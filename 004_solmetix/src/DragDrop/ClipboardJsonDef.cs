@@ -6,8 +6,6 @@ using System.Windows.Interop;
 using solmetix.Communication;
 using solmetix.definitions;
 using solmetix.Flows;
-using solmetix.Interface.DragDrop;
-using solmetix.SrsResource;
 using solmetix.ViewModel;
 
 namespace solmetix.DragDrop

@@ -2,7 +2,7 @@ using System.Text.Json;
 using System.Text.Json.Nodes;
 using solmetix.Common;
 using solmetix.Utilities;
-using solmetix.ViewModel.SessionPreference.AudioQuality;
+using static solmetix.ViewModel.SessionPreference.AudioQuality;
 
 namespace solmetix.Iris
 {

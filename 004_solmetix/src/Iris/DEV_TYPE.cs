@@ -23,5 +23,17 @@ namespace solmetix.Iris
         DEV_TYPE_VNC,
         DEV_TYPE_REMOTE_SSH_CONNECTOR,
         DEV_TYPE_UNKNOWN,
+
+        /// <summary>
+        /// Device kinds the toolbar and video code name besides the list above; their numbers
+        /// are not in the tree, so they follow DEV_TYPE_UNKNOWN in the callers' order.
+        /// </summary>
+        DEV_TYPE_IOS,
+        DEV_TYPE_PS5,
+        DEV_TYPE_MDS,
+        DEV_TYPE_RDS,
+        DEV_TYPE_RDS_SESSION,
+        DEV_TYPE_RASP,
+        DEV_TYPE_PC,
     }
 }

@@ -11,6 +11,16 @@ namespace solmetix.Iris
         /// <summary>
         /// 一時的にバックエンドに設定リストを投げるだけ、ローカルEICリストは変わらない。
         /// </summary>
-        BackendTemporary
+        BackendTemporary,
+
+        /// <summary>
+        /// Given on the command line; wins over the backend in EICSetting.GetV4Setting.
+        /// </summary>
+        CLI,
+
+        /// <summary>
+        /// The count of sources; EICSetting sizes its slots by it, so it stays last.
+        /// </summary>
+        Max
     };
 }

@@ -217,6 +217,8 @@ namespace solmetix.Iris
         {
         }
 
+        public virtual string ModuleName { get { return "FeatureSetInfo"; } }
+
         public bool AccessSchedule
         {
             get { return GetBooleanValue(_jsonNode["access_schedule"], false); }

@@ -334,6 +334,19 @@ namespace solmetix.Iris
                 ScrolllockOn = 32
             }
         }
+
+        public class WParam
+        {
+            /// <summary>
+            /// wparam of CMD_DESKTOP_TYPE_FILE_STATUS. The values come from the host and are not in
+            /// the tree: the callers' names in their order.
+            /// </summary>
+            public enum DESKTOP_FILE_STATUS_WPARAM
+            {
+                FORMAT_SUPPORT,
+                FORMAT_DEVICE_CHANGE,
+            };
+        }
     }
 
     /// <summary>

@@ -19,7 +19,7 @@ namespace solmetix.JalbeLio
         void OnReceiveAudioQualityFmt(AudioQualityFmt audioQualityFmt);
         void OnReceiveAudioQualityMenuChange(bool isEnable);
         void OnReceiveRemoteMicFormat(AudioFormat format);
-        void OnHandleFileManagerInfo(DataPacket pkg, int fileType, byte[] data, int len, string filePath);
+        void OnHandleFileManagerInfo(DataPacket pkg, int fileType, byte[] data, int len, string filePath = "");
         void OnHandleCursorInfo(byte[] data);
         void OnHandleClipboardInfo(byte[] data);
         void OnHandlePrintInfo(byte[] data, string fileName);

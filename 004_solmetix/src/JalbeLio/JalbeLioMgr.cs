@@ -1,4 +1,3 @@
-using JalbeLio;
 using System;
 using System.Collections.Generic;
 using System.IO;

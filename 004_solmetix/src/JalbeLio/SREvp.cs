@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 
-namespace JalbeLio
+namespace solmetix.JalbeLio
 {
     /// <summary>
     /// Wraps one native RSA context in _evp. Only one of InitEnc, InitDec, InitSigner or

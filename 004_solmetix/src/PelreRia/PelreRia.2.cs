@@ -8,6 +8,7 @@ namespace PelreRia
     {
         OK_NO_DATA = (1),
         OK = 0,
+        SUCCESS = OK,
 
         ERROR = -1,
         ERROR_DLL = -2,

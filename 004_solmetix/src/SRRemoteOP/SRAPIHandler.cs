@@ -11,7 +11,6 @@ using solmetix.Iris;
 using solmetix.Log;
 using solmetix.JalbeLio;
 using solmetix.Utilities;
-using JalbeLio;
 
 namespace solmetix.SRRemoteOP
 {
@@ -927,7 +926,7 @@ namespace solmetix.SRRemoteOP
             JsonNode n_jsonInfo = new JsonObject();
             n_jsonInfo["request"] = 6;
 
-            string str_policyJson = PolicySrcInfo.PackDefaultPolicyInfo(srcUuid).ToJsonString();
+            string str_policyJson = PolicySrcInfo.PackDefaultPolicyInfo(srcUuid, false).ToJsonString();
             n_jsonInfo["src_localPolicy"] = str_policyJson;
 
             string jsonString = n_jsonInfo.ToJsonString();

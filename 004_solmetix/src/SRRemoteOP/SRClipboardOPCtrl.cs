@@ -9,11 +9,8 @@ using solmetix.Utilities;
 using solmetix.JalbeLio;
 using solmetix.Common;
 using solmetix.Sessions;
-using solmetix.Events;
 using solmetix.definitions;
 
-using JalbeLio;
-using TRANS_RESULT = solmetix.JalbeLio.JalbeLioMgr.TRANS_RESULT;
 using System.Text.Json.Nodes;
 
 namespace solmetix.SRRemoteOP
@@ -423,7 +420,7 @@ namespace solmetix.SRRemoteOP
             if (_socket.IntiFeature(feature) != RESULT.RESULT_OK)
                 return ERROR_RESULT.ERROR_SESSION_INIT_ALLSOCKET;
 
-            if (_socket.StartReceiving() != RESULT.RESULT_OK)
+            if (_socket.StartReceiving(null) != RESULT.RESULT_OK)
                 return ERROR_RESULT.ERROR_SESSION_INIT_ALLSOCKET;
 
             return ERROR_RESULT.ERROR_SUCCESS;

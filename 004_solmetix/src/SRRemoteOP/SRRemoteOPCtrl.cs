@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Text.Json;
 using System.Text.Json.Nodes;
 using System.Threading;
-using JalbeLio;
 using solmetix.Common;
 using solmetix.definitions;
 using solmetix.Iris;
@@ -287,7 +286,7 @@ namespace solmetix.SRRemoteOP
 
                 if (RESULT.SUCCESS != _socketUDP.UdpConnectPeer(peerParams))
                 {
-                    _socketUDP.OnSocketDisconnected(REASON.UDP_DISCONNECT);
+                    _socketUDP.OnSocketDisconnected(REASON.UDP_DISCONNECT, false);
                     _socketUDP.Close();
                 }
             }
@@ -310,7 +309,7 @@ namespace solmetix.SRRemoteOP
             }
             else
             {
-                ((JalbeLioMgr)obj).OnSocketDisconnected(reason);
+                ((JalbeLioMgr)obj).OnSocketDisconnected(reason, false);
             }
         }
         #endregion
@@ -483,7 +482,7 @@ namespace solmetix.SRRemoteOP
             }
             SocketFeature feature = new SocketFeature();
             feature.enableFTC = true;
-            if (_socket.IntiFeature(feature) != RESULT.SUCCESS || _socket.StartReceiving() != RESULT.SUCCESS)
+            if (_socket.IntiFeature(feature) != RESULT.SUCCESS || _socket.StartReceiving(null) != RESULT.SUCCESS)
             {
                 return ERROR_RESULT.ERROR_SESSION_INIT_ALLSOCKET;
             }

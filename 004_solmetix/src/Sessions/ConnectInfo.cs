@@ -1,5 +1,5 @@
 using System.Windows;
-using solmetix.JalbeLio.QUIC;
+using static solmetix.JalbeLio.QUIC;
 
 namespace solmetix.Sessions
 {

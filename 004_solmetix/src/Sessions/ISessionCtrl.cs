@@ -10,16 +10,10 @@ using solmetix.Iris;
 using solmetix.Log;
 using solmetix.SrDataCh;
 using System.Text.Json;
-using solmetix.Configs;
-using solmetix.PageControls;
 using System.Runtime.CompilerServices;
 using System.Text.Json.Nodes;
 using System.Windows;
-using solmetix.Utils;
-using solmetix.ViewModel;
 using System.Windows.Forms;
-using AudioDispatcher;
-using SessionListCtrl.SourceSorter;
 using solmetix.Sessions.Kibana;
 
 namespace solmetix.Sessions

@@ -5,7 +5,7 @@ using Iris = solmetix.Iris;
 using Log = solmetix.Log;
 using JalbeLio = solmetix.JalbeLio;
 using Clipboard2 = solmetix.Clipboard2;
-using static solmetix.Common.Consts;
+using static solmetix.definitions.Consts;
 using FTC = solmetix.Sessions.FTC;
 
 namespace solmetix.Sessions
@@ -30,8 +30,8 @@ namespace solmetix.Sessions
             {
                 var err = Common.ERROR_RESULT.ERROR_SUCCESS;
                 var auth = new Iris.LITE_AUTH_JSON() {
-                    size = Iris.LITE_AUTH_JSON.SizeOf,
-                    type = (UInt16)Iris.MSG_TYPE.MSG_TYPE_LITE_AUTH,
+                    size = Iris.LITE_AUTH_JSON.SIZE,
+                    type = (UInt16)Iris.MSG_TYPE.MSG_TYPE_LITE_AUTH_JSON,
                 };
                 // The hash is written in place into the fixed-size sha1_auth array, so its length
                 // bounds how much is filled.
@@ -333,7 +333,7 @@ namespace solmetix.Sessions
 
             var auth = new Iris.COMMAND_AUTH()
             {
-                size = Iris.COMMAND_AUTH.SizeOf,
+                size = Iris.COMMAND_AUTH.SIZE,
                 type = (UInt16)auth_type,
             };
             GetSha1Hash(ref auth.sha1_auth, auth.sha1_auth.Length, false);

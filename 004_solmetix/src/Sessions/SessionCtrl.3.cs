@@ -19,29 +19,19 @@ using System.Text.Json.Nodes;
 using System.Security.Cryptography.X509Certificates;
 using solmetix.Utilities;
 using solmetix.Cloud;
-using solmetix.Redirect;
-using solmetix.Benchmark;
-using solmetix.Sessions.Utils;
 using solmetix.Sessions.FTC;
-using solmetix.Hibun;
 using solmetix.Clipboard2;
 using System.Diagnostics.CodeAnalysis;
 using solmetix.Sessions.Kibana;
 using Microsoft.Web.WebView2.Core;
 using System.Windows.Documents;
-using solmetix.View.Utility;
-using solmetix.Windows;
 using static solmetix.Iris.IRISCommand;
 using static solmetix.Iris.IRIS;
 using System.ComponentModel.Design;
 using CommunityToolkit.Mvvm.Messaging;
 using System.Management;
-using solmetix.SOS.SOSWrappers;
 using solmetix.definitions;
-using JalbeLio;
 using static solmetix.JalbeLio.JalbeLioMgr;
-using static solmetix.Sessions.FTC.FileTransfer;
-using static solmetix.Windows.RemoteView;
 using static solmetix.Sessions.FTC.IFTCSessionInfoProvider;
 
 namespace solmetix.Sessions
@@ -368,11 +358,11 @@ namespace solmetix.Sessions
             // proxy
             ProxySetting proxySetting = new ProxySetting();
             proxySetting.LoadProxyConfig();
-            if (proxySetting.Type != ProxyServerType.PROXY_SERVER_TYPE_NONE)
+            if (proxySetting.Type != ProxyType.None)
             {
                 connParam.ProxySetting.Enable = (connParam.ConnSetting.Mode == CONN_MODE.LAN) ? false : true;    // Proxy setting will not affect the LAN mode.
                 connParam.ProxySetting.ConnInfo.Host = proxySetting.GetServer();
-                connParam.ProxySetting.ConnInfo.Port = proxySetting.GetPort();
+                connParam.ProxySetting.ConnInfo.Port = (ushort)proxySetting.GetPort();
 
                 if (proxySetting.GetProxyUser().Length > 0)     // Proxy with account
                 {

@@ -9,15 +9,12 @@ using System.Text.Json.Nodes;
 using System.Windows.Forms;
 
 using solmetix.Common;
-using solmetix.Clipboard;
 using solmetix.Clipboard2;
 using solmetix.Cloud;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Platform;
 using solmetix.Sessions.Info;
 using solmetix.JalbeLio;
-using solmetix.UIMetro.Host;
 using solmetix.Utilities;
 using static solmetix.Iris.IRISCommand;
 

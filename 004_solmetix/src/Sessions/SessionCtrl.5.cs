@@ -7,30 +7,15 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Threading;
 using solmetix.Cloud;
-using solmetix.Cloud.NetworkMonitor;
 using solmetix.Common;
 using solmetix.definitions;
-using solmetix.Extension;
-using solmetix.interfaces;
-using solmetix.iris;
 using solmetix.Iris;
-using solmetix.log;
 using solmetix.Log;
-using solmetix.Meeting.RealTime;
 using solmetix.Sessions.FTC;
 using solmetix.Sessions.Kibana;
-using solmetix.Sessions.KMN;
-using solmetix.Sessions.Services;
-using solmetix.Sessions.ServiceTool;
 using solmetix.JalbeLio;
-using solmetix.settings;
 using solmetix.SRRemoteOP;
-using solmetix.Tools;
-using solmetix.Tools.Monitor.Monitors;
-using solmetix.Updater;
-using solmetix.util;
 using solmetix.Utilities;
-using solmetix.Watermark;
 using CommunityToolkit.Mvvm.Input;
 using System.Windows.Forms;
 using System.Linq;
@@ -41,31 +26,10 @@ using System.Threading;
 using System.Text.Json;
 using System.Text.Json.Nodes;
 using solmetix.Sessions.Info;
-using solmetix.Sessions.Clinet;
-using solmetix.Sessions.Info.TVT;
-using solmetix.Sessions.Misc;
-using solmetix.Sessions.UI;
-using solmetix.Browser.Control;
-using solmetix.Meeting.Misc;
-using solmetix.Tools.Localization;
-using solmetix.UI.Toast;
-using solmetix.Browser.Misc;
+using static solmetix.Iris.ClientRequest.WParam;
 using static System.Windows.Forms.AxHost;
 using FeatureReport = solmetix.Sessions.Kibana.FeatureReport;
 using System.Collections.Concurrent;
-using solmetix.Meeting;
-using solmetix.Browser.dto.loginData;
-using solmetix.Sessions.Event.EventInfo;
-using solmetix.Browser.dto.loginData.loginResponseData;
-using solmetix.Sessions.Event.Processor;
-using solmetix.Meeting.RealTime.UI.WebWindow;
-using solmetix.Sessions.Event.WebSocketNotification;
-using solmetix.Sessions.Event.Processor.Nfx;
-using solmetix.Sessions.Contents.Processor;
-using solmetix.Sessions.NetBios;
-using solmetix.Sessions.Event;
-using solmetix.PowerOptions;
-using solmetix.Common.URLS;
 using Microsoft.Extensions.DependencyInjection;
 
 #pragma warning disable IDE0060
@@ -74,7 +38,6 @@ using Microsoft.Extensions.DependencyInjection;
 namespace solmetix.Sessions
 {
     using ServerKey = System.ValueTuple<string, string, ushort>;
-    using SessionServiceJson = DataPacket<string, Services.ServiceInfo>;
 
     public partial class SessionCtrl : IDisposable, ISessionCtrl, ISocketManagerListener, IBenchmarkListener, ILogSource, FTC.IFTCSessionInfoProvider, IRemoteOPListener, Clipboard2.IClipboard2Listener
     {
@@ -276,7 +239,7 @@ namespace solmetix.Sessions
 
         public ERROR_RESULT EnableRemoteMic()
         {
-            var result = SendCommandMessage(CMD_TYPE.CMD_DESKTOP_TYPE_MICROPHONE, (uint)IRISCommand.MICROPHONE_STATUS.MS_INIT, 0);
+            var result = SendCommandMessage(IRISCommand.CMD_DESKTOP_TYPE_MICROPHONE_STATUS, (uint)IRISCommand.MICROPHONE_STATUS.INIT, 0);
             CLogger.LOG_INFO(ModuleName, $"Send init remote mic {result}");
             return result;
         }
@@ -358,7 +321,7 @@ namespace solmetix.Sessions
 
         public ERROR_RESULT SendVoiceChatEvent(IRISCommand.VOICE_CHAT_EVENT evt, uint lparam = 0)
         {
-            return SendCommandMessage(CMD_TYPE.CMD_DESKTOP_TYPE_VOICE_CHAT, (uint)evt, lparam);
+            return SendCommandMessage(IRISCommand.CMD_DESKTOP_TYPE_VOICE_CHAT, (uint)evt, lparam);
         }
 
         public void SendVoiceChatData(nint data, uint len)
@@ -437,8 +400,8 @@ namespace solmetix.Sessions
             byte[] byHeaderInfo = new byte[8];
             ftcHeader.Read(byHeaderInfo, 0, 8);
 
-            if (JalbeLio.RESULT.OK == SendData(SOCKET_TYPE_R.FTC_WRITE, byHeaderInfo) &&
-                JalbeLio.RESULT.OK == SendData(SOCKET_TYPE_R.FTC_WRITE, byCommandAuthInfo))
+            if (ERROR_RESULT.ERROR_SUCCESS == SendData(SOCKET_TYPE_R.FTC_WRITE, byHeaderInfo) &&
+                ERROR_RESULT.ERROR_SUCCESS == SendData(SOCKET_TYPE_R.FTC_WRITE, byCommandAuthInfo))
             {
                 int count = 0;
                 while (true)
@@ -528,8 +491,8 @@ namespace solmetix.Sessions
             // The payload is sent only when the header and JSON both went out and there is data to
             // send. The result of the payload send is ignored, and the method always reports
             // ERROR_SUCCESS.
-            if (JalbeLio.RESULT.OK == SendData(SOCKET_TYPE_R.FTC_WRITE, byHeaderInfo) &&
-                JalbeLio.RESULT.OK == SendData(SOCKET_TYPE_R.FTC_WRITE, byCommandAuthInfo) &&
+            if (ERROR_RESULT.ERROR_SUCCESS == SendData(SOCKET_TYPE_R.FTC_WRITE, byHeaderInfo) &&
+                ERROR_RESULT.ERROR_SUCCESS == SendData(SOCKET_TYPE_R.FTC_WRITE, byCommandAuthInfo) &&
                 ftcHeader.DataLength > 0)
             {
                 SendData(SOCKET_TYPE_R.FTC_WRITE, byData);
@@ -562,7 +525,7 @@ namespace solmetix.Sessions
                 }
                 else
                 {
-                    _fileManager = new FTC.FileManager(_socket, (uint)_envData.SrsDevType);
+                    _fileManager = new FTC.FileManager(_socket, (uint)_envData.SrsDevType, true);
                     _fileManager.SupportRemoteHiddenFiles = _envData._SrsSupportFeature.IsFeatureOpOn(SRC_JSON_AUTH_FEATURE_OP.HIDDEN_FILES);
                     _fileManager.SessionLogId = _envData.SessionLogId;
                     CLogger.LOG_INFO(ModuleName, $"[{_envData.apiSrsInfo?.Name}({_envData.apiSrsInfo?.Info.DevUUID})] Inited file manager");

@@ -1,8 +1,6 @@
 using common.ClipboardHelper;
 using CommunityToolkit.Mvvm.Messaging;
 using Microsoft.Win32;
-using SrWallpaperMgr;
-using ChromeTabs;
 using Microsoft.Web.WebView2.Wpf;
 using System;
 using System.Collections.Concurrent;
@@ -35,7 +33,6 @@ using System.Windows.Media.Animation;
 using System.Windows.Resources;
 using System.Windows.Shell;
 using System.Xml;
-using solmetix.Accounting;
 using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Log;
@@ -44,29 +41,15 @@ using solmetix.Sessions.Kibana;
 using solmetix.SrDataCh;
 using solmetix.JalbeLio;
 using solmetix.Utilities;
-using solmetix.Utilities.Network;
-using solmetix.Utilities.MultiWindowLayout;
-using solmetix.Militarycheckin.frmimage;
-using static recsdk.RecStructs;
-using static solmetix.HOPZoomWithOutSideCtrol.OutSideCtrol;
-using solmetix.HOPZoomWithOutSideCtrol;
-using solmetix.TileMenu;
-using solmetix.ToolBar;
-using solmetix.ZoomViewCtrol;
-using static solmetix.ZoomViewCtrol.WGXZoomViewCtrol;
-using static solmetix.ZoomViewCtrol.MainWindow;
-using solmetix.Iris.ClientRequest.LParam;
-using solmetix.Iris.ClientRequest.WParam;
-using RecWplayStruct;
+using static solmetix.Iris.ClientRequest.LParam;
+using static solmetix.Iris.ClientRequest.WParam;
 using Microsoft.Web.WebView2.Core;
 using System.Text.Json.Nodes;
-using static solmetix.Iris.FileManager.Define;
 using System.Windows.Media.Media3D;
 using Microsoft.Data.Sqlite;
 using System.Security;
 using solmetix.SRRemoteOP;
 using solmetix.Clipboard2;
-using solmetix.Iris.ClientRequest.RParam;
 using solmetix.Sessions.FTC;
 
 namespace solmetix.Sessions
@@ -396,7 +379,7 @@ namespace solmetix.Sessions
                 return ERROR_RESULT.ERROR_COMMON_INVALID_PARAMETERS;
             }
 
-            Tuple<JalbeLio.RESULT, int> rs = _socket.SendData(JalbeLio.TLV_TYPE.CMD_C2S, data);
+            var rs = _socket.SendData(JalbeLio.TLV_TYPE.CMD_C2S, data);
             if (rs.Item1 != JalbeLio.RESULT.RESULT_SUCCESS)
             {
                 return ERROR_RESULT.ERROR_SOCKET_SEND_DATA;
@@ -602,8 +585,8 @@ namespace solmetix.Sessions
 
         public ERROR_RESULT SendAudioQualityMute(bool mute)
         {
-            Iris.AudioQualityHdr.AudioQualityCmd command = mute ? Iris.AudioQualityHdr.AudioQualityCmd.AUDIO2_COMMAND_CAPTURE_STOP
-                                                                : Iris.AudioQualityHdr.AudioQualityCmd.AUDIO2_COMMAND_CAPTURE_START;
+            Iris.AudioQualityHdr.AudioQualityCmd command = mute ? Iris.AudioQualityHdr.AudioQualityCmd.AUDIO2_COMMAND_STOP
+                                                                : Iris.AudioQualityHdr.AudioQualityCmd.AUDIO2_COMMAND_START;
             Iris.AudioQualityHdr msg = new Iris.AudioQualityHdr();
             msg.command = (UInt16)command;
             byte[] data = new byte[16];//byte[Audio2 command hdr size]
@@ -640,8 +623,8 @@ namespace solmetix.Sessions
 
         public ERROR_RESULT InformSrsSessionRecording(bool start)
         {
-            uint wp = (uint)(start ? SessionRecordingState.RECORDING_STATE_UPDATE_START
-                                   : SessionRecordingState.RECORDING_STATE_UPDATE_STOP);
+            uint wp = (uint)(start ? SessionRecordingState.Start
+                                   : SessionRecordingState.Stop);
             return SendCommandMessage((UInt16)Iris.IRISCommand.CmdType.STREAM_SRS_APP_INFO, (UInt32)Iris.IRISCommand.SrsApp.SRS_APP_UI_CMD.UI_RECORDING_STATE_UPDATE, wp);
         }
 

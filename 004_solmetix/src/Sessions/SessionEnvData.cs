@@ -8,10 +8,7 @@ using solmetix.JalbeLio;
 using solmetix.Utilities;
 using static solmetix.Cloud.ServiceCategoryDefines;
 using static solmetix.Cloud.CloudCtrl;
-using static solmetix.Iris.C_IAM;
 using static solmetix.Iris.IRIS;
-using static solmetix.Common.Common;
-using Core = solmetix.Cloud.ApiResultServiceGet.ServiceGetResultData.ApiResultServiceToken.CoreData;
 using Watermark = solmetix.Cloud.ApiResultServiceGet.ServiceGetResultData.ApiResultServiceToken.WatermarkInfo;
 
 namespace solmetix.Sessions;

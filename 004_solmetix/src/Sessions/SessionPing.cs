@@ -5,7 +5,6 @@ using solmetix.Log;
 using solmetix.JalbeLio;
 using static solmetix.Iris.IRIS;
 using static solmetix.Log.CLogger;
-using static solmetix.Utilities.Utility;
 
 namespace solmetix.Sessions;
 

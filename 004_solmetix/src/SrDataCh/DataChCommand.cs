@@ -2,9 +2,6 @@ using System;
 using System.Text.Json;
 using System.Text.Json.Nodes;
 using solmetix.Utilities;
-using solmetix.Utilities.Log;
-
-using solmetix.Setting;
 
 namespace solmetix.SrDataCh
 {

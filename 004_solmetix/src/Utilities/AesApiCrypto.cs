@@ -158,11 +158,15 @@ namespace solmetix.Utilities
 
             byte[] buf = new byte[2 * BLOCK_LEN];
 
+            // The plain text, masked with the first random bytes, fills the end of the second
+            // block; the output is the mask and then that block encrypted, as
+            // AesApiDecryptLessThanTwoBlocks reads it.
+            int pos = 2 * BLOCK_LEN - plainText.Length;
             FillRand(ref buf);
-            System.Array.Copy(plainText, 0, buf, BLOCK_LEN, plainText.Length);
+            System.Array.Copy(plainText, 0, buf, pos, plainText.Length);
             for (int i = 0; i < plainText.Length; i++)
             {
-                buf[BLOCK_LEN + i] ^= buf[i];
+                buf[pos + i] ^= buf[i];
             }
 
             byte[] cipherText = null;
@@ -177,7 +181,8 @@ namespace solmetix.Utilities
 
                 System.Array.Copy(cryptor.TransformFinalBlock(buf, BLOCK_LEN, BLOCK_LEN), 0, buf, BLOCK_LEN, BLOCK_LEN);
                 cipherText = new byte[BLOCK_LEN + plainText.Length];
-                System.Array.Copy(buf, 0, cipherText, BLOCK_LEN, BLOCK_LEN + plainText.Length);
+                System.Array.Copy(buf, 0, cipherText, 0, plainText.Length);
+                System.Array.Copy(buf, BLOCK_LEN, cipherText, plainText.Length, BLOCK_LEN);
             }
             catch (Exception e)
             {
@@ -330,8 +335,11 @@ namespace solmetix.Utilities
             byte[] IV = new byte[BLOCK_LEN];
             System.Array.Clear(IV, 0, IV.Length);
 
+            // Each TransformFinalBlock call encrypts one block on its own and the callers do the
+            // chaining, so the mode is ECB: a CBC transform with a zero IV gives the same only
+            // where it resets after every final block, which Mono's does not.
             Aes des = Aes.Create();
-            des.Mode = CipherMode.CBC;
+            des.Mode = CipherMode.ECB;
             des.Key = key;
             des.IV = IV;
             des.Padding = PaddingMode.None;

@@ -9,6 +9,7 @@ using solmetix.Iris;
 using solmetix.definitions;
 using solmetix.Utilities;
 using solmetix.JalbeLio;
+using SRWebview.Prefrence;
 
 namespace solmetix.ViewModel
 {

@@ -325,6 +325,20 @@ namespace solmetix.ViewModel
         }
 
         /// <summary>
+        /// The flags SaveOption can write.
+        /// </summary>
+        public enum OptionId
+        {
+            ShowRemoteCursor,
+            EnableFIPS,
+            ShowSolidColorBackground,
+            AllowOptimize3G,
+            EnableVideoCodecH265,
+            PerformanceOptFPS,
+            PerformanceProfile,
+        }
+
+        /// <summary>
         /// Persists a single option under the same value name that Init reads it from. Ids with no
         /// matching case are ignored and nothing is written for them.
         /// </summary>

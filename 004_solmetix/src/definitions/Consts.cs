@@ -3,19 +3,8 @@ using System;
 using System.IO;
 using System.Reflection;
 using System.Windows;
-using solmetix.Dialog;
-using solmetix.Pages;
-using solmetix.Pages.About;
-using solmetix.Pages.Channel;
-using solmetix.Pages.Remote;
-using solmetix.Pages.RemotePage;
-using solmetix.Pages.Settings;
-using solmetix.Pages.Settings.FolderRedirection;
-using solmetix.RAParser;
 using solmetix.Sessions.Kibana;
-using solmetix.SocketTransfer;
 using solmetix.Utilities;
-using solmetix.Views.Dialogs;
 #endregion
 
 namespace solmetix.definitions
@@ -278,6 +267,8 @@ namespace solmetix.definitions
                 return "https://www.vendor.example/remote-support/premium";
             }
         }
+
+        public const string HTTPS_SCHEMA = "https://";
 
         public static string URI_PREFIX
         {

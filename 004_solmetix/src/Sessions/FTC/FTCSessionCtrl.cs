@@ -1,19 +1,15 @@
 using Microsoft.Win32;
-using JalbeLio;
 using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Text.Json.Nodes;
 using System.Threading;
-using solmetix.Auth;
 using solmetix.Cloud;
 using solmetix.Common;
-using solmetix.ControlSession;
 using solmetix.definitions;
 using solmetix.Iris;
 using solmetix.Log;
 using solmetix.JalbeLio;
-using solmetix.UART;
 using solmetix.Utilities;
 
 namespace solmetix.Sessions.FTC
@@ -559,6 +555,83 @@ namespace solmetix.Sessions.FTC
         {
             CLogger.LOG_ERR(ModuleName, $"[{_serverName}({_serverUUID})][{err}][FTC] Remote sr mgr disconnected, error.");
         }
+        // A file session carries only commands and file data (OnDispatchData); the other channels
+        // of the socket listener don't reach it.
+        public void OnReceiveVideo(byte[] data, int len, uint timestamp, uint displayID, int multiVideType)
+        {
+        }
+
+        public void OnReceiveAudio(byte[] data, int len, int timestamp)
+        {
+        }
+
+        public void OnReceiveAudioSample(AudioFormat format)
+        {
+        }
+
+        public void OnReceiveAudioQualityFmt(AudioQualityFmt audioQualityFmt)
+        {
+        }
+
+        public void OnReceiveAudioQualityMenuChange(bool isEnable)
+        {
+        }
+
+        public void OnReceiveRemoteMicFormat(AudioFormat format)
+        {
+        }
+
+        public void OnHandleFileManagerInfo(SrDataCh.DataPacket pkg, int fileType, byte[] data, int len, string filePath)
+        {
+        }
+
+        public void OnHandleCursorInfo(byte[] data)
+        {
+        }
+
+        public void OnHandleClipboardInfo(byte[] data)
+        {
+        }
+
+        public void OnHandlePrintInfo(byte[] data, string fileName)
+        {
+        }
+
+        public void OnHandleTerminalSessionInfo(string data)
+        {
+        }
+
+        public void OnHandleMultiMonitorInfo(string data)
+        {
+        }
+
+        public void OnHandleSrsSettingInfo(string data)
+        {
+        }
+
+        public void OnHandleFTCFileRequest(string data)
+        {
+        }
+
+        public void OnHandleFileDrag(string data)
+        {
+        }
+
+        public void OnHandleFileCP(string data)
+        {
+        }
+
+        public void OnHandleDataChCommand(string data)
+        {
+        }
+
+        public void OnHandleDataChCmpt(string data)
+        {
+        }
+
+        public void OnHandleChatData(string data)
+        {
+        }
         #endregion ~ ISocketManagerListener
         #region I*Channel
         public void OnReceiveFTC(FTCInfo info)
@@ -815,11 +888,11 @@ namespace solmetix.Sessions.FTC
             ProxySetting cProxy = new ProxySetting();
             cProxy.LoadProxyConfig();
 
-            if (cProxy.Type != definitions.CS_PROXY_TYPE.CS_PROXY_NONE)
+            if (cProxy.Type != ProxyType.None)
             {
                 tcpConnParam.ProxySetting.Enable = true;
                 tcpConnParam.ProxySetting.ConnInfo.Host = cProxy.GetServer();
-                tcpConnParam.ProxySetting.ConnInfo.Port = cProxy.GetPort();
+                tcpConnParam.ProxySetting.ConnInfo.Port = (ushort)cProxy.GetPort();
 
                 if (cProxy.GetProxyUser().Length > 0)
                 {

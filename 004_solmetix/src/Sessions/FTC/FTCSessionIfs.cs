@@ -1,7 +1,5 @@
 using System;
 using solmetix.Common;
-using solmetix.ViewModel.TabFileTransfer;
-using static solmetix.Sessions.Info.WaitingNotificationEvent;
 
 namespace solmetix.Sessions.FTC
 {
@@ -15,6 +13,7 @@ namespace solmetix.Sessions.FTC
         {
             NEW_RELAY_SESSION = 0,
             CMD = 1,
+            CONNECT_INFO_FOR_FILE = 2,
         }
         ERROR_RESULT OnFTCSessionInfoRequest(REQUEST_TYPE req, byte[] reqInfo, int regInfoSize);
         ERROR_RESULT OnFTCSessionInfoRequest(REQUEST_TYPE req, ref ConnectInfo info);
@@ -33,6 +32,17 @@ namespace solmetix.Sessions.FTC
     internal interface IFTCSessionBenchmarkListener
     {
         bool OnSendPing(uint tick, uint latency);
+    }
+
+    /// <summary>
+    /// Kind of a transfer record (IFTCTaskProgressListener.OnFTCAddRecord).
+    /// </summary>
+    public enum FileStatusType
+    {
+        start,
+        complete,
+        fail,
+        cancel
     }
 
     public interface IFTCTaskProgressListener

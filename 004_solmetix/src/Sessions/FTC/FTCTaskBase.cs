@@ -4,14 +4,10 @@ using System.Collections.Generic;
 using solmetix.SrDataCh;
 using solmetix.Common;
 using solmetix.Log;
-using solmetix.ViewModel.TabFileTransfer;
 using System.Net.Http;
 using System.Threading.Tasks;
-using solmetix.Infra.Feature.Server;
-using solmetix.Native;
 using System.Security.Principal;
 using System.Security.Cryptography;
-using solmetix.Service.Agent;
 
 namespace solmetix.Sessions.FTC
 {
@@ -116,11 +112,11 @@ namespace solmetix.Sessions.FTC
 
         protected void SetTaskStep(TASK_STEP newStep)
         {
-            // Setting the same step again is a no-op and logs nothing; leaving PREPARE is not
+            // Setting the same step again is a no-op and logs nothing; leaving UNKNOWN is not
             // logged either.
             if (_processStep == newStep) return;
 
-            if(_processStep != TASK_STEP.PREPARE)
+            if(_processStep != TASK_STEP.UNKNOWN)
             {
                 CLogger.LOG_INFO(ModuleName, string.Format("[{0}] step [{1}] change to [{2}]", this.FileName, this._processStep,newStep));
             }

@@ -6,7 +6,6 @@ using System.Threading;
 
 using solmetix.Log;
 using solmetix.Utilities;
-using solmetix.ViewModel;
 
 namespace solmetix.Sessions.FTC
 {
@@ -309,7 +308,7 @@ namespace solmetix.Sessions.FTC
 						// => DOWNLOAD_READYTOREMOVE
 
 						ReportRecord(
-							TabFileTransfer.FileStatusType.complete,
+							FileStatusType.complete,
 							FileName);
 					}
 					else
@@ -321,7 +320,7 @@ namespace solmetix.Sessions.FTC
 
 				case TASK_STEP.DOWNLOAD_ERROR:
 					ReportRecord(
-						TabFileTransfer.FileStatusType.fail,
+						FileStatusType.fail,
 						FileName);
 
 					UpdateStatusToListener(FTC_TASK_STATUS.ERROR, (int)LastErrorCode);
@@ -339,7 +338,7 @@ namespace solmetix.Sessions.FTC
 			CLogger.LOG_INFO(ModuleName, "[" + FileName + "] Download Run ++");
 
 			ReportRecord(
-				TabFileTransfer.FileStatusType.start,
+				FileStatusType.start,
 				FileName);
 
 			_tickStart = Win32.GetTickCount();
@@ -369,7 +368,7 @@ namespace solmetix.Sessions.FTC
 			if (IsStopRunning())
 			{
 				ReportRecord(
-					TabFileTransfer.FileStatusType.cancel,
+					FileStatusType.cancel,
 					FileName);
 			}
 
@@ -1003,7 +1002,7 @@ namespace solmetix.Sessions.FTC
 											_fileBlocksInfo[blockID].BlockSize = dataLen;
 
 											// update listener's progress
-											UpdateStatusToListener(FTC_TASK_STATUS.TRANSFERRING, ++_fileBlockTransferred);
+											UpdateStatusToListener(FTC_TASK_STATUS.TRASNFERING, ++_fileBlockTransferred);
 										}
 										else
 										{
@@ -1154,15 +1153,15 @@ namespace solmetix.Sessions.FTC
 		}
 
 		private void ReportRecord(
-			TabFileTransfer.FileStatusType type, string fileName)
+			FileStatusType type, string fileName)
 		{
 			if (_progressListener == null)
 			{
 				return;
 			}
 
-			if (_status == TabFileTransfer.FileStatusType.fail &&
-				type == TabFileTransfer.FileStatusType.cancel)
+			if (_status == FileStatusType.fail &&
+				type == FileStatusType.cancel)
 			{
 				return;
 			}

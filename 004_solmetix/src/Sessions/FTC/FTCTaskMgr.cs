@@ -10,7 +10,6 @@ using solmetix.Utilities;
 using solmetix.Log;
 using solmetix.Common;
 using System.Windows.Interop;
-using solmetix.Utilities.Compress;
 
 namespace solmetix.Sessions.FTC
 {
@@ -127,7 +126,7 @@ namespace solmetix.Sessions.FTC
             try {
                 if (jsonData == null) { throw new Exception("data is null"); }
 
-                var jsonInfo = new JsonInfoExt(jsonData);
+                var jsonInfo = new JsonInfoExt(Encoding.UTF8.GetString(jsonData));
 
                 JsonNode fileIDJnode = jsonInfo.GetRoot();
                 // Every reply must carry fileID and request. The fileID selects the task that
@@ -289,8 +288,8 @@ namespace solmetix.Sessions.FTC
         public string AddTask(FTC_TASK_TYPE type, string fileName, string fromFolder, string toFolder, IFTCTaskProgressListener pProgressListener)
         {
             FTCTaskBase task;
-            // Every type other than DOWNLOAD_FILEBASIC creates an upload task.
-            if (type != FTC_TASK_TYPE.DOWNLOAD_FILEBASIC)
+            // Every type other than DOWNLOAD creates an upload task.
+            if (type != FTC_TASK_TYPE.DOWNLOAD)
                 task = new FTCTaskUpload(this, pProgressListener);
             else
                 task = new FTCTaskDownload(this, pProgressListener);

@@ -6,7 +6,6 @@ using System.Threading;
 using solmetix.Log;
 using solmetix.SrDataCh;
 using solmetix.Utilities;
-using solmetix.ViewModel;
 
 namespace solmetix.Sessions.FTC
 {
@@ -204,14 +203,14 @@ namespace solmetix.Sessions.FTC
                     // UPLOAD_ERROR.
                     CloseFile();
                     ProcCloseFile();
-                    ReportRecord(TabFileTransfer.FileStatusType.complete, FileName);
+                    ReportRecord(FileStatusType.complete, FileName);
 
                     break;
                 // The error step stays set, so the loop reports fail on every pass until the task
                 // is stopped. ReportRecord does not block repeats.
                 case TASK_STEP.UPLOAD_ERROR:
                     {
-                        ReportRecord(TabFileTransfer.FileStatusType.fail, FileName);
+                        ReportRecord(FileStatusType.fail, FileName);
                         UpdateStatusToListener(FTC_TASK_STATUS.ERROR, (int)LastErrorCode);
                     }
                     break;
@@ -227,7 +226,7 @@ namespace solmetix.Sessions.FTC
         {
             CLogger.LOG_INFO(ModuleName, $"[{FileName}] Upload Run ++");
 
-            ReportRecord(TabFileTransfer.FileStatusType.start, FileName);
+            ReportRecord(FileStatusType.start, FileName);
 
             _tickStart = Win32.GetTickCount();
 
@@ -257,7 +256,7 @@ namespace solmetix.Sessions.FTC
             // A user stop is reported as cancel. ReportRecord drops it if fail was already
             // reported.
             if (IsStopRunning())
-                ReportRecord(TabFileTransfer.FileStatusType.cancel, FileName);
+                ReportRecord(FileStatusType.cancel, FileName);
             CLogger.LOG_INFO(ModuleName, $"[{FileName}] Upload Run --");
         }
 
@@ -270,7 +269,7 @@ namespace solmetix.Sessions.FTC
             _fullLocalFilePath = SourceFolder + @"\" + FileName;
 
             if (IsFilePathExist(_fullLocalFilePath) &&
-                 GetFileTimeSizeInfo(_fullLocalFilePath, out _creationTime, out _lastWriteTime, out _lastAccessTime, out _fileSize))
+                 GetFileTimeSizeInfo(_fullLocalFilePath, out _creationTime, out _lastWriteTime, out _lastAccessTime, out _fileSize, false))
             {
                 _fileStream = ItemTransfer.FileOpen(_fullLocalFilePath,
                      (msg) => { CLogger.LOG_DEBUG(ModuleName, msg); },
@@ -584,7 +583,7 @@ namespace solmetix.Sessions.FTC
                                 _fileBlocksInfo[blockID].Status = FTCBlockInfo.BLOCK_STATUS.VALID;
                                 // The pre-increment makes the listener receive the running count
                                 // of verified blocks, starting at 1.
-                                UpdateStatusToListener(FTC_TASK_STATUS.SUCCESS, ++_fileBlockTransferred);
+                                UpdateStatusToListener(FTC_TASK_STATUS.TRASNFERING, ++_fileBlockTransferred);
                             }
                         }
                         // The slot is freed for any reply that passes the field checks, even for a
@@ -937,11 +936,11 @@ namespace solmetix.Sessions.FTC
             return result;
         }
 
-        void ReportRecord(TabFileTransfer.FileStatusType type, in string fileName)
+        void ReportRecord(FileStatusType type, in string fileName)
         {
             // A cancel never overwrites an earlier fail, so a stopped task that had failed keeps
             // its fail record.
-            if (_progressListener == null || (_status == TabFileTransfer.FileStatusType.fail && type == TabFileTransfer.FileStatusType.cancel))
+            if (_progressListener == null || (_status == FileStatusType.fail && type == FileStatusType.cancel))
                 return;
 
             _status = type;

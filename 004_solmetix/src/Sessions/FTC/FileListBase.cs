@@ -282,7 +282,7 @@ namespace solmetix.Sessions.FTC
 			solmetix.Utilities.Shell32.SHFILEINFO shFileInfo		= new solmetix.Utilities.Shell32.SHFILEINFO();
 			if (Utilities.Shell32.SHGetFileInfo(file, 0xFFFFFFFF, ref shFileInfo,
 					(uint)Marshal.SizeOf(shFileInfo),
-					Utilities.Shell32.SHGFI.SHGFI_ATTRIBUTES| Utilities.Shell32.SHGFI.SHGFI_DISPLAYNAME) > 0) {
+					Utilities.Shell32.SHGFI.SHGFI_ATTRIBUTES| Utilities.Shell32.SHGFI.SHGFI_DISPLAYNAME) != IntPtr.Zero) {
 				return shFileInfo.szDisplayName;
 			}
 			
@@ -299,7 +299,7 @@ namespace solmetix.Sessions.FTC
 			solmetix.Utilities.Shell32.SHFILEINFO shFileInfo = new solmetix.Utilities.Shell32.SHFILEINFO();
 			if (Utilities.Shell32.SHGetFileInfo(file, 0xFFFFFFFF, ref shFileInfo,
 					(uint)Marshal.SizeOf(shFileInfo),
-					Utilities.Shell32.SHGFI.SHGFI_ATTRIBUTES| Utilities.Shell32.SHGFI.SHGFI_DISPLAYNAME) > 0) {
+					Utilities.Shell32.SHGFI.SHGFI_ATTRIBUTES| Utilities.Shell32.SHGFI.SHGFI_DISPLAYNAME) != IntPtr.Zero) {
 				return shFileInfo.dwAttributes;
 			}
 
@@ -324,7 +324,7 @@ namespace solmetix.Sessions.FTC
 			// cannot leave a null string.
 			shFileInfo.szTypeName = "    ";
 			if (Utilities.Shell32.SHGetFileInfo(file, attribute ?? 0xFFFFFFFF, ref shFileInfo,
-					(uint)Marshal.SizeOf(shFileInfo), flags) > 0) {
+					(uint)Marshal.SizeOf(shFileInfo), flags) != IntPtr.Zero) {
 				return shFileInfo.szTypeName.Trim(new char[] { ' ' });
 			}
 
@@ -603,7 +603,7 @@ namespace solmetix.Sessions.FTC
 		{
 			UInt16 errorMsg = 0;
 			if (String.IsNullOrEmpty(from)) {
-				return (UInt16)Common.ERROR_RESULT.ERROR_FM_PATH;
+				return unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_PATH);
 			}
 
 			Utilities.Shell32.SHFILEOPSTRUCT curDelFiles = new Utilities.Shell32.SHFILEOPSTRUCT();
@@ -637,10 +637,10 @@ namespace solmetix.Sessions.FTC
 				// reported as ERROR_FM_UNKNOWN.
 				if (rc == 0x20L) {
 					// ERROR FM in using
-					errorMsg = (UInt16)Common.ERROR_RESULT.ERROR_FM_USING;
+					errorMsg = unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_USING);
 				}
 				else {
-					errorMsg = (UInt16)Common.ERROR_RESULT.ERROR_FM_UNKNOWN;
+					errorMsg = unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_UNKNOWN);
 				}
 			}
 			return errorMsg;
@@ -658,7 +658,7 @@ namespace solmetix.Sessions.FTC
 			UInt16 errorMsg = 0;
 			// An empty tos array is allowed, for example on delete. Only a null tos is refused.
 			if (froms == null || (froms.Length == 0) || tos == null) {
-				return (UInt16)Common.ERROR_RESULT.ERROR_FM_PATH;
+				return unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_PATH);
 			}
 
 			Utilities.Shell32.SHFILEOPSTRUCT curDelFiles = new Utilities.Shell32.SHFILEOPSTRUCT();
@@ -694,10 +694,10 @@ namespace solmetix.Sessions.FTC
 				Log.CLogger.LOG_ERR(ModuleName, "File Operation {0}.. RC({1})", func, rc);
 				if (rc == 0x20L) {
 					// ERROR FM in using
-					errorMsg = (UInt16)Common.ERROR_RESULT.ERROR_FM_USING;
+					errorMsg = unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_USING);
 				}
 				else {
-					errorMsg = (UInt16)Common.ERROR_RESULT.ERROR_FM_UNKNOWN;
+					errorMsg = unchecked((UInt16)Common.ERROR_RESULT.ERROR_FM_UNKNOWN);
 				}
 			}
 			return errorMsg;

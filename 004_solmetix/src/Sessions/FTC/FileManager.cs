@@ -13,7 +13,6 @@ using solmetix.SrDataCh;
 using solmetix.JalbeLio;
 using solmetix.Utilities;
 using static solmetix.Iris.CommandMsg;
-using static solmetix.Sessions.FTC.FileTransferCmdMsg;
 
 namespace solmetix.Sessions.FTC
 {
@@ -111,7 +110,7 @@ namespace solmetix.Sessions.FTC
                 return false;
 
             FMRequestInfo info = new FMRequestInfo();
-            info.RequestType = (UInt32)REQUEST_TYPE.LIST_CLOUD_FILE;      // cloud
+            info.RequestType = (Byte)REQUEST_TYPE.LIST_CLOUD_FILE;      // cloud
             info.PersonalizeId = csidl;
             
             DataPacket reqPkt = new DataPacket();
@@ -136,7 +135,7 @@ namespace solmetix.Sessions.FTC
 
             FMRequestInfo reqInfo = new FMRequestInfo();
             
-            reqInfo.RequestType = (UInt32)REQUEST_TYPE.LIST_FILE;
+            reqInfo.RequestType = (Byte)REQUEST_TYPE.LIST_FILE;
             DataPacket reqPkt = new DataPacket();
 
             reqInfo.Read(reqPkt.Data, 0, 12);
@@ -452,7 +451,7 @@ namespace solmetix.Sessions.FTC
 
             UInt32 pos = 0;
             if (includeFileHeader)
-                pos += (UInt32)FileTransferHeader2.Length;
+                pos += (UInt32)FileTransferHeader2.LEN;
 
             String str;
 
@@ -522,7 +521,7 @@ namespace solmetix.Sessions.FTC
 
             UInt32 pos = 0;
             if (includeFileHeader)
-                pos += (UInt32)FileTransferHeader2.Length;
+                pos += (UInt32)FileTransferHeader2.LEN;
 
             UInt32 maxLen = dataLen;
 
@@ -629,7 +628,7 @@ namespace solmetix.Sessions.FTC
 
             UInt32 pos = 0;
             if (includeFileHeader)
-                pos += (UInt32)FileTransferHeader2.Length;
+                pos += (UInt32)FileTransferHeader2.LEN;
 
             FileManagerParamSearch result = new FileManagerParamSearch(null);
 
@@ -685,7 +684,7 @@ namespace solmetix.Sessions.FTC
 
             UInt32 pos = 0;
             if (includeFileHeader)
-                pos += (UInt32)FileTransferHeader2.Length;
+                pos += (UInt32)FileTransferHeader2.LEN;
 
             IconInfoHeader entHead = new IconInfoHeader();
             entHead.Write(data, (int)pos, 2);
@@ -698,7 +697,7 @@ namespace solmetix.Sessions.FTC
             result.FuncResult = ERROR_RESULT.ERROR_SUCCESS;
 
             UInt32 pos2 = 0;
-            UInt32 basePos = (UInt32)(includeFileHeader ? 0 : FileTransferHeader2.Length);
+            UInt32 basePos = (UInt32)(includeFileHeader ? 0 : FileTransferHeader2.LEN);
             IdxIconInfo entIcon = new IdxIconInfo();
             for (int i = 0; i < entHead.IconNum; i++)
             {
@@ -748,11 +747,11 @@ namespace solmetix.Sessions.FTC
             {
                 rfs = File.OpenRead(file);
 
-                Byte[] buf = new Byte[FileTransferHeader2.Length];
+                Byte[] buf = new Byte[FileTransferHeader2.LEN];
 
                 int rd = 0;
                 rd = rfs.Read(buf, 0, buf.Length);
-                if (rd < FileTransferHeader2.Length)
+                if (rd < FileTransferHeader2.LEN)
                 {
                     CLogger.LOG_ERR(ModuleName, "[DChIn ][FM] read transfer header bytes={0}", rd);
                     return null;
@@ -765,7 +764,7 @@ namespace solmetix.Sessions.FTC
                     return null;
                 }
 
-                if ((Int64)header.DataSize > rfs.Length - FileTransferHeader2.Length)
+                if ((Int64)header.DataSize > rfs.Length - FileTransferHeader2.LEN)
                 {
                     CLogger.LOG_ERR(ModuleName, "[DChIn ][FM] data size {0} exceeds file length {1}", header.DataSize, rfs.Length);
                     return null;
@@ -908,7 +907,7 @@ namespace solmetix.Sessions.FTC
             cmdMsg.CmdType = (UInt16)Types.FLAG_DCMD_CREATE_FOLDER;
 
             if ((attributes & FileAttributes.Hidden) != 0)
-                cmdMsg.ForcedCmd = (UInt16)FMCreateFolderTypes.FLAG_DCMD_FORCED_CMD_HIDDEN;
+                cmdMsg.ForcedCmd = (Byte)FMCreateFolderTypes.FLAG_DCMD_FORCED_CMD_HIDDEN;
 
             cmdMsg.Read(pkt.Data, dataLen, 16); dataLen += 16;
             int maxLen = (pkt.Data.Length - dataLen) - 1;
@@ -925,13 +924,13 @@ namespace solmetix.Sessions.FTC
             if (pushInfo != null)
             {
                 maxLen -= dataLen;
-                if (maxLen < PushInfo.Length)
+                if (maxLen < PushInfo.LEN)
                 {
                     CLogger.LOG_INFO(ModuleName, "[FM] Skip packing push info of new folder request packet (DATAPKG) name:[{0}]", folder);
                     return false;
                 }
 
-                new PushInfo(pushInfo) { version = 1 }.Read(pkt.Data, dataLen, PushInfo.Length); dataLen += PushInfo.Length;
+                new PushInfo(pushInfo) { version = 1 }.Read(pkt.Data, dataLen, PushInfo.LEN); dataLen += PushInfo.LEN;
             }
 
             CLogger.LOG_DEBUG(ModuleName, "[FM] Send new folder request packet (DATAPKG) - path:{0} name:{1}", path, folder);
@@ -1139,7 +1138,7 @@ namespace solmetix.Sessions.FTC
 
             info.CmdType = (UInt16)Types.FLAG_DCMD_REQUEST_WRITE_FILE;
             info.Index = (UInt16)idxFrom;
-            info.ForcedCmd = (UInt16)FMCreateFolderTypes.FLAG_DCMD_ALLOW_OVERWRITE; // always overwrite
+            info.ForcedCmd = (Byte)FMCreateFolderTypes.FLAG_DCMD_ALLOW_OVERWRITE; // always overwrite
 
             UInt64 g = (UInt64)UInt32.MaxValue + 1;
             info.FMFileInfo.SizeHigh = (UInt32)(fileSize / g);
@@ -1543,7 +1542,7 @@ namespace solmetix.Sessions.FTC
                 return null;
 
             PushInfo pushInfo = new PushInfo();
-            pushInfo.Write(pkt.Data, 0, PushInfo.Length);
+            pushInfo.Write(pkt.Data, 0, PushInfo.LEN);
 
             if (pushInfo.version == 1)
             {
@@ -1583,7 +1582,7 @@ namespace solmetix.Sessions.FTC
             }
 
             CommandMsg cancelCmd = new CommandMsg();
-            cancelCmd.msgType = (uint)ControlTypes.FLAG_CTRL_TYPE_FILE_CANCEL;
+            cancelCmd.msgType = (ushort)ControlTypes.FLAG_CTRL_TYPE_FILE_CANCEL;
             cancelCmd.wparam = (uint)fileSavingMode;
             cancelCmd.lparam = _transferingInfo.Timestamp == 0 ? _transferingInfo.ReqTimpstamp : _transferingInfo.Timestamp;
             CLogger.LOG_DEBUG(ModuleName, "[FM] Send cancel file trans packet (CMDMSG)");
@@ -1892,7 +1891,7 @@ namespace solmetix.Sessions.FTC
                 fileInfo.modifyDate.SizeHigh = (uint)ft.dwHighDateTime;
                 fileInfo.modifyDate.SizeLow = (uint)ft.dwLowDateTime;
 
-                fileInfo.Read(pkt.Data, 0, PushInfo.Length);
+                fileInfo.Read(pkt.Data, 0, PushInfo.LEN);
             }
             catch (Exception e)
             {
@@ -1907,7 +1906,7 @@ namespace solmetix.Sessions.FTC
             pkt.Header.Trans = (UInt16)0;
             pkt.Header.IndexPkt = 1;
             pkt.Header.TotalPkt = 1;
-            pkt.Header.Length = (UInt16)PushInfo.Length;
+            pkt.Header.Length = (UInt16)PushInfo.LEN;
             pkt.Header.CheckSum = FMReqQueue.Checksum(pkt);
 
             byte[] data = new byte[1460];

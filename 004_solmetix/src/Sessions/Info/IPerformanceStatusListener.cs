@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using static solmetix.AlbeNix;
+using AlbeNix;
 
 namespace solmetix.Sessions.Info
 {

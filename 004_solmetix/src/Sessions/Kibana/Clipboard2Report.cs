@@ -46,7 +46,7 @@ namespace solmetix.Sessions.Kibana
             // written the same in both forms.
             return (dbg == true) ?
                 string.Format("t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
-                            (int)KibanaReportMsgType.CLIPBOARD2,
+                            (int)KIBANA_REPORT_TYPE.CLIPBOARD2,
                             (int)SrsPlatform,
                             SrsId,
                             SrsVersion,
@@ -59,7 +59,7 @@ namespace solmetix.Sessions.Kibana
                             HitSoftLimitCount)
                 :
                 string.Format("t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
-                            (int)KibanaReportMsgType.CLIPBOARD2,
+                            (int)KIBANA_REPORT_TYPE.CLIPBOARD2,
                             (int)SrsPlatform,
                             System.Web.HttpUtility.UrlEncode(SrsId),
                             System.Web.HttpUtility.UrlEncode(SrsVersion),

@@ -157,7 +157,7 @@ namespace solmetix.Sessions.Kibana
                 // The short form keeps only the message type and the features, with no server
                 // fields.
                 return string.Format("t={0},ftu={1}",
-                    (int)KibanaReportMsgType.FEATURE,
+                    (int)KIBANA_REPORT_TYPE.FEATURE,
                     (dbg == true) ? features : HttpUtility.UrlEncode(features)
                     );
             }
@@ -166,7 +166,7 @@ namespace solmetix.Sessions.Kibana
             // comma or '=' cannot break the key=value layout.
             return (dbg == true) ?
                 string.Format("t={0},sid={1},sp={2},sv={3},so={4},st={5},ftu={6}",
-                            (int)KibanaReportMsgType.FEATURE,
+                            (int)KIBANA_REPORT_TYPE.FEATURE,
                             SrsId,
                             (int)SrsPlatform,
                             SrsVersion,
@@ -175,7 +175,7 @@ namespace solmetix.Sessions.Kibana
                             features)
                 :
                 string.Format("t={0},sid={1},sp={2},sv={3},so={4},st={5},ftu={6}",
-                            (int)KibanaReportMsgType.FEATURE,
+                            (int)KIBANA_REPORT_TYPE.FEATURE,
                             HttpUtility.UrlEncode(SrsId),
                             (int)SrsPlatform,
                             HttpUtility.UrlEncode(SrsVersion),

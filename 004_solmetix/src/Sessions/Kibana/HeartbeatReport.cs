@@ -46,7 +46,7 @@ namespace solmetix.Sessions.Kibana
             // fps uses one decimal and bw three, e.g. 29.97 packs as "30.0" and 1.5 as "1.500".
             return (dbg == true) ?
                 string.Format("t={0},sp={1},sv={2},sid={3},sip={4},ct={5},d={6},ping={7},fps={8:f1},bw={9:f3},r={10}",
-                            (int)KibanaReportMsgType.HEARTBEAT_DATA,
+                            (int)KIBANA_REPORT_TYPE.HEARTBEAT_DATA,
                             (int)SrsPlatform,
                             SrsVersion,
                             SrsId,
@@ -59,7 +59,7 @@ namespace solmetix.Sessions.Kibana
                             RelayIP)
                 :
                 string.Format("t={0},sp={1},sv={2},sid={3},sip={4},ct={5},d={6},ping={7},fps={8:f1},bw={9:f3},r={10}",
-                            (int)KibanaReportMsgType.HEARTBEAT_DATA,
+                            (int)KIBANA_REPORT_TYPE.HEARTBEAT_DATA,
                             (int)SrsPlatform,
                             System.Web.HttpUtility.UrlEncode(SrsVersion),
                             System.Web.HttpUtility.UrlEncode(SrsId),

@@ -5,6 +5,6 @@ namespace solmetix.Sessions.Kibana
         /// <summary>
         /// Each report type packs itself into one string for the caller.
         /// </summary>
-        string PackReport(bool dbg);
+        string PackReport(bool dbg = false);
     }
 }

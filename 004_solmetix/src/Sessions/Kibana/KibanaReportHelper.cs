@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Web;
 using System.Security.Cryptography;
 using System.Text;
-using solmetix.Auth.Cloud.Objects;
 using solmetix.Common;
 using solmetix.Log;
 using solmetix.Utilities;
@@ -195,7 +194,7 @@ namespace solmetix.Sessions.Kibana
 
             if (code == ERROR_RESULT.ERROR_COMMON_CLOUD_API_ERROR)
             {
-                result = envData.ApiCodeResult != 0 ? KIBANA_RESULT.CLOUD_API_ERR_WITH_HTTP_STATUS : KIBANA_RESULT.CLOUD_API_ERR_WITHOUT_HTTP_STATUS;
+                result = envData.ApiCodeResult != 0 ? KIBANA_RESULT.API_ERR_W_RC : KIBANA_RESULT.API_ERR_WO_RC;
                 // The HTTP code wins when it is non-zero; otherwise the API status is reported.
                 err = envData.ApiCodeResult != 0 ? envData.ApiCodeResult : envData.ApiStatusResult;
             }
@@ -203,7 +202,7 @@ namespace solmetix.Sessions.Kibana
             {
                 // Codes -102 to -100 are split by whether the server was reported online; a
                 // missing info object counts as offline.
-                result = envData.apiSrsInfo?.Info?.Online == true ? KIBANA_RESULT.INVALID_SRS_PROVIDER : KIBANA_RESULT.OFFLINE_SRS;
+                result = envData.apiSrsInfo?.Info?.Online == true ? KIBANA_RESULT.PROBE_FAIL_SRS_ONLINE : KIBANA_RESULT.PROBE_FAIL_SRS_OFFLINE;
                 err = (int)envData.SessionResult;
             }
             else if (code == ERROR_RESULT.ERROR_AUTH_SRS_BUSY)
@@ -229,7 +228,7 @@ namespace solmetix.Sessions.Kibana
             else if (code == ERROR_RESULT.ERROR_SUCCESS)
             {
                 // Success carries err 0 and is split only by whether the user closed the session.
-                result = envData.UserClosed == true ? KIBANA_RESULT.USER_DISCONNECTED : KIBANA_RESULT.SESSION_CLOSED;
+                result = envData.UserClosed == true ? KIBANA_RESULT.USER_CLOSE : KIBANA_RESULT.BG_CLOSE;
             }
             else
             {

@@ -237,6 +237,8 @@ namespace solmetix.Sessions.Kibana
         SOS_SERVICE_DESK = 106,
         VNC = 107,
         SSH = 108,
+        // A regular server reached with a shared credential; its number isn't in the tree.
+        CUSTOMIZED = 109,
     }
 
     public enum KIBANA_STUN_NAT_TYPE

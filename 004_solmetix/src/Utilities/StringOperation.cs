@@ -1,0 +1,88 @@
+using System;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Text.RegularExpressions;
+
+namespace solmetix.Utilities
+{
+    public class StringOperation
+    {
+        /// <summary>
+        /// Two uppercase hex digits per byte, e.g. { 0x0A, 0xFF } gives "0AFF".
+        /// </summary>
+        public static string ToHexString(byte[] data)
+        {
+            if (data == null)
+                return string.Empty;
+
+            StringBuilder sb = new StringBuilder(data.Length * 2);
+            foreach (byte b in data)
+                sb.AppendFormat("{0:X2}", b);
+            return sb.ToString();
+        }
+
+        /// <summary>
+        /// Escapes a mailto subject or body: spaces become %20 rather than '+', and line breaks
+        /// %0D%0A, as mail clients expect.
+        /// </summary>
+        public static string SimpleMailToUrlEncode(string text)
+        {
+            if (string.IsNullOrEmpty(text))
+                return string.Empty;
+
+            return Uri.EscapeDataString(text.Replace("\r\n", "\n").Replace("\n", "\r\n"));
+        }
+
+        /// <summary>
+        /// The IPv4 address a host name resolves to (an address is kept as it is); the name itself
+        /// when it does not resolve.
+        /// </summary>
+        public static string ParseFQDNToIPAddress(string host)
+        {
+            if (string.IsNullOrEmpty(host) || IPAddress.TryParse(host, out _))
+                return host;
+            try
+            {
+                foreach (IPAddress address in Dns.GetHostAddresses(host))
+                {
+                    if (address.AddressFamily == AddressFamily.InterNetwork)
+                        return address.ToString();
+                }
+            }
+            catch (SocketException)
+            {
+            }
+            return host;
+        }
+
+        /// <summary>
+        /// Packs "a.b.c.d" into one number, a byte a part: "3.5.0.2" gives 0x03050002. False when
+        /// a part is missing or not a number from 0 to 255.
+        /// </summary>
+        public static bool ParseVersionString(string text, out uint version)
+        {
+            version = 0;
+            string[] parts = (text ?? "").Split('.');
+            if (parts.Length != 4)
+                return false;
+            foreach (string part in parts)
+            {
+                if (!byte.TryParse(part, out byte b))
+                    return false;
+                version = (version << 8) | b;
+            }
+            return true;
+        }
+
+        /// <summary>
+        /// Replaces every match of the regular expression pattern.
+        /// </summary>
+        public static string ReplacePattern(string text, string pattern, string replacement)
+        {
+            if (text == null)
+                return null;
+            return Regex.Replace(text, pattern, replacement);
+        }
+    }
+}
