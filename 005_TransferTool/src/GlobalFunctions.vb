@@ -292,8 +292,10 @@ Module GlobalFunctions
     Public Function TestPort(TheAddress, ThePort) As Boolean
         Try
             ' The constructor connects synchronously. Any failure, including a port that can't be
-            ' converted, returns False.
-            Dim serverSocket As New System.Net.Sockets.TcpClient(CStr(TheAddress), CInt(ThePort))
+            ' converted, returns False. The LocalServer setting (Transport) stands in for the host
+            ' and port.
+            Dim target As New Uri(Transport.LocalUrl("tcp://" & CStr(TheAddress) & ":" & CInt(ThePort) & "/"))
+            Dim serverSocket As New System.Net.Sockets.TcpClient(target.Host, target.Port)
             serverSocket.Close()
             Return True
         Catch e As Exception

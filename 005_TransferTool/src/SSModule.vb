@@ -367,8 +367,9 @@ Module SSModule
     Public Sub AddFolderToSecureSend(ByVal folder As DirectoryInfo, ByVal file As FileInfo, ByRef lvSecureSend As System.Windows.Forms.ListView, ByRef iconList As System.Windows.Forms.ImageList)
         Try
             ' The text is the folder name plus the path below it. For example, folder C:\Docs\Tax
-            ' and file C:\Docs\Tax\Q1\a.pdf give "Tax\Q1\a.pdf".
-            Dim lvi As New ListViewItem(folder.Name + file.FullName.Replace(folder.FullName, ""))
+            ' and file C:\Docs\Tax\Q1\a.pdf give "Tax\Q1\a.pdf", also where the system separator
+            ' is "/", as SendFiles finds the item again by that text.
+            Dim lvi As New ListViewItem((folder.Name + file.FullName.Replace(folder.FullName, "")).Replace(Path.DirectorySeparatorChar, "\"c))
             ' Subitems go in a fixed order: size, modified time, type, full path. The list view
             ' columns must follow this order.
             lvi.SubItems.Add(NativeAPI.GetFileSize(file.Length).ToString)

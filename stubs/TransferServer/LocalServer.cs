@@ -164,7 +164,9 @@ namespace TransferServer
                     SendFileBody(context, Path.Combine(PullSlot(context, parts[2]), Safe(parts.Skip(3))));
                     break;
                 case "PUT sync/file":
-                    Save(request, Path.Combine(data, "received", SyncUser(context).Id, Safe(parts.Skip(2))));
+                    // Support uploads are filed under the Username given, without a password: the
+                    // callers switch Username to a client ID whose password they do not hold.
+                    Save(request, Path.Combine(data, "received", Safe(new[] { Credentials(context)[0] }), Safe(parts.Skip(2))));
                     Reply(context, 200, "OK");
                     break;
 
@@ -312,10 +314,15 @@ namespace TransferServer
         }
 
         // The sync calls carry the client's ID and password as HTTP Basic credentials.
-        private User SyncUser(HttpListenerContext context)
+        private static string[] Credentials(HttpListenerContext context)
         {
             string header = context.Request.Headers["Authorization"] ?? "";
-            string[] pair = header.StartsWith("Basic ") ? Encoding.UTF8.GetString(Convert.FromBase64String(header.Substring(6))).Split(new[] { ':' }, 2) : new string[0];
+            return header.StartsWith("Basic ") ? Encoding.UTF8.GetString(Convert.FromBase64String(header.Substring(6))).Split(new[] { ':' }, 2) : new[] { "" };
+        }
+
+        private User SyncUser(HttpListenerContext context)
+        {
+            string[] pair = Credentials(context);
             User user = pair.Length == 2 ? CheckLogin(pair[0], pair[1]) : null;
             if (user == null) throw new Refusal(401, BadLogin);
             return user;
