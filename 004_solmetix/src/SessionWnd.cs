@@ -19,6 +19,7 @@ using solmetix.Properties;
 using solmetix.Sessions;
 using solmetix.Utilities;
 using solmetix.ViewModel;
+using solmetix.Components;
 
 
 namespace solmetix
@@ -322,7 +323,7 @@ namespace solmetix
                 oscVM.ErrorMessageDetail = errorMessageDetail;
                 // Any connect failure reason other than SUCCESS replaces the resource message with
                 // the raw ErrorMsg.
-                if (credential.ErrorReson != ConnectError.SUCCESS)/*overwrite error message*/
+                if (credential.ErrorReson != IRIS.REMOTE_AUTH_ACK_JSON_ERROR.NONE)/*overwrite error message*/
                 {
                     oscVM.ErrorMessage = credential.ErrorMsg;
                 }
@@ -2115,7 +2116,7 @@ namespace solmetix
             Timeline.SetDesiredFrameRate(_flyOutAnimation, 30);
         }
 
-        private void ClipboardMonitor_OnClipboardChange(common.ClipboardHelper.ClipboardFormat format, object data)
+        private void ClipboardMonitor_OnClipboardChange(common.ClipboardHelper.eClipboardFormat format, object data)
         {
         }
 

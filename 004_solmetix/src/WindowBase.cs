@@ -14,7 +14,6 @@ using solmetix.Common;
 using solmetix.definitions;
 using solmetix.Flows;
 using solmetix.Log;
-using solmetix.naviex.libex;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using static solmetix.Utilities.Win32;

@@ -11,8 +11,8 @@ namespace solmetix.Communication
     /// <summary>
     /// The localhost socket that joins the processes of the client. The UI process is the server,
     /// every task process a client. The server numbers the clients from 1 in the order they
-    /// connect and keeps them, itself as 0, in SocketGroup; the first client is the hub
-    /// (HubSocketId). Messages are framed by a UIReqHeader; Send with a plain socket id writes raw
+    /// connect and keeps them, closed ones too, with itself as 0, in SocketGroup; the first client
+    /// is the hub (HubSocketId). Messages are framed by a UIReqHeader; Send with a plain socket id writes raw
     /// bytes for peers that speak their own protocol (ClipboardSocket).
     /// </summary>
     public class BidirectionalSocket : ILogSource
@@ -155,14 +155,7 @@ namespace solmetix.Communication
             }
 
             CLogger.LOG_DEBUG(ModuleName, "Socket {0} closed", internalArgs.Id);
-            if (Role == RoleType.Server)
-            {
-                Close(internalArgs.Id);
-            }
-            else
-            {
-                internalArgs.socket.Close();
-            }
+            internalArgs.socket.Close();
         }
 
         private static bool ReceiveAll(Socket socket, byte[] buffer, int count)
@@ -258,13 +251,15 @@ namespace solmetix.Communication
         }
 
         /// <summary>
-        /// Closes the client socketId on the server; 0, or any id on a client, closes this end.
+        /// Closes the client socketId on the server; 0, or any id on a client, closes this end and,
+        /// on the server, every client. Closed sockets stay in SocketGroup (the UI task ends once
+        /// all of them are closed).
         /// </summary>
         public void Close(int socketId = 0)
         {
             if (Role == RoleType.Server && socketId != SelfSocketData.Id)
             {
-                if (SocketGroup.TryRemove(socketId, out SocketData socketData))
+                if (SocketGroup.TryGetValue(socketId, out SocketData socketData))
                 {
                     socketData.socket?.Close();
                 }
@@ -274,12 +269,9 @@ namespace solmetix.Communication
             SelfSocketData.socket?.Close();
             if (Role == RoleType.Server)
             {
-                foreach (var id in SocketGroup.Keys)
+                foreach (var socketData in SocketGroup.Values)
                 {
-                    if (SocketGroup.TryRemove(id, out SocketData socketData) && socketData != SelfSocketData)
-                    {
-                        socketData.socket?.Close();
-                    }
+                    socketData.socket?.Close();
                 }
             }
         }

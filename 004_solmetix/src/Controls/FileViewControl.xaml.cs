@@ -13,7 +13,6 @@ using System.Windows.Media;
 using System.Windows.Media.Media3D;
 using System.Windows.Shapes;
 using solmetix.Log;
-using solmetix.Settings;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 
@@ -318,7 +317,7 @@ namespace solmetix.Controls
                 if (Math.Abs(currentPosition.X - _dragStartPoint.X) > SystemParameters.MinimumHorizontalDragDistance ||
                     Math.Abs(currentPosition.Y - _dragStartPoint.Y) > SystemParameters.MinimumVerticalDragDistance)
                 {
-                    DragDrop.DoDragDrop(_draggingHeader, _draggingHeader, DragDropEffects.Move);
+                    System.Windows.DragDrop.DoDragDrop(_draggingHeader, _draggingHeader, DragDropEffects.Move);
                 }
             }
         }

@@ -3,7 +3,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media.Animation;
-using solmetix.Sessions.SSHDef;
+using static solmetix.Sessions.SSHDef;
 using solmetix.ViewModel;
 
 namespace solmetix.Controls
@@ -73,7 +73,7 @@ namespace solmetix.Controls
                 }
                 // With an error pending the focus goes to the account box so the user can correct
                 // it; otherwise the account is taken as known and focus goes to the password.
-                if (osc.ShowError != ErrorType.NONE)
+                if (osc.ShowError != Visibility.Collapsed)
                 {
                     UserAccountTextBox.NativeTextBox.Focus();
                 }

@@ -3,7 +3,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Interop;
 using System.Windows.Media;
-using solmetix.Cloud.ApiResultServiceGet.ServiceGetResultData.ApiResultServiceToken;
+using static solmetix.Cloud.ApiResultServiceGet.ServiceGetResultData.ApiResultServiceToken;
 using solmetix.PageControls;
 
 namespace solmetix.Controls

@@ -3,7 +3,7 @@ using System.Collections.Specialized;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
-using solmetix.Iris.SOSAR;
+using static solmetix.Iris.SOSAR;
 using solmetix.Log;
 using solmetix.Properties;
 using solmetix.ViewModel;

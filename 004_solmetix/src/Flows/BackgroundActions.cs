@@ -3,16 +3,10 @@ using System.Collections.Generic;
 using System.Text;
 using System.Threading.Tasks;
 using common.IPC;
-using Iris.common.ipc;
 using solmetix.Communication;
-using solmetix.DataModels;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.License;
-using solmetix.Session;
-using solmetix.Shortcut;
 using solmetix.Utilities;
-using solmetix.WinAPI;
 
 namespace solmetix.Flows
 {

@@ -6,10 +6,8 @@ using System.Threading.Tasks;
 using System.Windows;
 using common.IPC;
 using solmetix.Communication;
-using solmetix.EraCommands;
 using solmetix.Log;
 using solmetix.Utilities;
-using solmetix.WinAPI;
 
 namespace solmetix.Flows
 {

@@ -6,19 +6,13 @@ using System.Windows;
 using solmetix.Communication;
 using solmetix.Common;
 using solmetix.Controls;
-using solmetix.Device;
 using solmetix.Log;
 using solmetix.Properties;
 using solmetix.Sessions;
-using solmetix.Setting;
-using solmetix.SrDialog;
-using solmetix.SrMessageBox;
 using solmetix.JalbeLio;
-using solmetix.Structs;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using System.ComponentModel;
-using static solmetix.Common.SRCommonDef;
 using solmetix.Iris;
 
 namespace solmetix.Flows

@@ -9,9 +9,6 @@ using solmetix.Iris;
 using solmetix.ViewModel;
 using solmetix.Sessions;
 using solmetix.JalbeLio;
-using solmetix.MessageHandler;
-using solmetix.WPFInterop;
-using System.Windows.Forms.Integration;
 using System.Text.Json;
 using System.Text.Json.Nodes;
 

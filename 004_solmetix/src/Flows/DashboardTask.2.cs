@@ -13,7 +13,6 @@ using solmetix.Communication;
 using solmetix.definitions;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Main;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using Task = System.Threading.Tasks.Task;

@@ -13,15 +13,12 @@ using System.Windows.Threading;
 using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Communication;
-using solmetix.Communication.UIRequests;
-using solmetix.Http;
 using solmetix.Iris;
 using solmetix.Log;
 using solmetix.Properties;
 using solmetix.SRRemoteOP;
 using solmetix.Utilities;
 using solmetix.ViewModel;
-using solmetix.Win32;
 
 namespace solmetix.Flows
 {
@@ -80,6 +77,10 @@ namespace solmetix.Flows
                                 CLogger.LOG_ERR(ModuleName, "diag, invalid param:{0}", jNode.ToJsonString());
                             }
                         }
+                        break;
+                    case (int)UIRequestType.ProxyLaunch:
+                        // A URI or shortcut launch handed on by a background-actions process.
+                        ExecCommand(jNode.ToJsonString());
                         break;
                     case (int)UIRequestType.NotifyActivityChanged:
                         this.SetIdleTick(0, true);

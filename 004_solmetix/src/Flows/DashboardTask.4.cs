@@ -13,7 +13,6 @@ using solmetix.Sessions;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using solmetix.SRRemoteOP;
-using solmetix.design;
 using solmetix.Sessions.Kibana;
 using System.Windows;
 

@@ -1,6 +1,4 @@
 using common;
-using common.Model;
-using common.NetworkUtility;
 using common.Utilities;
 using Microsoft.Web.WebView2.Wpf;
 using System;
@@ -16,29 +14,11 @@ using System.Windows;
 using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Communication;
-using solmetix.Communication.ApiReqMsg.V3;
-using solmetix.Communication.ApiRespMsg.V3;
-using solmetix.Communication.GrpcMsg.V3;
-using solmetix.Communication.Protobuf.V3;
-using solmetix.Communication.Track;
-using solmetix.DataAccess;
-using solmetix.DataBinding;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Logger;
-using solmetix.Logger.CollectorBE;
-using solmetix.Models;
-using solmetix.MyDebugger;
-using solmetix.Sdk;
 using solmetix.Sessions.Kibana;
 using solmetix.Utilities;
-using solmetix.V3GrpcClient;
-using solmetix.V3Sessions;
 using solmetix.ViewModel;
-using solmetix.ViewModel.RegionTipping;
-using solmetix.ViewModel.ServerSetting;
-using solmetix.ViewModel.Utilities;
-using solmetix.WpfSdk.Utilities;
 
 namespace solmetix.Flows
 {

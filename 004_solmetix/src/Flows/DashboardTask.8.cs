@@ -8,37 +8,22 @@ using System.Text.Json.Nodes;
 using System.Threading.Tasks;
 using System.Web;
 using System.Windows;
-using solmetix.Agent;
-using solmetix.ClientUpdater;
 using solmetix.Cloud;
-using solmetix.Cloud.ApiDevices;
-using solmetix.Cloud.ApiDevices.BatchResult;
-using solmetix.Cloud.ApiTags;
-using solmetix.Cloud.Messenger;
-using solmetix.Common.ToolSession.APIDataComputerList;
-using solmetix.Common.ToolSession.APIDataVerify;
+using static solmetix.Cloud.ApiTags;
+using static solmetix.Common.ToolSession.APIDataComputerList;
+using static solmetix.Common.ToolSession.APIDataVerify;
 using solmetix.Communication;
-using solmetix.CrossService.ResourceAHandler;
-using solmetix.Data;
 using solmetix.definitions;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Networking;
-using solmetix.Networking.Ipc;
 using solmetix.Notifications;
 using solmetix.Properties;
-using solmetix.SdkWrap;
 using solmetix.Sessions.Kibana;
-using solmetix.Sessions.LocalProcess;
-using solmetix.Settings;
 using solmetix.URIOperation;
 using solmetix.Utilities;
-using solmetix.Verification;
 using solmetix.ViewModel;
 using ClientBaseSetting = solmetix.ViewModel.ClientBaseSetting;
 using Consts = solmetix.definitions.Consts;
-using Device = solmetix.Cloud.Device;
-using PresentationClientDataModel = solmetix.Data.PresentationClientDataModel;
 
 namespace solmetix.Flows;
 public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotification, solmetix.Common.IToolSessionListener
@@ -127,6 +112,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         {
             oldGroupName = units[2];
         }
+        _groupOpOldName = oldGroupName;
         switch (op)
         {
             case TagOp.Rename:
@@ -314,11 +300,11 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
                 _clipboardMgr.GetUpdatedCBFormats();
                 // Text, or an empty clipboard, is sent as text. An empty clipboard sends nothing,
                 // because SendClipboardInfo skips it.
-                if (_clipboardMgr.IsFormatSupport((uint)solmetix.common.ClipboardHelper.eClipboardFormat.CSTR) || _clipboardMgr.IsClipboardEmpty())
+                if (_clipboardMgr.IsFormatSupport((uint)common.ClipboardHelper.eClipboardFormat.CSTR) || _clipboardMgr.IsClipboardEmpty())
                 {
                     SendClipboardInfo();
                 }
-                else if (_clipboardMgr.IsFormatSupport((uint)solmetix.common.ClipboardHelper.eClipboardFormat.CPDH) && !_clipboardMgr.IsFormatSupport((uint)solmetix.common.ClipboardHelper.eClipboardFormat.UTF8))
+                else if (_clipboardMgr.IsFormatSupport((uint)common.ClipboardHelper.eClipboardFormat.CPDH) && !_clipboardMgr.IsFormatSupport((uint)common.ClipboardHelper.eClipboardFormat.UTF8))
                 {
                     SendClipboardFilesInfo();
                 }
@@ -337,10 +323,10 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
 
         if (_clipboardMgr != null && !_clipboardMgr.IsClipboardEmpty())
         {
-            CLogger.LOG_DEBUG(ModuleName, "Pack CB info ...fmt({0})", (int)solmetix.common.ClipboardHelper.eClipboardFormat.CSTR);
-            if (_clipboardMgr.GetCBData((uint)solmetix.common.ClipboardHelper.eClipboardFormat.CSTR, out var data))
+            CLogger.LOG_DEBUG(ModuleName, "Pack CB info ...fmt({0})", (int)common.ClipboardHelper.eClipboardFormat.CSTR);
+            if (_clipboardMgr.GetCBData((uint)common.ClipboardHelper.eClipboardFormat.CSTR, out var data))
             {
-                SendCBFileToSessions(data, "", (int)solmetix.common.ClipboardHelper.eClipboardFormat.CSTR);
+                SendCBFileToSessions(data, "", (int)common.ClipboardHelper.eClipboardFormat.CSTR);
             }
             else
             {
@@ -360,7 +346,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
             CLogger.LOG_DEBUG(ModuleName, "Pack CPDH Info ...");
             if (_clipboardMgr.GetFileCPDHFile(strJson, out var data))
             {
-                SendCBFileToSessions(data, "", (int)solmetix.common.ClipboardHelper.eClipboardFormat.CPDH);
+                SendCBFileToSessions(data, "", (int)common.ClipboardHelper.eClipboardFormat.CPDH);
             }
             else
             {

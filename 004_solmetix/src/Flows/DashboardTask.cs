@@ -21,22 +21,15 @@ using solmetix.Common;
 using solmetix.Communication;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.RemoteOperations;
 using solmetix.RemoteUsb;
-using solmetix.Resources;
 using solmetix.Sessions.Kibana;
 using solmetix.SRRemoteOP;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 
-using static common.ClipboardHelper.ClientCBMgr;
-using static solmetix.Cloud.ApiDef;
 using static solmetix.Communication.BidirectionalSocket;
 using static solmetix.definitions.Consts;
 using solmetix.definitions;
-using solmetix.Script;
-using solmetix.ViewModel.Extension;
-using solmetix.Utilities.Definitions;
 using solmetix.Notifications;
 using static solmetix.Utilities.Win32;
 using static solmetix.Utilities.AsyncHelper;
@@ -100,6 +93,7 @@ namespace solmetix.Flows
         public override async Task Run()
         {
             await base.Run();
+            await oper();
         }
 
         protected override void OnReceiveRaw(UIReqTag tag, byte [] data, int bytesReceived, int socketId = 0)

@@ -12,32 +12,20 @@ using System.Text.Json.Nodes;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Threading;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
 using solmetix.definitions;
 using solmetix.DragDrop;
-using solmetix.Flows.ViewServices;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Messages;
-using solmetix.RemoteS3;
 using solmetix.Sessions;
 using solmetix.Sessions.Kibana;
-using solmetix.Settings;
-using solmetix.Specification;
 using solmetix.JalbeLio;
 using solmetix.Utilities;
-using solmetix.Utilities.MsgBox;
 using solmetix.ViewModel;
-using solmetix.ViewModel.ChromeTabs;
-using solmetix.ViewModel.Kernel.Messages;
-using solmetix.ViewModel.RemoteUsb;
-using solmetix.ViewModel.Run;
-using solmetix.ViewModel.SessionPreference.AudioQuality;
+using static solmetix.ViewModel.SessionPreference.AudioQuality;
 using static common.IPC.IPCHandler;
 using IPC = common.IPC;
-using ViewOption = solmetix.ViewModel.SessionPreference.ViewOption;
 
 namespace solmetix.Flows
 {

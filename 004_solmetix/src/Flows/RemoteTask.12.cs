@@ -12,19 +12,13 @@ using common;
 using common.IPC;
 using solmetix.Communication;
 using common.Utilities;
-using WPFCustomMessageBox;
-using solmetix.Dao;
 using solmetix.Iris;
 using solmetix.Log;
 using solmetix.RemoteUsb;
 using solmetix.Sessions;
 using solmetix.ViewModel;
 using AlbeNix;
-using solmetix.AudioCtrl;
-using static solmetix.AudioCtrl.AudioCtrlCommon;
 using static solmetix.Iris.IRISCommand;
-using static solmetix.Sessions.SessionMultimonEvent;
-using DRP = solmetix.DialogRequestPermission;
 using solmetix.DragDrop;
 
 namespace solmetix.Flows
@@ -145,13 +139,13 @@ namespace solmetix.Flows
         {
             // Any incoming command cancels the init timeout, so the "not ready" state is not shown
             // once the socket answers.
-            KillTimer(TimerId.RemoteUsb);
+            KillTimer(TimerId.RemoteUsbInitTimeout);
             CLogger.LOG_DEBUG(ModuleName, "v4 recv remoteusb cmd: " + jNode.ToJsonString(), new object[0]{});
             switch ((int?)(jNode["cmd"]?.GetValue<int>()))
             {
                 case REMOTEUSB_CMD_NEW_RULE:
                     {
-                        KillTimer(TimerId.RemoteUsb);
+                        KillTimer(TimerId.RemoteUsbInitTimeout);
                         // The auto-redirect ids are passed in so devices already attached keep
                         // their auto icon after the rebuild.
                         UpdateRemoteUsbLocalList(jNode, _sessionDataModel.Preference.AutoRedirectDevices);
@@ -414,13 +408,13 @@ namespace solmetix.Flows
         /// </summary>
         public void SetRemoteUsbHotkeyTimer(int timespan = 500)
         {
-            KillTimer(TimerId.HotkeyUsbChange);
-            this.SetTimer(TimerId.HotkeyUsbChange, timespan, HandleRemoteUsbHotkey);
+            KillTimer(TimerId.RemoteUsbHandleHotkey);
+            this.SetTimer(TimerId.RemoteUsbHandleHotkey, timespan, HandleRemoteUsbHotkey);
         }
 
         private async void HandleRemoteUsbHotkey()
         {
-            KillTimer(TimerId.HotkeyUsbChange);
+            KillTimer(TimerId.RemoteUsbHandleHotkey);
             // Presses are dropped while an attach or detach is still pending.
             if (!_isRemoteUsbReady)
             {
@@ -474,7 +468,7 @@ namespace solmetix.Flows
         private void RemoteUsbInitTimeout()
         {
             CLogger.LOG_DEBUG(ModuleName, "TimerId.RemoteUsbInitTimeout is timeup");
-            KillTimer(TimerId.RemoteUsb);
+            KillTimer(TimerId.RemoteUsbInitTimeout);
             Application.Current.Dispatcher.Invoke(() =>
             {
                 Tabs.IterateTabAndDo<TabRemote>((vm) =>
@@ -488,12 +482,12 @@ namespace solmetix.Flows
         public void SetRemoteUsbAttachTimer(int timespan = TIMESPAN_REMOTEUSB_ATTACH_TIMEOUT)
         {
             ClearRemoteUsbAttachTimer();
-            this.SetTimer(TimerId.RemoteUsbTimeout, timespan, RemoteUsbAttachTimeout);
+            this.SetTimer(TimerId.RemoteUsbAttachTimeout, timespan, RemoteUsbAttachTimeout);
         }
 
         public void ClearRemoteUsbAttachTimer()
         {
-            KillTimer(TimerId.RemoteUsbTimeout);
+            KillTimer(TimerId.RemoteUsbAttachTimeout);
         }
 
         /// <summary>
@@ -510,8 +504,8 @@ namespace solmetix.Flows
 
         public void SetDeviceChangeTimer(int timespan = 1000)
         {
-            KillTimer(TimerId.RemoteUsbDeviceChange);
-            this.SetTimer(TimerId.RemoteUsbDeviceChange, timespan, RemoteUsbDeviceChange);
+            KillTimer(TimerId.RemoteusbDeviceChange);
+            this.SetTimer(TimerId.RemoteusbDeviceChange, timespan, RemoteUsbDeviceChange);
 
         }
 
@@ -522,7 +516,7 @@ namespace solmetix.Flows
         private void RemoteUsbDeviceChange()
         {
             Application.Current.Dispatcher.BeginInvoke(()=>{
-                KillTimer(TimerId.RemoteUsbDeviceChange);
+                KillTimer(TimerId.RemoteusbDeviceChange);
                 QueryRemoteUsbList();
             });
             

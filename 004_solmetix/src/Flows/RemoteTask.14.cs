@@ -10,20 +10,11 @@ using System.Runtime.CompilerServices;
 using solmetix.Log;
 using solmetix.ViewModel;
 using solmetix.Utilities;
-using solmetix.Definitions;
 using solmetix.Communication;
-using solmetix.Definitions.RdpFileTransfer;
-using solmetix.Definitions.RdpFileTransfer.Contracts;
 using common.IPC;
-using com.strongswan;
-using solmetix.Capabilities.Camera;
-using com.tormetia.charitra.encoder;
 using AlbeNix;
-using solmetix.NetIf;
 using solmetix.Sessions;
 using solmetix.DragDrop;
-using SRTPCryptoAuthentication;
-using solmetix.AudioCtrl;
 using System.Linq;
 using System.IO;
 using System.Collections.Generic;
@@ -31,13 +22,7 @@ using System.Text;
 using solmetix.Iris;
 using System.Windows;
 using solmetix.Common;
-using solmetix.Communication.Message;
-using solmetix.Communication.Message.Packet;
-using solmetix.Communication.Message.Packet.Enum;
-using solmetix.Communication.Message.Packet.Extension;
-using solmetix.Sessions.SessionInfo;
 using System.Windows.Controls;
-using Win32 = solmetix.Log.Win32;
 
 namespace solmetix.Flows
 {

@@ -6,19 +6,13 @@ using System;
 using System.Net.NetworkInformation;
 using System.Threading.Tasks;
 using System.Windows;
-using solmetix.AudioCtrl;
 using solmetix.Communication;
 using solmetix.Controls;
-using solmetix.Controls.TabProtocol;
 using solmetix.DragDrop;
-using solmetix.Iris.SDK;
-using solmetix.Iris.SOSAR;
+using static solmetix.Iris.SOSAR;
 using solmetix.Properties;
 using solmetix.Sessions;
-using solmetix.VM;
 using solmetix.ViewModel;
-using static solmetix.Iris.WebserviceManager;
-using MessageBox = ModernUI.Controls.MessageBox;
 
 namespace solmetix.Flows
 {

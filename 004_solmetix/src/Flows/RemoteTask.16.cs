@@ -1,4 +1,6 @@
 using System;
+using System.Text.Json.Nodes;
+using System.Threading.Tasks;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Management;
@@ -12,12 +14,11 @@ using System.Windows.Threading;
 using ChromeTabs;
 using common.IPC;
 using CommunityToolkit.Mvvm.Messaging;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
 using solmetix.DragDrop;
 using solmetix.Iris;
-using solmetix.Iris.SOSAR;
+using static solmetix.Iris.SOSAR;
 using solmetix.Log;
 using solmetix.Properties;
 using solmetix.Sessions;
@@ -26,7 +27,6 @@ using solmetix.Sessions.Kibana;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using AlbeNix;
-using zlib.net;
 using AudioQualityOption = solmetix.ViewModel.SessionPreference.AudioQuality.AudioQualityOption;
 using VOICE_CHAT_REASON = solmetix.Iris.IRISCommand.VOICE_CHAT_REASON;
 
@@ -35,11 +35,11 @@ namespace solmetix.Flows
 	public partial class RemoteTask : BgTask, IPCListener, IRemoteControl, ISessionCtrlListener, IVideoSource, IRemotePrintListener, IVideoRecord, IRemoteMicMgr, IDataBindingNotification, IStreamWrapperListener, IVoiceChatMgr, IRemoteUsbSocketListener, ICameraSourceListener
 	{
 		/// <summary>
-		/// Dispatches one toolbar or menu command string for a session tab. The method is async
-		/// void, so exceptions thrown after an await are not seen by the caller, and the caller
-		/// does not wait for awaited branches such as the session note, side panel or chat popup.
+		/// Dispatches one toolbar or menu command string for a session tab. The callers discard
+		/// the task, so they do not wait for awaited branches such as the session note, side
+		/// panel or chat popup.
 		/// </summary>
-		public override async void ExecuteCommandAction(BgTaskExecutionInfo info, string cmd)
+		protected async Task ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
 		{
 			// A null or empty command is ignored. Nothing runs, not even the final focus restore.
 			if (cmd != null && cmd != string.Empty)

@@ -6,28 +6,16 @@ using System.Windows;
 using System.Windows.Interop;
 
 using common.IPC;
-using solmetix.AudioCtrl;
-using solmetix.Builders;
-using solmetix.Chat;
 using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.DragDrop;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.PipeCmd;
-using solmetix.Plugin.MenuItems;
 using solmetix.Properties;
 using solmetix.Sessions;
 using solmetix.Sessions.Kibana;
-using ScreenCaptureLib;
-using ScreenCaptureLib.AudioCapturer;
 using AlbeNix;
-using solmetix.Utils;
-using solmetix.Utils.WebUtilities;
-using solmetix.UI;
 using solmetix.ViewModel;
-using solmetix.Shortcut;
-using solmetix.Sessions.Devices;
 using solmetix.Communication;
 
 namespace solmetix.Flows

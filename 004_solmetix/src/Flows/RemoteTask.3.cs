@@ -8,12 +8,9 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Threading;
 using common.IPC;
-using solmetix.AudioCtrl;
 using solmetix.Communication;
-using solmetix.Config;
 using solmetix.Controls;
-using solmetix.Controls.SOSARList;
-using solmetix.Data;
+using static solmetix.Controls.SOSARList;
 using solmetix.DragDrop;
 using solmetix.Iris;
 using solmetix.Properties;
@@ -654,7 +651,7 @@ namespace solmetix.Flows
             return MessageBoxResult.OK==MessageBox.Show(showError?"ShowError":"", "PCode");
         }
 
-        public async Task<(bool result, string SCode, bool saveCredential)> OnRequestSecurityCodeAsync(DEV_TYPE os, string srsName, int error)
+        public async Task<(bool result, string passCode, bool save)> OnRequestSecurityCodeAsync(DEV_TYPE os, string srsName, int error)
         {
             bool result = false;
             bool SaveCredential = false;
@@ -673,7 +670,7 @@ namespace solmetix.Flows
             return (result, SCode, SaveCredential);
         }
 
-        public async Task<(bool result, string PCode)> OnRequestPersonalCodeAsync(DEV_TYPE os, string srsName, int error)
+        public async Task<(bool result, string passcode)> OnRequestPersonalCodeAsync(DEV_TYPE os, string srsName, int error)
         {
             bool result = false;
             string PCode = "";
@@ -695,7 +692,7 @@ namespace solmetix.Flows
             return (result, PCode);
         }
 
-        public async Task<(bool isCancel, OSCredential credential)> OnRequestOSCredentialAsync(OSCredential credential)
+        public async Task<(bool result, OSCredential newOsc)> OnRequestOSCredentialAsync(OSCredential credential)
         {
             bool isCancel = false;
             OSCredential newCredential = credential;

@@ -11,7 +11,6 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Input;
 using common.IPC;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
 using solmetix.DragDrop;
@@ -21,7 +20,6 @@ using solmetix.Properties;
 using solmetix.Sessions;
 using solmetix.Sessions.Kibana;
 using solmetix.SrDataCh;
-using solmetix.SrDataCh.DataCmmd;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using static solmetix.ViewModel.SessionPreference;
@@ -45,33 +43,6 @@ namespace solmetix.Flows
                                       IRemoteUsbSocketListener,
                                       ICameraSourceListener
     {
-        /// <summary>
-        /// Carries the clipboard sync packets to the main side: one header packet, then an 8-byte
-        /// FTC header, then the JSON body, always sent in that order.
-        /// </summary>
-        private ClipboardSocket _srcV3Socket;
-        private RemoteUsbSocket _v3RemoteUsbSocket;
-
-        private SessionCtrl _sessionCtrl = null;
-
-        private MediaManager _mediaManager;
-        private VIDEO_DECODER_TYPE _videoDecoderType;
-        private VIDEO_RENDERER_TYPE _videoRendererType;
-
-        private RecordingManager _recordingManager = null;
-        VideoPerformanceLogger _videoPerformanceLogger;
-
-        private RemoteMicMgr _remoteMicMgr = null;
-        private IRISCommand.MICROPHONE_STATUS _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.READY;
-
-        private DataObjectEx _dataObject;
-
-        public override string ModuleName { get { return "RemoteTask"; } }
-
-        private TaskCompletionSource<bool> _taskSendDragInfoCompletionSource;
-
-        private ConcurrentDictionary<string, RemotePrint> _remotePrintTasks = new ConcurrentDictionary<string, RemotePrint>();
-
         #region IRemoteControl
 
         public void OnReceiveAudioQualityFmt(AudioQualityFmt audioQualityFmt)

@@ -12,25 +12,16 @@ using System.Text.Json;
 using System.Text.Json.Nodes;
 using System.Threading.Tasks;
 using System.Web;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
-using solmetix.Config;
 using solmetix.definitions;
 using solmetix.DragDrop;
-using solmetix.extend.WebView2;
-using solmetix.FMC;
-using solmetix.FSM;
 using solmetix.Iris;
 using solmetix.Log;
 using solmetix.Sessions;
 using solmetix.Sessions.FTC;
-using solmetix.Utils;
 using solmetix.ViewModel;
-using ZLib;
-using Keyboard = solmetix.Iris.Keyboard;
 using WPF = System.Windows.Input.Keyboard;
-using static common.IPC.IPC_DEFINITIONS;
 
 namespace solmetix.Flows
 {

@@ -8,18 +8,14 @@ using System.Collections.Generic;
 using common.IPC;
 using solmetix.Common;
 using solmetix.Iris;
-using solmetix.Layout;
-using solmetix.Render;
 using solmetix.Cloud;
 using solmetix.ViewModel;
 using solmetix.DragDrop;
-using solmetix.AudioCtrl;
 using solmetix.JalbeLio;
 using solmetix.Log;
 using solmetix.Sessions;
 using solmetix.Sessions.Info;
 using solmetix.Communication;
-using solmetix.Common.Win32;
 using System;
 using System.Collections.Concurrent;
 using System.Linq;
@@ -29,12 +25,8 @@ using System.Drawing.Imaging;
 using System.Windows.Interop;
 using WinForm = System.Windows.Forms;
 using System.Security.Cryptography;
-using solmetix.Common.Toast;
 using solmetix.Properties;
 using lxmIrisMsg = solmetix.Iris.ClientRequest.LParam;
-using solmetix.SrMultiVideo.Common;
-using solmetix.Render.VideoContainer;
-using solmetix.Common.DllImporter;
 
 namespace solmetix.Flows
 {

@@ -1,5 +1,3 @@
-using common.DataAccess.Dao;
-using common.DataAccess.Data;
 using common.IPC;
 using common.Utilities;
 using Microsoft.Web.WebView2.Wpf;
@@ -16,20 +14,16 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Interop;
 using System.Windows.Media;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
 using solmetix.DragDrop;
 using solmetix.Iris;
-using solmetix.Lib.Common.StreamInfo;
 using solmetix.Log;
 using solmetix.Properties;
-using solmetix.Services;
 using solmetix.Sessions;
 using solmetix.Sessions.Info;
 using solmetix.Utilities;
 using solmetix.ViewModel;
-using static MagnetBrowserLib.Util.NativeObject;
 using Size = System.Drawing.Size;
 
 namespace solmetix.Flows

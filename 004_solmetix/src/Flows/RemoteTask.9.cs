@@ -8,7 +8,6 @@ using common;
 using common.IPC;
 using common.Utilities;
 using AlbeNix;
-using solmetix.AudioCtrl;
 using solmetix.Common;
 using solmetix.Communication;
 using solmetix.definitions;

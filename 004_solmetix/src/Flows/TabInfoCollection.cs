@@ -398,5 +398,39 @@ namespace solmetix.Flows
         {
             _popupReady.Set();
         }
+
+        /// <summary>
+        /// True when no popup holds the gate now (the gate is left as it was).
+        /// </summary>
+        public bool ReadyToPopup
+        {
+            get
+            {
+                if (!_popupReady.WaitOne(0))
+                    return false;
+                _popupReady.Set();
+                return true;
+            }
+        }
+
+        public int TabCount => Count;
+
+        public bool HasSosTab() => FindFirst(out TabSos _);
+
+        public bool HasComputerListTab() => FindFirst(out TabComputerList _);
+
+        /// <summary>
+        /// The view model of the tab with this key, when it is a TabBase.
+        /// </summary>
+        public bool FindTab(string key, bool standAloneOnly, out TabBase tab)
+        {
+            tab = null;
+            if (FindByKey(key, out TabInfo ti) && ti?.ViewModel is TabBase tb &&
+                (!standAloneOnly || (tb as IStandAloneWndModel)?.StandAloneWindow == true))
+            {
+                tab = tb;
+            }
+            return tab != null;
+        }
     }
 }

@@ -14,28 +14,15 @@ using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Controls;
 using solmetix.definitions;
-using solmetix.FileOp;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Log.Excel;
-using solmetix.Plugin;
-using solmetix.ServerProtocol;
 using solmetix.Sessions.Kibana;
-using solmetix.Storage;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using System.Web;
-using common.ChromeTabs;
 using solmetix.Cloud.APIs;
-using solmetix.Customization;
-using solmetix.definitions.Converters;
-using solmetix.Remoting;
-using solmetix.SessionControls;
-using solmetix.TextPress;
-using solmetix.Utilities.WindowSizes;
 using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Web.WebView2.Wpf;
-using solmetix.Sessions.Extensions;
 using static solmetix.Flows.DashboardTask;
 
 namespace solmetix.Flows
@@ -404,12 +391,6 @@ namespace solmetix.Flows
                 _ = tabCL.ApplyColumnConfig(_sessionDataModel.Preference.SrsViewConfig);
             }
         }
-        public enum HomePageType
-        {
-            ComputerList,
-            Sos,
-            SosPlusComputerList
-        }
         public HomePageType HomePage { get; private set; }
 
         /// <summary>
@@ -634,7 +615,7 @@ namespace solmetix.Flows
                             // to its saved position.
                             if (_windowControl.WindowState == WindowState.Minimized)
                             {
-                                RequestSetWindowState(winKey, Communication.WinState.Minimized);
+                                RequestSetWindowState(winKey, Communication.WinState.Minimize);
                             }
                             else
                             {

@@ -7,8 +7,6 @@ using System.Windows;
 using solmetix.Communication;
 using solmetix.ViewModel;
 using solmetix.Iris;
-using solmetix.Connection;
-using SessionServer.Flows;
 using solmetix.Utilities;
 using solmetix.definitions;
 using solmetix.Sessions;

@@ -8,15 +8,9 @@ using System.Text.Json.Nodes;
 
 using solmetix.Communication;
 using solmetix.Iris;
-using solmetix.Remote;
-using solmetix.SrsResource;
-using solmetix.TaskReport;
-using solmetix.Tabs;
 using solmetix.definitions;
 using solmetix.Sessions;
-using solmetix.Connection;
 using solmetix.Log;
-using SessionServer.Flows;
 using solmetix.ViewModel;
 using solmetix.Utilities;
 

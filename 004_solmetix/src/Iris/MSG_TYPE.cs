@@ -73,6 +73,14 @@ namespace solmetix.Iris
         MSG_TYPE_KEEP_ALIVE = 240,
         MSG_TYPE_KEEP_ALIVE_ACK = 241,
 
+        /// <summary>
+        /// The types a LITE_AUTH_JSON_ACK comes back with. Their numbers are not in the tree: the
+        /// callers' names in their order, after the keep-alive pair.
+        /// </summary>
+        TYPE_AUTH_WAIT_PERMISSION,
+        TYPE_AUTH_REJECT,
+        TYPE_AUTH_ACCEPT,
+
         /**
          * 穴開け時
          * Client ----Auth---->Remote

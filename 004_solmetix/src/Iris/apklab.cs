@@ -85,7 +85,12 @@ namespace solmetix.Iris
 			DISCONNECT_SRC_CLOSE = 2,
 			DISCONNECT_FROM_BACKEND = 3,
 			DISCONNECT_FROM_UI = 4,
-			DISCONNECT_NOTIFY = 5
+			DISCONNECT_NOTIFY = 5,
+			/// <summary>
+			/// Not in the tree by number: the callers' names after NOTIFY.
+			/// </summary>
+			DISCONNECT_CONCURRENT,
+			DISCONNECT_FETCH_TIMEOUT
 		};
 		/// <summary>
 		/// CMD_DESKTOP_TYPE_CLIENT_INFO Type
@@ -121,7 +126,49 @@ namespace solmetix.Iris
 			ENABLE_HID = 8, //client 的USB裝置中有存在HID 類別
 			ENABLE_PRINTER = 16,  //client 的USB裝置中有存在Printer  類別
 			ENABLE_CARD_READER = 32,  //client 的USB裝置中有存在 Smart Card 類別
+			/// <summary>
+			/// No state heard yet; -1 sets none of the bits above.
+			/// </summary>
+			DEVICE_REDIRECTION_UNKNOWN = -1,
 		}
+		/// <summary>
+		/// Command types under the names SessionCtrl sends them with; each is the CMD_DESKTOP_TYPE_*
+		/// message of the same job: SET_FPS takes the fps, CURSOR_BLENDING 1 or 0 to show or hide
+		/// the remote cursor, CLIENT_REQUEST a SrsApp.SRS_APP_UI_CMD (a REQUEST_TYPE) in wparam.
+		/// </summary>
+		public enum CmdType : ushort
+		{
+			STREAM_FPS_CHANGED = CMD_DESKTOP_TYPE_SET_FPS,
+			STREAM_CURSOR_DISPLAY = CMD_DESKTOP_TYPE_CURSOR_BLENDING,
+			STREAM_SRS_APP_INFO = CMD_DESKTOP_TYPE_CLIENT_REQUEST,
+		}
+
+		public class SrsApp
+		{
+			/// <summary>
+			/// wparam of STREAM_SRS_APP_INFO: the client request of the same job, its value in
+			/// lparam (ClientRequest.LParam for the recording state).
+			/// </summary>
+			public enum SRS_APP_UI_CMD : uint
+			{
+				UI_TERM_MONITOR_CHANGED = REQUEST_TYPE.CLIENT_REQ_TYPE_DISPLAY,
+				UI_TERM_SESSION_CHANGED = REQUEST_TYPE.CLIENT_REQ_TYPE_SESSION,
+				UI_BLANK_SCREEN_CHANGED = REQUEST_TYPE.CLIENT_REQ_TYPE_BLANK_SCREEN,
+				UI_LOCK_INPUT_CHANGED = REQUEST_TYPE.CLIENT_REQ_TYPE_LOCK_INPUT,
+				UI_GET_AUTO_LOGIN_SATE = REQUEST_TYPE.CLIENT_REQ_TYPE_DO_AUTOLOGIN,
+				UI_VIDEO_PROFILE_CHANGED = REQUEST_TYPE.CLIENT_REQ_TYPE_PROFILE,
+				UI_RECORDING_STATE_UPDATE = REQUEST_TYPE.CLIENT_REQ_TYPE_INFORM_SESSION_RECORDING,
+			}
+		}
+
+		/// <summary>
+		/// Control-channel commands; the number is not in the tree (the caller's name).
+		/// </summary>
+		public enum ControlCmdType : uint
+		{
+			CTRL_INJECT_KEYEVT,
+		}
+
 		public enum DEVICE_REDIRECTION_STATUS
 		{
 			INIT = 0

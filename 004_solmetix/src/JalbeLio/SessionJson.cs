@@ -324,7 +324,7 @@ namespace solmetix.JalbeLio
     public class RemoteAuthInfoJson : JsonInfoExt
     {
         // CTOR - Constructs object with default values
-        public RemoteAuthInfoJson(string jstr, bool bOffsession=false) : base(jstr)
+        public RemoteAuthInfoJson(string jstr = null, bool bOffsession=false) : base(jstr)
         {
             // Off-session connections skip the four capability flags that are otherwise set to
             // "1".

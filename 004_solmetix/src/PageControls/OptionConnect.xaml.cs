@@ -1,5 +1,4 @@
 using common.Utilities;
-using src.Utilities;
 using System;
 using System.Windows;
 using System.Windows.Controls;

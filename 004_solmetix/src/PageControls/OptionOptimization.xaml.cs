@@ -1,4 +1,3 @@
-using common.Logger;
 using System;
 using System.Diagnostics;
 using System.Windows;
@@ -44,8 +43,8 @@ namespace solmetix.PageControls
                 // Premium relay counts as supported if the Max team type matches either with
                 // isMatch true or with isMatch false. A null TeamFeaturesInfo makes both checks
                 // false instead of throwing.
-                if(tcOptionConfig.SessionData.TeamFeaturesInfo?.IsSupportPremiumRelay(TeamTypeCode.Max, isMatch:true) == true ||
-                    tcOptionConfig.SessionData.TeamFeaturesInfo?.IsSupportPremiumRelay(TeamTypeCode.Max, isMatch: false) == true)
+                if(tcOptionConfig.SessionData.TeamFeaturesInfo?.IsSupportPremiumRelay(TeamTypeCode.Max, isSrsSOS:true) == true ||
+                    tcOptionConfig.SessionData.TeamFeaturesInfo?.IsSupportPremiumRelay(TeamTypeCode.Max, isSrsSOS: false) == true)
                 {
                     bTeamPremiumRelay = true;
                 }

@@ -1,4 +1,3 @@
-using common.Logger;
 using System;
 using System.Windows;
 using System.Windows.Controls;

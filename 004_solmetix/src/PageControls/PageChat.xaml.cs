@@ -10,7 +10,7 @@ using System.Windows.Interop;
 using solmetix.Utilities;
 using System.Threading.Tasks;
 using solmetix.Log;
-using solmetix.Utilities.hotkeyproc;
+using static solmetix.Utilities.hotkeyproc;
 using solmetix.Controls;
 using solmetix.Flows;
 

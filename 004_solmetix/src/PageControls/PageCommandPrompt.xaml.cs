@@ -5,7 +5,7 @@ using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Input;
 using SRConsoleRenderer;
-using solmetix.Utilities.hotkeyproc;
+using static solmetix.Utilities.hotkeyproc;
 using solmetix.ViewModel;
 using System;
 using System.Windows;

@@ -15,16 +15,10 @@ using System.Windows.Media;
 using System.Windows.Media.Animation;
 using System.Windows.Navigation;
 using System.Windows.Threading;
-using solmetix.Common.ToolSession.APIDataComputerList.ComputerListData;
-using solmetix.Common.ToolSession.APIDataMessage;
 using solmetix.Flows;
 using solmetix.Log;
-using solmetix.Storage;
-using solmetix.Taskbands;
 using solmetix.Utilities;
 using solmetix.ViewModel;
-using static solmetix.define.define;
-using static solmetix.definitions.base_definitions.common_definitions;
 using solmetix.Properties;
 using solmetix.definitions;
 using System.Threading.Tasks;
@@ -257,7 +251,7 @@ namespace solmetix.PageControls
 
                 // Columns are restored before the sort state below is applied; a null view config
                 // is passed on as is.
-                _dataContext.ApplyColumnConfig(_dataContext.SessionData?.Preference.SrsViewConfig as List<ColumnConfig>);
+                _dataContext.ApplyColumnConfig(_dataContext.SessionData?.Preference.SrsViewConfig);
             }
 
             // 绑定列表控件的消息响应

@@ -7,7 +7,6 @@ using Microsoft.Web.WebView2.Core;
 using Microsoft.Web.WebView2.Wpf;
 
 using solmetix.Controls;
-using solmetix.Events;
 using solmetix.Flows;
 using solmetix.Log;
 using solmetix.ViewModel;

@@ -13,7 +13,6 @@ using solmetix.Log;
 using solmetix.ViewModel;
 
 using solmetix.Flows;
-using solmetix.PluginInterfaces;
 using System.Threading;
 
 namespace solmetix.PageControls

@@ -14,15 +14,11 @@ using System.Windows.Media.Animation;
 using System.Windows.Threading;
 using solmetix.Controls;
 using solmetix.Flows;
-using solmetix.Flows.BMC;
 using solmetix.Log;
-using solmetix.Server.Adapter;
 using solmetix.Sessions;
 using solmetix.Utilities;
-using solmetix.Utilities.FileTransferCommon;
-using solmetix.Utilities.hotkeyproc;
+using static solmetix.Utilities.hotkeyproc;
 using solmetix.ViewModel;
-using FROMADAPTER = solmetix.Server.Adapter;
 namespace solmetix.PageControls
 {
     /// <summary>
@@ -77,8 +73,8 @@ namespace solmetix.PageControls
                 case WM_MOUSEMOVE:
                     // lParam packs the cursor position: the low word is x and the high word is y,
                     // in client coordinates.
-                    int xpos = Win32.LoWord((uint)lParam);
-                    int ypos = Win32.HiWord((uint)lParam);
+                    int xpos = (int)Win32.LoWord((uint)lParam);
+                    int ypos = (int)Win32.HiWord((uint)lParam);
                     if (_DataContext?.BackgroundTask != null)
                     {
                         _DataContext.BackgroundTask.CheckUpperEdgeTrigger(_DataContext, this, xpos, ypos);

@@ -1,10 +1,7 @@
 using common;
-using common.Stats;
 using common.Utilities;
 using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
-using core;
-using core.http;
 using Microsoft.Web.WebView2.Core;
 using Microsoft.Win32;
 using System;
@@ -22,7 +19,6 @@ using solmetix.Controls;
 using solmetix.definitions;
 using solmetix.Flows;
 using solmetix.Log;
-using solmetix.Tab;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 
@@ -623,12 +619,12 @@ namespace solmetix.PageControls
             // Animate only from a settled state: open from width 0, close from the full width. A
             // pane caught mid-animation or already in the requested state falls to the else
             // branch.
-            if (show && optionPageMenuGrid.ActualWidth.BeEqualTo(0, epsilon: 1e-1))
+            if (show && optionPageMenuGrid.ActualWidth.BeEqualTo(0, tolerance: 1e-1))
             {
                 _sidePaneAnimation.From = _sidePaneWidth1;
                 _sidePaneAnimation.To = expandedSize;
             }
-            else if (!show && optionPageMenuGrid.ActualWidth.BeEqualTo(expandedSize, epsilon: 1e-1))
+            else if (!show && optionPageMenuGrid.ActualWidth.BeEqualTo(expandedSize, tolerance: 1e-1))
             {
                 _sidePaneAnimation.From = expandedSize;
                 _sidePaneAnimation.To = _sidePaneWidth1;
@@ -654,12 +650,12 @@ namespace solmetix.PageControls
             double collapsedSize = 0;
             // Closing: keep the grid visible while it shrinks and collapse it only at the end. The
             // width is re-checked in case a later open animation has started meanwhile.
-            if (collapsedSize.BeEqualTo(_sidePaneAnimation.To, epsilon: 1e-1))
+            if (collapsedSize.BeEqualTo(_sidePaneAnimation.To, tolerance: 1e-1))
             {
                 // Hide the pane after animation finished
                 storyboard.Completed += (s, e) =>
                 {
-                    if (optionPageMenuGrid.ActualWidth.BeEqualTo(collapsedSize, epsilon: 1e-1))
+                    if (optionPageMenuGrid.ActualWidth.BeEqualTo(collapsedSize, tolerance: 1e-1))
                     {
                         optionPageMenuGrid.Visibility = Visibility.Collapsed;
                     }

@@ -1,8 +1,5 @@
 using common;
-using common.Stats;
 using CommunityToolkit.Mvvm.ComponentModel;
-using core;
-using core.http;
 using Microsoft.Web.WebView2.Core;
 using Microsoft.Win32;
 using System.Net.NetworkInformation;
@@ -12,7 +9,6 @@ using System.Windows.Interop;
 using System.Windows.Media.Animation;
 using solmetix.Controls;
 using solmetix.Log;
-using solmetix.Tab;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 

@@ -5,18 +5,12 @@ using System.Windows.Input;
 using System.Windows.Media;
 using solmetix.definitions;
 using solmetix.Log;
-using solmetix.Serializables;
-using solmetix.Tabs;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using ChromeTabs;
-using solmetix.Utilities.Encryption;
 using solmetix.Flows;
-using solmetix.Tools;
 using System.Net.WebSockets;
-using solmetix.scheduler;
 using System.Threading.Tasks;
-using solmetix.Functions.Register;
 
 namespace solmetix.PageControls
 {

@@ -6,15 +6,11 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Controls;
 using solmetix.Log;
-using solmetix.Serializables;
-using solmetix.scheduler;
-using solmetix.Tabs;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using static System.Net.WebRequestMethods;
 using solmetix.definitions;
 using solmetix.Flows;
-using solmetix.Tools;
 using System.Reflection.Emit;
 using System.Net;
 

@@ -5,7 +5,6 @@ using System.Windows.Controls;
 using System.Windows.Forms;
 using System.Windows.Interop;
 using System.Windows.Threading;
-using solmetix.Interop;
 using solmetix.Log;
 using solmetix.ViewModel;
 

@@ -659,7 +659,7 @@ namespace solmetix.Sessions
 
             CursorStatesInSession cursorStates = new CursorStatesInSession(null);
             cursorStates.SupportBlendCursor = supportBlendCursor;
-            _listener?.OnSessionEvent(SESSION_EVENT.EVENT_UPDATE_INFO, (uint)SOS_SESSION_INFO_TYPE.SOS_SESSION_INFO_TYPE_CURSER_SETTINGS, cursorStates.ToJsonString());
+            _listener?.OnSessionEvent(SESSION_EVENT.EVENT_UPDATE_INFO, (int)SOS_SESSION_INFO_TYPE.SOS_SESSION_INFO_TYPE_CURSER_SETTINGS, cursorStates.ToJsonString());
         }
 
         private void HandleClientInfo(CommandMsg msg)

@@ -9,19 +9,13 @@ using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.Models;
-using solmetix.Profile;
 using System.Management;
-using solmetix.Dialogs;
-using solmetix.Html;
-using solmetix.Configurator;
 using solmetix.URIOperation;
 using System.Windows.Threading;
 using System.Security;
 
 using System.Web;
 
-using solmetix.Windowing.SplashScreen;
 
 
 namespace solmetix.URIOperation
@@ -70,9 +64,9 @@ namespace solmetix.URIOperation
             if (string.IsNullOrEmpty(this.FullUri))
                 return;
 
-            // A string with no '&' is read as command-line style "-key value"; otherwise it is
-            // read as a query string.
-            if (this.FullUri.IndexOf('&') == -1)
+            // A string with no '&' that starts with '-' is read as command-line style "-key value";
+            // otherwise it is read as a query string (a shortcut link has one pair only).
+            if (this.FullUri.IndexOf('&') == -1 && this.FullUri.TrimStart().StartsWith("-"))
             {
                 string[] queryArray = this.FullUri.Trim().Split(' ');
 

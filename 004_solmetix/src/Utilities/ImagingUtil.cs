@@ -52,5 +52,22 @@ namespace solmetix.Utilities
                 return false;
             }
         }
-    }
+    
+
+        /// <summary>
+        /// The frame of an .ico (a pack or file URI) whose width is closest to size, for a WPF Image.
+        /// </summary>
+        public static System.Windows.Media.ImageSource LoadIconFrame(string uri, int size)
+        {
+            var decoder = new System.Windows.Media.Imaging.IconBitmapDecoder(new Uri(uri, UriKind.RelativeOrAbsolute),
+                System.Windows.Media.Imaging.BitmapCreateOptions.None, System.Windows.Media.Imaging.BitmapCacheOption.OnLoad);
+            System.Windows.Media.Imaging.BitmapFrame best = decoder.Frames[0];
+            foreach (var frame in decoder.Frames)
+            {
+                if (Math.Abs(frame.PixelWidth - size) < Math.Abs(best.PixelWidth - size))
+                    best = frame;
+            }
+            return best;
+        }
+}
 }

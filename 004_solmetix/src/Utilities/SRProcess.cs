@@ -173,5 +173,11 @@ namespace solmetix.Utilities
             }
             return ret;
         }
-    }
+    
+
+        public enum ProcessId : uint
+        {
+            AdProcess = SR_WEBVIEW,
+        }
+}
 }

@@ -23,6 +23,40 @@ namespace solmetix.Utilities
         }
 
         /// <summary>
+        /// Hex text to bytes, the inverse of ToHexString ("0AFF" gives { 0x0A, 0xFF }); null for
+        /// text of odd length or with a non-hex character.
+        /// </summary>
+        public static byte[] ToHexBytes(string hex)
+        {
+            if (hex == null || hex.Length % 2 != 0)
+                return null;
+
+            byte[] data = new byte[hex.Length / 2];
+            for (int i = 0; i < data.Length; i++)
+            {
+                if (!byte.TryParse(hex.Substring(i * 2, 2), System.Globalization.NumberStyles.HexNumber, null, out data[i]))
+                    return null;
+            }
+            return data;
+        }
+
+        /// <summary>
+        /// True for a non-empty text of the digits 0-9 only.
+        /// </summary>
+        public static bool AllDigits(string text)
+        {
+            if (string.IsNullOrEmpty(text))
+                return false;
+
+            foreach (char c in text)
+            {
+                if (c < '0' || c > '9')
+                    return false;
+            }
+            return true;
+        }
+
+        /// <summary>
         /// Escapes a mailto subject or body: spaces become %20 rather than '+', and line breaks
         /// %0D%0A, as mail clients expect.
         /// </summary>
@@ -84,5 +118,33 @@ namespace solmetix.Utilities
                 return null;
             return Regex.Replace(text, pattern, replacement);
         }
-    }
+    
+
+        /// <summary>
+        /// True when the pattern matches anywhere in the text.
+        /// </summary>
+        public static bool IsMatchPattern(string text, string pattern)
+        {
+            return text != null && System.Text.RegularExpressions.Regex.IsMatch(text, pattern);
+        }
+
+        /// <summary>
+        /// The digits of the text in order ("123-456 789" gives "123456789").
+        /// </summary>
+        public static string ExtractNumbers(string text)
+        {
+            return text == null ? string.Empty : new string(System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Where(text, char.IsDigit)));
+        }
+
+        /// <summary>
+        /// True when a font family of that name is installed.
+        /// </summary>
+        public static bool FontExists(string fontName)
+        {
+            using (var fonts = new System.Drawing.Text.InstalledFontCollection())
+            {
+                return System.Linq.Enumerable.Any(fonts.Families, f => string.Equals(f.Name, fontName, StringComparison.OrdinalIgnoreCase));
+            }
+        }
+}
 }

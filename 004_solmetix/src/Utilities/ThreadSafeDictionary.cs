@@ -28,5 +28,53 @@ namespace solmetix.Utilities
                 return _dictionary.TryGetValue(key, out value);
             }
         }
-    }
+    
+
+        /// <summary>
+        /// The dictionary itself, for callers that read it as a whole (they take no lock).
+        /// </summary>
+        public Dictionary<TKey, TValue> Dictionary => _dictionary;
+
+        public TValue this[TKey key]
+        {
+            get { lock (_lock) { return _dictionary[key]; } }
+            set { lock (_lock) { _dictionary[key] = value; } }
+        }
+
+        public int Count()
+        {
+            lock (_lock)
+            {
+                return _dictionary.Count;
+            }
+        }
+
+        public bool ContainsKey(TKey key)
+        {
+            lock (_lock)
+            {
+                return _dictionary.ContainsKey(key);
+            }
+        }
+
+        /// <summary>
+        /// The first key that holds the value (a reverse look-up of a one-to-one map).
+        /// </summary>
+        public bool TryGetKey(TValue value, out TKey key)
+        {
+            lock (_lock)
+            {
+                foreach (var pair in _dictionary)
+                {
+                    if (EqualityComparer<TValue>.Default.Equals(pair.Value, value))
+                    {
+                        key = pair.Key;
+                        return true;
+                    }
+                }
+                key = default(TKey);
+                return false;
+            }
+        }
+}
 }

@@ -31,5 +31,22 @@ namespace solmetix.Utilities
                 return (TEnum)Enum.ToObject(typeof(TEnum), value);
             return defaultValue;
         }
-    }
+    
+
+        /// <summary>
+        /// A byte count as text in the largest unit that keeps it at 1 or more ("1.5 MB", "512 B").
+        /// </summary>
+        public static string FileSizeToStr(long size)
+        {
+            string[] units = { "B", "KB", "MB", "GB", "TB" };
+            double value = size;
+            int unit = 0;
+            while (value >= 1024 && unit < units.Length - 1)
+            {
+                value /= 1024;
+                unit++;
+            }
+            return unit == 0 ? $"{size} {units[0]}" : $"{value:0.#} {units[unit]}";
+        }
+}
 }

@@ -6,7 +6,7 @@ namespace solmetix.Utilities
     /// <summary>
     /// P/Invoke declarations for kernel32 and user32 used across the client.
     /// </summary>
-    public class Win32
+    public static class Win32
     {
         public const uint SPI_SETSCREENSAVEACTIVE = 0x0011;
         public const uint SPIF_NONE = 0x0000;
@@ -95,5 +95,158 @@ namespace solmetix.Utilities
             keybd_event(VK_TAB, 0, 0, UIntPtr.Zero);
             keybd_event(VK_TAB, 0, KEYEVENTF_KEYUP, UIntPtr.Zero);
         }
-    }
+    
+
+        public const int WM_KEYDOWN = 0x0100;
+        public const int WM_KEYUP = 0x0101;
+        public const int WM_CHAR = 0x0102;
+        public const int WM_SYSKEYDOWN = 0x0104;
+        public const int WM_SYSKEYUP = 0x0105;
+        public const int WM_MOUSEMOVE = 0x0200;
+        public const int WM_LBUTTONDOWN = 0x0201;
+        public const int WM_LBUTTONUP = 0x0202;
+        public const int WM_LBUTTONDBLCLK = 0x0203;
+        public const int WM_RBUTTONDOWN = 0x0204;
+        public const int WM_MOUSEWHEEL = 0x020A;
+        public const int WM_CLIPBOARDUPDATE = 0x031D;
+        public const int HTLEFT = 10;
+        public const int HTRIGHT = 11;
+        public const int HTTOP = 12;
+        public const int HTTOPLEFT = 13;
+        public const int HTTOPRIGHT = 14;
+        public const int HTBOTTOM = 15;
+        public const int HTBOTTOMLEFT = 16;
+        public const int HTBOTTOMRIGHT = 17;
+        public const int GWL_STYLE = -16;
+        public const int WS_CHILD = 0x40000000;
+        public const int VK_LBUTTON = 0x01;
+
+        [StructLayout(LayoutKind.Sequential)]
+        public struct CRECT
+        {
+            public int Left;
+            public int Top;
+            public int Right;
+            public int Bottom;
+            public int X => Left;
+            public int Y => Top;
+            public int Width => Right - Left;
+            public int Height => Bottom - Top;
+        }
+
+        [StructLayout(LayoutKind.Sequential)]
+        public struct W32Rect
+        {
+            public int Left;
+            public int Top;
+            public int Right;
+            public int Bottom;
+        }
+
+        [StructLayout(LayoutKind.Sequential)]
+        private struct MONITORINFO
+        {
+            public int cbSize;
+            public CRECT rcMonitor;
+            public CRECT rcWork;
+            public uint dwFlags;
+        }
+
+        [DllImport("user32.dll")]
+        public static extern bool GetCursorPos(ref W32Point lpPoint);
+
+        /// <summary>The cursor position in screen pixels, as a WPF point.</summary>
+        public static bool GetCursorPos(ref System.Windows.Point point)
+        {
+            W32Point pt = new W32Point();
+            bool ok = GetCursorPos(ref pt);
+            point.X = pt.X;
+            point.Y = pt.Y;
+            return ok;
+        }
+
+        [DllImport("user32.dll")]
+        public static extern bool GetWindowRect(IntPtr hWnd, out CRECT lpRect);
+
+        [DllImport("user32.dll")]
+        public static extern bool GetWindowRect(IntPtr hWnd, ref W32Rect lpRect);
+
+        /// <summary>The window's bounds in screen pixels.</summary>
+        public static System.Windows.Rect GetWindowRect(System.Windows.Window win)
+        {
+            GetWindowRect(new System.Windows.Interop.WindowInteropHelper(win).Handle, out CRECT rc);
+            return new System.Windows.Rect(rc.Left, rc.Top, rc.Width, rc.Height);
+        }
+
+        [DllImport("user32.dll")]
+        private static extern IntPtr MonitorFromWindow(IntPtr hwnd, uint dwFlags);
+
+        [DllImport("user32.dll")]
+        private static extern bool GetMonitorInfo(IntPtr hMonitor, ref MONITORINFO lpmi);
+
+        /// <summary>The bounds, in screen pixels, of the monitor the window is on (the nearest one).</summary>
+        public static System.Windows.Rect GetMonitorRectFromWindow(IntPtr hwnd)
+        {
+            MONITORINFO mi = new MONITORINFO { cbSize = Marshal.SizeOf(typeof(MONITORINFO)) };
+            GetMonitorInfo(MonitorFromWindow(hwnd, (uint)MonitorType.MONITOR_DEFAULTTONEAREST), ref mi);
+            return new System.Windows.Rect(mi.rcMonitor.Left, mi.rcMonitor.Top, mi.rcMonitor.Width, mi.rcMonitor.Height);
+        }
+
+        [DllImport("user32.dll")]
+        public static extern uint SetWindowLong(IntPtr hWnd, int nIndex, uint dwNewLong);
+
+        [DllImport("user32.dll")]
+        public static extern uint GetWindowLong(IntPtr hWnd, int nIndex);
+
+        [DllImport("user32.dll")]
+        public static extern IntPtr SetParent(IntPtr hWndChild, IntPtr hWndNewParent);
+
+        [DllImport("user32.dll")]
+        public static extern bool SetWindowPos(IntPtr hWnd, IntPtr hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
+
+        [DllImport("user32.dll")]
+        public static extern bool IsWindow(IntPtr hWnd);
+
+        [DllImport("user32.dll", CharSet = CharSet.Unicode)]
+        public static extern IntPtr FindWindow(string lpClassName, string lpWindowName);
+
+        [DllImport("user32.dll")]
+        public static extern bool GetKeyboardState(byte[] lpKeyState);
+
+        [DllImport("user32.dll")]
+        public static extern short GetKeyState(int nVirtKey);
+
+        [DllImport("user32.dll", CharSet = CharSet.Unicode)]
+        public static extern int ToUnicode(uint wVirtKey, uint wScanCode, byte[] lpKeyState, System.Text.StringBuilder pwszBuff, int cchBuff, uint wFlags);
+
+        [DllImport("user32.dll")]
+        public static extern int ToAscii(int uVirtKey, int uScanCode, byte[] lpKeyState, byte[] lpChar, int uFlags);
+
+        [DllImport("user32.dll", SetLastError = true)]
+        public static extern bool AddClipboardFormatListener(IntPtr hwnd);
+
+        [DllImport("user32.dll")]
+        private static extern IntPtr GetWindow(IntPtr hWnd, uint uCmd);
+
+        /// <summary>
+        /// The windows in Z order, topmost first (the order the desktop shows them).
+        /// </summary>
+        public static System.Collections.Generic.IEnumerable<T> SortWindowsTopToBottom<T>(this System.Collections.Generic.IEnumerable<T> windows) where T : System.Windows.Window
+        {
+            var byHandle = new System.Collections.Generic.Dictionary<IntPtr, T>();
+            foreach (T win in windows)
+            {
+                IntPtr h = new System.Windows.Interop.WindowInteropHelper(win).Handle;
+                if (h != IntPtr.Zero && !byHandle.ContainsKey(h))
+                    byHandle.Add(h, win);
+            }
+            const uint GW_HWNDFIRST = 0, GW_HWNDNEXT = 2;
+            IntPtr first = byHandle.Count == 0 ? IntPtr.Zero : GetWindow(System.Linq.Enumerable.First(byHandle.Keys), GW_HWNDFIRST);
+            for (IntPtr h = first; h != IntPtr.Zero; h = GetWindow(h, GW_HWNDNEXT))
+            {
+                if (byHandle.TryGetValue(h, out T win))
+                    yield return win;
+            }
+        }
+}
 }

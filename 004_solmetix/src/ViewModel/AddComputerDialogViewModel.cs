@@ -10,7 +10,6 @@ using solmetix.Log;
 using solmetix.Common.ToolSession;
 using System.Windows.Media.Animation;
 using System.Security.Cryptography.X509Certificates;
-using solmetix.ViewModel.Base;
 using System.Windows.Media.TextFormatting;
 
 namespace solmetix.ViewModel

@@ -4,7 +4,6 @@ using solmetix.Common;
 using solmetix.Iris;
 using solmetix.Properties;
 using solmetix.Utilities;
-using solmetix.ViewModel.Base;
 
 namespace solmetix.ViewModel
 {

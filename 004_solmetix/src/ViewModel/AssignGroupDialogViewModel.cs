@@ -7,7 +7,6 @@ using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using System.Windows;
 using System;
-using solmetix.ViewModel.Base;
 using System.Windows.Data;
 using System.Linq;
 

@@ -4,7 +4,6 @@ using System.Windows.Controls;
 using System.Threading.Tasks;
 using System.Windows.Threading;
 using solmetix.Log;
-using solmetix.ViewModel.Base;
 
 namespace solmetix.ViewModel
 {

@@ -25,6 +25,17 @@ namespace solmetix.ViewModel
 
     public class ComputerListViewConfig
     {
+        // Column ids, numbered as TabComputerList.SortingColumnIndex.
+        public const int NAME_COLUMN_ID = 0;
+        public const int DEVICE_NAME_COLUMN_ID = 1;
+        public const int CATEGORY_COLUMN_ID = 2;
+        public const int LOGON_USER_COLUMN_ID = 3;
+        public const int DESCRIPTION_COLUMN_ID = 4;
+        public const int WANIP_COLUMN_ID = 5;
+        public const int LANIP_COLUMN_ID = 6;
+        public const int STREAMER_VERSION_COLUMN_ID = 7;
+        public const int FAVORITE_COLUMN_ID = 8;
+
         public bool GroupView { get; set; }
         public bool CompactView { get; set; }
         public int ViewType { get; set; }

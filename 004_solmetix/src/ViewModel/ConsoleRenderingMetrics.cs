@@ -1,6 +1,5 @@
 using System;
 using solmetix.Sessions;
-using solmetix.Server;
 
 namespace solmetix.ViewModel
 {

@@ -5,10 +5,7 @@ using System.Collections.ObjectModel;
 using System.Windows;
 using System.Windows.Media;
 using solmetix.Notifications;
-using solmetix.Requests;
-using solmetix.Services;
 using solmetix.Utilities;
-using static common.Utilities.WinsAPI;
 using static System.Windows.Clipboard;
 
 namespace solmetix.ViewModel

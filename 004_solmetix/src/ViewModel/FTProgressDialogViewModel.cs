@@ -1,8 +1,6 @@
 using System;
 using System.Windows;
-using solmetix.Model;
 using solmetix.Properties;
-using solmetix.UIHost.Pages;
 using solmetix.Utilities;
 using solmetix;
 using solmetix.Sessions.FTC;

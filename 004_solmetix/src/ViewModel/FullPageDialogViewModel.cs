@@ -5,8 +5,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
-using solmetix.Main.Controls;
-using solmetix.Session.Model;
 
 namespace solmetix.ViewModel
 {

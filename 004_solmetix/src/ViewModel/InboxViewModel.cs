@@ -6,16 +6,11 @@ using System.Windows.Controls;
 using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
 using solmetix.Log;
-using solmetix.Resources;
 using solmetix.Utilities;
-using solmetix.Extensions;
 using solmetix.Notifications;
-using solmetix.Utilities.HttpClient;
-using solmetix.Dialog;
 using solmetix.Iris;
 using System.Windows.Threading;
 using System.Windows.Controls.Primitives;
-using static solmetix.Utilities.WinAPI;
 
 namespace solmetix.ViewModel
 {

@@ -3,28 +3,13 @@ using System.Text.Json;
 using CommunityToolkit.Mvvm.Input;
 using System.Windows.Media;
 using solmetix.Log;
-using solmetix.Resources;
 using solmetix.Utilities;
-using solmetix.Extensions;
-using solmetix.Dialog;
 using solmetix.Iris;
-using solmetix.Models;
-using solmetix.Security;
-using solmetix.Dependency;
 using solmetix.Properties;
 using solmetix.Flows;
-using solmetix.Utilities.HttpClient;
-using solmetix.Windows;
-using WinFormsIntegrationLib;
-using static solmetix.Utilities.WinAPI;
-using static InterLinkLib.InterLinkDef;
 
 using CommunityToolkit.Mvvm.Messaging;
-using Constants = solmetix.Windows.Constants;
-using solmetix.Messages;
 using Microsoft.Extensions.DependencyInjection;
-using solmetix.Controller;
-using solmetix.Services;
 
 namespace solmetix.ViewModel
 {

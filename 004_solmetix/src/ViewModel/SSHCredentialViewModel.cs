@@ -6,7 +6,7 @@ namespace solmetix.ViewModel
     using System.Windows.Media;
     using solmetix.Iris;
     using solmetix.Sessions;
-    using solmetix.Sessions.SSHDef;
+    using static solmetix.Sessions.SSHDef;
 
     /// <summary>
     /// SSH variant of the credential dialog. It starts with the SSH colour and port 22, and the

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Media;
-using solmetix.Helper;
 using solmetix.Iris;
 using solmetix.Utilities;
 

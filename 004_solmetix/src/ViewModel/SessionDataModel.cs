@@ -34,6 +34,14 @@ namespace solmetix.ViewModel
             AudioUltraHigh384,
             RemoteStylus,
             Max,
+
+            // The names the remote tab's menus use.
+            Monitor = VideoTMM,
+            FpsUltraHigh = VideoUltraHighFPS,
+            FpsTurbo = VideoTurbo240FPS,
+            VideoProfileBestQualityWithYUV444 = VideoBestQuality444,
+            DeviceRedirect = RemoteUsb,
+            SuperAudio384Quality = AudioUltraHigh384,
         }
         public enum TrialType
         {

@@ -11,10 +11,11 @@ namespace solmetix.ViewModel
             /// <summary>
             /// Ordered from the lowest quality up (callers compare them); the team feature sets
             /// carry the raw value. The values can't be read from the tree: the callers' names in
-            /// that order, DUMMY last.
+            /// that order, MUTE (off) first, DUMMY last.
             /// </summary>
             public enum AudioQualityOption
             {
+                MUTE,
                 LOW,
                 MEDIUM,
                 HIGH,

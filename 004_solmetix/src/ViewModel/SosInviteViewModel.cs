@@ -10,7 +10,6 @@ using solmetix.Log;
 using solmetix.Cloud;
 using solmetix.Properties;
 using solmetix.Utilities;
-using solmetix.Extensions;
 using common.Utilities;
 
 

@@ -1,5 +1,4 @@
 using System.Collections.ObjectModel;
-using solmetix.DataAccess;
 using solmetix.Utilities;
 
 namespace solmetix.ViewModel

@@ -6,7 +6,6 @@ using System.Windows.Input;
 using solmetix.Utilities;
 using System.Collections.ObjectModel;
 using System.Windows.Data;
-using solmetix.Networking.IpcSvcClient;
 using System.Reflection;
 using solmetix.Flows;
 using solmetix.Communication;
@@ -16,7 +15,6 @@ using System.Diagnostics;
 using System.Collections.Generic;
 using common.Utilities;
 
-using solmetix.Models.Devices;
 using System;
 using System.Windows;
 using System.IO;

@@ -8,25 +8,14 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
-using static solmetix.View.ChromeTabViewModel;
 using solmetix.Utilities;
 using solmetix.Flows;
-using solmetix.Resources;
-using solmetix.Models;
-using solmetix.View;
 using solmetix.Cloud;
-using solmetix.Dashboard;
-using solmetix.Dashboard.Wix;
 using solmetix.Log;
 using solmetix.Properties;
 using common;
 using common.Utilities;
-using static solmetix.Interop.PtrFinder;
-using solmetix.WebMessageJson;
-using GenericEventHandler = System.EventHandler<solmetix.Named.GenericEventArgs<int>>;
-using GenericBoolEventHandler = System.EventHandler<solmetix.Named.GenericEventArgs<bool>>;
 using Uri = System.Uri;
-using common.msg;
 
 namespace solmetix.ViewModel
 {

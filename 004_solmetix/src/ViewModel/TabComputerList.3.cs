@@ -21,24 +21,9 @@ using System.Windows.Threading;
 using solmetix.Cloud;
 using solmetix.Common;
 using solmetix.Utilities;
-using solmetix.Utilities.UI;
-using solmetix.ViewModel.Converter;
-using solmetix.ViewModel.gw;
-using solmetix.ViewModel.Messages;
-using solmetix.Views;
-using solmetix.Views.Dialogs.Messages;
 using solmetix.Flows;
 using solmetix.Log;
-using solmetix.Cloud.API.Boundary;
-using solmetix.Cloud.API;
-using interop_climonitor;
-using solmetix.Api.Boundary;
-using solmetix.Views.DashboardView.Info;
 using Microsoft.Web.WebView2.Core;
-using solmetix.Microservices;
-using solmetix.Views.Dialogs;
-using solmetix.Views.DashboardView;
-using cws_common.interfaces;
 
 namespace solmetix.ViewModel
 {

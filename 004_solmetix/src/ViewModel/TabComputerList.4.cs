@@ -1,6 +1,5 @@
 using ChromeTabs;
 using CommunityToolkit.Mvvm.Input;
-using IrisCap.CS;
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -15,13 +14,9 @@ using System.Windows.Documents;
 using System.Windows.Threading;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.View;
-using solmetix.ViewModel.GearDialog;
-using static StreamerNotifyMessage;
 using static solmetix.ViewModel.TabComputerList;
 
 using System.Windows.Controls;
-using solmetix.Conference.Db.Poco;
 
 namespace solmetix.ViewModel
 {

@@ -5,11 +5,10 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Data;
 using common;
-using common.Platform.Util;
 using common.Utilities;
 using solmetix.Common;
 using solmetix.Flows;
-using solmetix.Iris.PolicyUIControl;
+using static solmetix.Iris.PolicyUIControl;
 using solmetix.Properties;
 
 namespace solmetix.ViewModel

@@ -3,7 +3,6 @@ using CommunityToolkit.Mvvm.Input;
 using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Web.WebView2.Core;
 using Microsoft.Win32;
-using sos_callback_win;
 using System;
 using System.Collections;
 using System.Collections.Concurrent;
@@ -30,20 +29,10 @@ using System.Windows.Forms;
 using System.Windows.Media.Animation;
 using System.Windows.Threading;
 using solmetix;
-using solmetix.Dlg;
 using solmetix.Flows;
-using solmetix.GLog;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.RuntimeLog;
-using solmetix.RuntimeLog.Handlers;
-using solmetix.Sock;
-using solmetix.UI.ViewModels.Pages;
 using solmetix.ViewModel;
-using solmetix.ViewModel.RuntimeLog;
-using solmetix.ViewModel.RuntimeLog.Handlers;
-using solmetix.ViewModel.Taskbar;
-using solmetix.Windows.ViewModels;
 using Point = System.Windows.Point;
 using Task = System.Threading.Tasks.Task;
 using Timer = System.Threading.Timer;
@@ -79,7 +68,7 @@ namespace solmetix.ViewModel
 			StreamerVersion
 		}
 
-		public class GroupCacheData
+		public partial class GroupCacheData
 		{
 			public enum CacheField
 			{
@@ -113,7 +102,17 @@ namespace solmetix.ViewModel
 			Online,
 			GroupTree,
 			InternalPriority,
-			GroupCustomPriority
+			GroupCustomPriority,
+
+			// The names the menus and sort rules also use for these columns.
+			ComputerName = DeviceName,
+			DisplayName = LoggedInUser,
+			OSType = OS,
+			ShowOfflineOnline = Online,
+			IsInternalUser = InternalPriority,
+			IsCustomGroup = GroupCustomPriority,
+			// There is no last-visit column; sorting by it sorts by name.
+			LastVisitAt = Name
 		}
 
 		public enum SortingKey

@@ -17,16 +17,10 @@ using System.Windows.Data;
 using System.Windows.Input;
 using System.Windows.Threading;
 using solmetix.Log;
-using solmetix.Net;
-using solmetix.Net.SS;
 using solmetix.Properties;
-using solmetix.Service;
 using solmetix.Utilities;
-using static solmetix.Service.CloudRegion;
 using static solmetix.Utilities.PerformanceCounter;
-using static solmetix.Constants;
 using System.Text.Json;
-using solmetix.ServerList;
 using System.Net.Http;
 
 namespace solmetix.ViewModel

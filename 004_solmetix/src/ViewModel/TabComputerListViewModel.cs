@@ -10,34 +10,18 @@ using System.Text.RegularExpressions;
 
 using solmetix.Flows;
 using solmetix.Iris;
-using solmetix.ViewModel.Menu;
 using solmetix.Common;
 using solmetix.Common.ToolSession;
-using solmetix.Common.ToolSession.IRSCommand;
-using solmetix.Common.ToolSession.IRSCommand.CommandRequest;
-using solmetix.Common.ToolSession.IRSCommand.CommandResponse;
-using solmetix.Common.ToolSession.APIDataComputerList;
-using solmetix.ViewModel.AdminConsole;
-using solmetix.ViewModel.Enterprise;
+using static solmetix.Common.ToolSession.APIDataComputerList;
 using solmetix.Log;
 using solmetix.Cloud;
-using solmetix.Cloud.BEServer;
 using solmetix.Properties;
 using solmetix.Utilities;
-using checksum.core.Core;
 using common.Utilities;
 using ChromeTabs;
-using TaskTree;
-using TaskTree.Common;
-using TaskTree.Common.EventArgs;
-using TaskTree.Common.TTException;
 
-using iLOOK = global::Utilities.Logging.Logger;
-using RECTL = global::Desktop.Common.RECTL;
 using System.Windows.Input;
 using System.Windows.Threading;
-using static solmetix.Iris.SessionPreference;
-using Status = global::solmetix.Cloud.ApiResultServer.SmartApiResult.Status;
 
 namespace solmetix.ViewModel
 {

@@ -6,17 +6,11 @@ using System.Web;
 using System.Windows;
 using System.Windows.Controls;
 using solmetix.Flows;
-using solmetix.helper;
 using solmetix.ViewModel;
 using System.Web.UI;
 using Microsoft.Web.WebView2.Core;
-using solmetix.main_frame;
-using solmetix.Views;
 using common.Utilities;
-using common.pojo;
-using model;
-using solmetix.common;
-using solmetix.help;
+using common;
 using common;
 
 namespace solmetix.ViewModel

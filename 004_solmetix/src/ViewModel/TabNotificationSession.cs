@@ -5,7 +5,6 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Media.Imaging;
 using solmetix.Notifications;
-using solmetix.Services;
 using solmetix.Utilities;
 
 namespace solmetix.ViewModel

@@ -16,7 +16,6 @@ using solmetix.Cloud.APIs;
 using solmetix.Iris;
 using Microsoft.Win32;
 using solmetix.definitions;
-using solmetix.Memory;
 
 namespace solmetix.ViewModel
 {

@@ -6,20 +6,15 @@ using System.ComponentModel;
 using System.Windows;
 using System.Windows.Data;
 using System.Windows.Input;
-using solmetix.Commands;
-using solmetix.Controls.SOSARList;
+using static solmetix.Controls.SOSARList;
 using solmetix.Flows;
 using solmetix.Iris;
-using solmetix.ModelHelper;
 using solmetix.Properties;
-using solmetix.SECommon;
 using solmetix.Sessions.Info;
 using solmetix.Utilities;
-using solmetix.WinHook;
 using System.Threading.Tasks;
 using System.Windows.Media;
 using System.Collections.ObjectModel;
-using solmetix.Model;
 using System.Text.Json.Nodes;
 
 

@@ -16,22 +16,9 @@ using System.Windows.Media;
 using System.Windows.Media.Animation;
 using System.Windows.Threading;
 using solmetix;
-using solmetix.Dlg;
 using solmetix.Flows;
-using solmetix.GLog;
 using solmetix.Iris;
 using solmetix.Log;
-using solmetix.RuntimeLog;
-using solmetix.RuntimeLog.Handlers;
-using solmetix.Sock;
-using solmetix.UI.ViewModels.Pages;
-using solmetix.ViewModel.RuntimeLog;
-using solmetix.ViewModel.RuntimeLog.Handlers;
-using solmetix.ViewModel.Taskbar;
-using solmetix.Windows.ViewModels;
-using static solmetix.ViewModel.GateWay;
-using static solmetix.Windows.ViewModels.StatusWindowViewModel;
-using MenuItem = solmetix.ViewModel.MenuItem;
 
 namespace solmetix.ViewModel
 {

@@ -1,5 +1,4 @@
 using CommunityToolkit.Mvvm.Messaging;
-using SkellyMessages;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Windows.Input;
 using solmetix.Utilities;
 using solmetix.ViewModel;
-using SolmeTix.Common;
 using solmetix.Properties;
 using CommunityToolkit.Mvvm.Input;
 using CommunityToolkit.Mvvm.ComponentModel;

@@ -18,7 +18,7 @@ using solmetix.ViewModel;
 
 namespace common.Utilities
 {
-	public class UIOperation
+	public static class UIOperation
 	{
 		/// <summary>  
 		/// Finds the child control  
@@ -27,7 +27,7 @@ namespace common.Utilities
 		/// <param name="parent"></param>  
 		/// <param name="childName"></param>  
 		/// <returns></returns>  
-		public static T FindChild<T>(DependencyObject parent, string childName)
+		public static T FindChild<T>(this DependencyObject parent, string childName = "")
 			where T : DependencyObject
 		{
 			// Searches depth first. Only children that are not T are descended into, so a T with
@@ -71,7 +71,7 @@ namespace common.Utilities
 		/// <typeparam name="T"></typeparam>
 		/// <param name="depObj"></param>
 		/// <returns></returns>
-		public static IEnumerable<T> GetVisualChildren<T>(DependencyObject depObj) where T : DependencyObject
+		public static IEnumerable<T> GetVisualChildren<T>(this DependencyObject depObj) where T : DependencyObject
 		{
 			if (depObj != null)
 			{
@@ -100,7 +100,7 @@ namespace common.Utilities
 		/// <param name="child"></param>  
 		/// <param name="parentName"></param>  
 		/// <returns></returns>  
-		public static T FindParent<T>(DependencyObject child, string parentName)
+		public static T FindParent<T>(this DependencyObject child, string parentName = "")
 			where T : DependencyObject
 		{
 			// Stops at the first ancestor of type T, whatever its name. A non-T ancestor named

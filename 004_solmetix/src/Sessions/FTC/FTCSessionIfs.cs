@@ -13,7 +13,7 @@ namespace solmetix.Sessions.FTC
         {
             NEW_RELAY_SESSION = 0,
             CMD = 1,
-            CONNECT_INFO_FOR_FILE = 2,
+            CONNECT_INFO_FOR_FILE = NEW_RELAY_SESSION,
         }
         ERROR_RESULT OnFTCSessionInfoRequest(REQUEST_TYPE req, byte[] reqInfo, int regInfoSize);
         ERROR_RESULT OnFTCSessionInfoRequest(REQUEST_TYPE req, ref ConnectInfo info);

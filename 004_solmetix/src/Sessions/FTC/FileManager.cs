@@ -1868,10 +1868,10 @@ namespace solmetix.Sessions.FTC
         protected UInt32 SendFilePushInfo(String file, DataPacket pkt)
         {
             if (_socketManager == null)
-                return (UInt32)ERROR_RESULT.ERROR_FT_NOT_READY;
+                return unchecked((UInt32)ERROR_RESULT.ERROR_FT_NOT_READY);
 
             if (String.IsNullOrEmpty(file) || pkt == null)
-                return (UInt32)ERROR_RESULT.ERROR_NULL_OBJECT;
+                return unchecked((UInt32)ERROR_RESULT.ERROR_NULL_OBJECT);
 
             UInt32 ret = 0;
 
@@ -1916,7 +1916,7 @@ namespace solmetix.Sessions.FTC
             if (retSocket != JalbeLio.RESULT.ERROR_SUCCESS)
             {
                 CLogger.LOG_ERR(ModuleName, "[FM] SendFilePushInfo file - failed to send socket data..({0})\n", retSocket);
-                ret = (uint)ERROR_RESULT.ERROR_SOCKET_SEND;
+                ret = unchecked((uint)ERROR_RESULT.ERROR_SOCKET_SEND);
             }
 
             return ret;

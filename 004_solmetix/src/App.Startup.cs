@@ -1,0 +1,89 @@
+using System;
+using System.Threading.Tasks;
+using System.Windows;
+using solmetix.Flows;
+using solmetix.Iris;
+using solmetix.Log;
+using solmetix.Utilities;
+using solmetix.ViewModel;
+
+namespace solmetix
+{
+    /// <summary>
+    /// Starting the program (Main is App.xaml's): the UI process runs the hub, UITask, on its local
+    /// port and starts the home process; every other process runs the task its session flag names,
+    /// as a client of the hub.
+    /// </summary>
+    public partial class App
+    {
+        public ViewModelLocator ViewModelService { get; } = new ViewModelLocator();
+
+        /// <summary>
+        /// The hub, in the UI process only.
+        /// </summary>
+        public UITask uiTask { get; private set; }
+
+        /// <summary>
+        /// The task of a home, session or background-actions process.
+        /// </summary>
+        public BgTask SessionTask { get; private set; }
+
+        protected override void OnStartup(StartupEventArgs e)
+        {
+            base.OnStartup(e);
+            // The tasks end the program themselves (Shutdown) when their work is done.
+            ShutdownMode = ShutdownMode.OnExplicitShutdown;
+            if (!LaunchInfo.ParseCommandLine(e.Args))
+            {
+                Shutdown();
+                return;
+            }
+            _ = StartAsync();
+        }
+
+        private async Task StartAsync()
+        {
+            if (Session == 0)
+            {
+                uiTask = new UITask();
+                // The home process connects to the hub once it listens.
+                _ = Task.Run(async () =>
+                {
+                    await Task.Delay(500);
+                    SRProcess.Launch(SRProcess.SR_UI, $"-session={(uint)SessionDefs.Dashboard}");
+                });
+                await uiTask.Run();
+                return;
+            }
+
+            SessionTask = CreateTask((SessionDefs)Session);
+            if (SessionTask == null)
+            {
+                CLogger.LOG_ERR("App", "Unknown session {0}", Session);
+                Shutdown();
+                return;
+            }
+            await SessionTask.Run();
+            // A session process asks the home process (through the hub) what to connect to.
+            if (SessionTask is RemoteTask || SessionTask is CommonSessionTask)
+            {
+                SessionTask.Request4ConnectInfo();
+            }
+        }
+
+        /// <summary>
+        /// The task of a session flag; null for a flag no task has.
+        /// </summary>
+        public BgTask CreateTask(SessionDefs session)
+        {
+            if (session.HasFlag(SessionDefs.Dashboard)) return new DashboardTask(this);
+            if (session.HasFlag(SessionDefs.BgActions)) return new BackgroundActions(this);
+            if (session.HasFlag(SessionDefs.Remote)) return new RemoteTask(this);
+            if (session.HasFlag(SessionDefs.FileTransfer)) return new FileTransferTask(this);
+            if (session.HasFlag(SessionDefs.Chat)) return new ChatTask(this);
+            if (session.HasFlag(SessionDefs.Cmpt) || session.HasFlag(SessionDefs.Ssh)) return new CommandPromptTask(this);
+            if (session.HasFlag(SessionDefs.WebView)) return new WebViewTask(this);
+            return null;
+        }
+    }
+}

@@ -1,0 +1,147 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Text;
+using System.Text.Json.Nodes;
+using solmetix.Utilities;
+
+namespace solmetix.Common.ToolSession
+{
+    /// <summary>
+    /// A reply of the V3 client's API broker (SRAPIHandler): result code, messages, commands and
+    /// the request's data. The key names are the backend's snake case, as in the Cloud replies.
+    /// </summary>
+    public class APIDataBase : JsonInfoExt
+    {
+        public APIDataBase(string jstr) : base(jstr) { }
+        public APIDataBase(byte[] data) : base(Encoding.UTF8.GetString(data ?? new byte[0])) { }
+
+        public int? Result => _jsonNode?["result"]?.GetValue<int>();
+
+        public List<string> Messages =>
+            (_jsonNode?["messages"] as JsonArray)?.Select(m => m?.ToString() ?? "").ToList() ?? new List<string>();
+
+        public CommandsData Commands => _jsonNode?["commands"] == null ? null : new CommandsData(_jsonNode["commands"]);
+
+        public class CommandsData : JsonInfoExt
+        {
+            public CommandsData(JsonNode node) : base(node) { }
+            public bool? ForceLogoff => _jsonNode?["force_logoff"] == null ? (bool?)null : GetBooleanValue(_jsonNode["force_logoff"]);
+        }
+    }
+
+    public class APIDataVerify : APIDataBase
+    {
+        public APIDataVerify(string jstr) : base(jstr) { }
+
+        public VerifyData Data => new VerifyData(_jsonNode?["data"]);
+
+        public class VerifyData : JsonInfoExt
+        {
+            public VerifyData(JsonNode node) : base(node) { }
+
+            public User UserData => new User(_jsonNode?["user"]);
+            public Backend BackendInformation => new Backend(_jsonNode?["backend"]);
+
+            public class User : JsonInfoExt
+            {
+                public User(JsonNode node) : base(node) { }
+
+                public AuthTokens AuthenticationTokens => new AuthTokens(_jsonNode?["auth_tokens"]);
+                public int? TwoFAVerified => _jsonNode?["two_fa_verified"]?.GetValue<int>();
+                public int? IdleLogout => _jsonNode?["idle_logout"]?.GetValue<int>();
+
+                public class AuthTokens : JsonInfoExt
+                {
+                    public AuthTokens(JsonNode node) : base(node) { }
+
+                    public string AccessToken { get => GetStringValue(_jsonNode?["access_token"]); set => _jsonNode["access_token"] = value; }
+                    public int? AccessTokenTtl { get => _jsonNode?["access_token_ttl"]?.GetValue<int>(); set => _jsonNode["access_token_ttl"] = value; }
+                    public string RefreshToken { get => GetStringValue(_jsonNode?["refresh_token"]); set => _jsonNode["refresh_token"] = value; }
+                    public int? RefreshTokenTtl { get => _jsonNode?["refresh_token_ttl"]?.GetValue<int>(); set => _jsonNode["refresh_token_ttl"] = value; }
+                }
+            }
+
+            public class Backend : JsonInfoExt
+            {
+                public Backend(JsonNode node) : base(node) { }
+                public string SrcCapabilityHex => GetStringValue(_jsonNode?["src_capability_hex"]);
+            }
+        }
+    }
+
+    public class APIDataUpdateAccessToken : APIDataBase
+    {
+        public APIDataUpdateAccessToken(string jstr) : base(jstr) { }
+        public APIDataVerify.VerifyData.User.AuthTokens Data => new APIDataVerify.VerifyData.User.AuthTokens(_jsonNode?["data"]);
+    }
+
+    public class ApiDataXAuth : APIDataBase
+    {
+        public ApiDataXAuth(string jstr) : base(jstr) { }
+        public XAuthData Data => new XAuthData(_jsonNode?["data"]);
+
+        public class XAuthData : JsonInfoExt
+        {
+            public XAuthData(JsonNode node) : base(node) { }
+            public string XAuthUrl => GetStringValue(_jsonNode?["xauth_url"]);
+            public string XAuthSessionId => GetStringValue(_jsonNode?["xauth_session_id"]);
+            public int PollingInterval => (int)GetInt64Value(_jsonNode?["polling_interval"], 5);
+        }
+    }
+
+    public class ApiDataXAuthResult : APIDataVerify
+    {
+        public ApiDataXAuthResult(string jstr) : base(jstr) { }
+    }
+
+    public class APIDataComputerList : APIDataBase
+    {
+        public APIDataComputerList(byte[] data) : base(data)
+        {
+            Data = new ComputerListData(_jsonNode?["data"]);
+        }
+
+        public ComputerListData Data { get; }
+
+        public class ComputerListData : JsonInfoExt, System.IDisposable
+        {
+            public ComputerListData(JsonNode node) : base(node) { }
+
+            public void Dispose() { }
+
+            public class Tag : JsonInfoExt
+            {
+                public Tag(JsonNode node) : base(node) { }
+                public int? Id => _jsonNode?["id"]?.GetValue<int>();
+                public string Name => GetStringValue(_jsonNode?["name"]);
+            }
+
+            public class Schedule : JsonInfoExt
+            {
+                public Schedule(JsonNode node) : base(node) { }
+                public int? Id => _jsonNode?["id"]?.GetValue<int>();
+                public int? TimeSlotId => _jsonNode?["time_slot_id"]?.GetValue<int>();
+                public string Name => GetStringValue(_jsonNode?["name"]);
+            }
+
+            public class OOBE : JsonInfoExt
+            {
+                public OOBE(JsonNode node) : base(node) { }
+            }
+
+            public class SRServer : JsonInfoExt
+            {
+                public SRServer(JsonNode node) : base(node) { }
+                public string Name => GetStringValue(_jsonNode?["name"], "");
+                public int? SrsType => _jsonNode?["srs_type"]?.GetValue<int>();
+                public int? OS => _jsonNode?["os"]?.GetValue<int>();
+            }
+
+            public List<Tag> Tags => ((_jsonNode?["tags"] as JsonArray) ?? new JsonArray()).Select(n => new Tag(n)).ToList();
+            public List<Schedule> Schedules => ((_jsonNode?["schedules"] as JsonArray) ?? new JsonArray()).Select(n => new Schedule(n)).ToList();
+            public OOBE Oobe => new OOBE(_jsonNode?["oobe"]);
+            public List<SRServer> Servers => ((_jsonNode?["servers"] as JsonArray) ?? new JsonArray()).Select(n => new SRServer(n)).ToList();
+            public int ServerCount => (_jsonNode?["servers"] as JsonArray)?.Count ?? 0;
+        }
+    }
+}
