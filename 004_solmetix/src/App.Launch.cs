@@ -24,7 +24,7 @@ namespace solmetix
         public ThemeMode Theme => LaunchInfo.Theme;
         public bool NewWindowForSession => LaunchInfo.NewWindowForSession;
         public bool IsStandAloneWindow => LaunchInfo.IsStandAloneWindow;
-        public string ExtraInfo => LaunchInfo.ExtraInfo;
+        public int ExtraInfo => LaunchInfo.ExtraInfo;
         public string Url => LaunchInfo.Url;
         public ServiceCategoryDefines ServiceCategory => LaunchInfo.ServiceCategory;
         public int LocalAPIPort => LaunchInfo.LocalAPIPort;

@@ -28,7 +28,7 @@ namespace solmetix
         public bool NewWindowForSession { get; set; } = true;
         public bool IsStandAloneWindow { get; set; } = false;
         /// <summary>-ext (web view function, command prompt mode) or -sc.</summary>
-        public string ExtraInfo { get; set; } = string.Empty;
+        public int ExtraInfo { get; set; } = 0;
         public string Url { get; set; } = string.Empty;
         public ServiceCategoryDefines ServiceCategory { get; set; } = ServiceCategoryDefines.SERVICE_ID_NONE;
         /// <summary>
@@ -83,7 +83,10 @@ namespace solmetix
                         break;
                     case "newtab": NewWindowForSession = false; break;
                     case "sc":
-                    case "ext": ExtraInfo = value; break;
+                    case "ext":
+                        int.TryParse(value, out int ext);
+                        ExtraInfo = ext;
+                        break;
                     case "url": Url = value; break;
                     case "port":
                         int.TryParse(value, out int port);

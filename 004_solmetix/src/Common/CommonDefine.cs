@@ -246,6 +246,8 @@ namespace solmetix.Common
         ERROR_REQPWD_WRONG_PWD = -402,
         ERROR_REQPWD_WRONG_SPID_PWD = -403,
         ERROR_REQPWD_EMPTY_CREDENTIAL = -404,
+        // this build's number
+        ERROR_REQPWD_WRONG_SECURITY_CODE = -407,
 
         /// <summary>
         /// These two session codes sit among the -40x password-request codes and share no value
@@ -259,6 +261,9 @@ namespace solmetix.Common
         ERROR_RMPRINT_INCORRECT_DATA = -501,
         ERROR_RMPRINT_ADOBE_EXE_NOT_FOUND = -502,
         ERROR_RMPRINT_XPS_EXE_NOT_FOUND = -503,
+        // this build's numbers
+        ERROR_RMPRINT_ADOBE_JOB_SPACE_FULL = -504,
+        ERROR_RMPRINT_ADOBE_JOB_FULL = -505,
 
 
         // 2017/08/08 -600~ -650辺りは安心メッセージのため使用しない
@@ -428,6 +433,10 @@ namespace solmetix.Common
         /// </summary>
         Base = 17,
         ManagedSecurity = 18,
+        // Other team kinds the trial and promotion checks name (this build's numbers).
+        UnifyAccess = 19,
+        RemoteSupportTopping = 20,
+        RemoteSupportFree = 21,
 
     };
 

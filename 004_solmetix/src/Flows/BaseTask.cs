@@ -199,9 +199,12 @@ namespace solmetix.Flows
             // Runs whether or not a socket came up; only a logger failure shuts the app down.
             if (!InitLogger())
             {
-                Application.Current.Shutdown();
+                ShutdownApp();
             }
         }
+
+        // Apart from Run, so that a task's socket runs where WPF is not loaded (the tests, under Mono).
+        static void ShutdownApp() => Application.Current.Shutdown();
 
         /// <summary>
         /// Only replaces the socket object and port; Run must be called afterwards to start it.
@@ -275,5 +278,9 @@ namespace solmetix.Flows
                 _timerHub.TryRemove(timerId, out _);
             }
         }
+
+        // The timer id enums (TimerId and its other names) share these numbers.
+        protected void SetTimer(Enum timerId, int timeSpan, Action handler) => SetTimer(Convert.ToInt32(timerId), timeSpan, handler);
+        protected void KillTimer(Enum timerId) => KillTimer(Convert.ToInt32(timerId));
     }
 }

@@ -348,7 +348,7 @@ namespace solmetix.Flows
                     }
                     else
                     {
-                        tabVM.AuthMethod = (int)UILoginMode.Account;
+                        tabVM.AuthMethod = (int)UILoginMode.Normal;
                         tabVM.UserAccount = accountInput;
                         tabVM.Password = loginInfo.Password;
                         tabVM.SsoAccount = string.Empty;

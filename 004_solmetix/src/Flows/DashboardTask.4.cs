@@ -506,7 +506,7 @@ namespace solmetix.Flows
 
         public void OnSocketHandlerRecvServerInfo(string strJson, ERROR_RESULT result)
         {
-            if (result == ERROR_RESULT.ERR_SUCCESS) {
+            if (result == ERROR_RESULT.ERROR_SUCCESS) {
                 // The region and hosts come from static values on APIHandler, not from strJson.
                 _sessionDataModel.BaseSetting.LoginInformation.Region = APIHandler.Region;
                 _sessionDataModel.BaseSetting.LoginInformation.Host = APIHandler.APIServerUrl;

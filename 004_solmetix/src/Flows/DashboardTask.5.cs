@@ -1,3 +1,4 @@
+using SRWebview.Prefrence;
 using common.Utilities;
 using Microsoft.Extensions.DependencyInjection;
 using System;
@@ -93,7 +94,7 @@ namespace solmetix.Flows
                         {
                             // Tabs that have no auth method of their own inherit the one saved
                             // with the last login.
-                            if (tabVM.AuthMethod == (int)CloudAuthMethod.NonSpecified)
+                            if (tabVM.AuthMethod == (int)CloudAuthMethod.Unknown)
                                 tabVM.AuthMethod = (int)_sessionDataModel.BaseSetting.LoginInformation.AuthMethod;
                             // AutoFillLogin submits whatever the tab already holds. Otherwise
                             // saved credentials are copied in only when the matching field is

@@ -260,7 +260,7 @@ namespace solmetix.Flows
             SetInSessionFlag(InSessionStatusFlag.SessionHasBeenEstablishedSuccessfully, false);
 
             // remove account in registry
-            if (ClientDataObj.ReasonForLogout == LogoutReason.Request)
+            if (ClientDataObj.ReasonForLogout == LogoutReason.EndSession)
             {
                 _sessionDataModel.BaseSetting.LoginInformation.DeleteCredentialFromRegistry(ClientRegKeys.RegKeyPathType.Both, ClientBaseSetting.LoginInfo.CredentialData.Password);
             }

@@ -384,7 +384,7 @@ namespace solmetix.Flows
             bool haveUnread = false;
             foreach (var message in messages)
             {
-                if (message.Read == NotificationReadFlag.UnRead)
+                if (message.Read == NotificationReadFlag.Unread)
                 {
                     haveUnread = true;
                 }

@@ -527,7 +527,7 @@ namespace solmetix.Flows
                         ModalMsgBoxType msgBoxType = ModalMsgBoxType.OKCancel;
                         // A user-initiated logout also offers a checkbox to clear the saved
                         // account; other reasons only ask to switch users.
-                        if (ClientDataObj.ReasonForLogout == LogoutReason.LogoutByUser)
+                        if (ClientDataObj.ReasonForLogout == LogoutReason.EndSession)
                         {
                             title = Properties.Resources.IDS_MSG_LOGOUT_DESC;
                             content = Properties.Resources.IDS_MSG_BOX_ASK_CLEAR_ACCOUNT;

@@ -439,7 +439,7 @@ namespace solmetix.Flows
             }.ToJsonString();
             CLogger.LOG_DEBUG(ModuleName, "Send data command [{0}]", DataChCommand.DATACH_CMMD_REBOOT);
 
-            if (_sessionCtrl.SendDataChCommand(command) == SR_ERR.NO_ERROR)
+            if (_sessionCtrl.SendDataChCommand(command) == ERROR_RESULT.ERROR_SUCCESS)
                 return true;
 
             CLogger.LOG_ERR(ModuleName, "{0}[SOS] Send command failed!", _sessionDataModel.DumpLogPrefix);
@@ -504,7 +504,7 @@ namespace solmetix.Flows
             }.ToJsonString();
             CLogger.LOG_DEBUG(ModuleName, "[Switch user] Send data command [{0}]", DataChCommand.DATACH_CMMD_SOS_SWITCH_USER);
 
-            if (_sessionCtrl.SendDataChCommand(command) == SR_ERR.NO_ERROR)
+            if (_sessionCtrl.SendDataChCommand(command) == ERROR_RESULT.ERROR_SUCCESS)
                 return true;
 
             CLogger.LOG_ERR(ModuleName, "{0}[SOS][Switch User] Send command failed!", _sessionDataModel.DumpLogPrefix);
@@ -787,7 +787,7 @@ namespace solmetix.Flows
             }.ToJsonString();
             CLogger.LOG_DEBUG(ModuleName, "[ReconnectAsAdmin] Send data command [{0}]", DataChCommand.DATACH_CMMD_SOS_ELEVATE_PRIVILEGE);
 
-            if (_sessionCtrl.SendDataChCommand(command) == SR_ERR.NO_ERROR)
+            if (_sessionCtrl.SendDataChCommand(command) == ERROR_RESULT.ERROR_SUCCESS)
                 return true;
 
             CLogger.LOG_ERR(ModuleName, "{0}[SOS][ReconnectAsAdmin] Send command failed!", _sessionDataModel.DumpLogPrefix);

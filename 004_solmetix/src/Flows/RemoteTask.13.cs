@@ -1,3 +1,4 @@
+using solmetix.Common;
 using common;
 using common.IPC;
 using AlbeNix;

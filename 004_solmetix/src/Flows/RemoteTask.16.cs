@@ -1,3 +1,4 @@
+using solmetix.Components;
 using System;
 using System.Text.Json.Nodes;
 using System.Threading.Tasks;

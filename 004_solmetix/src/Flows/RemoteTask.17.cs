@@ -1,4 +1,5 @@
 using solmetix.Log;
+using solmetix.ViewModel;
 
 namespace solmetix.Flows
 {
@@ -49,6 +50,11 @@ namespace solmetix.Flows
         const int REBOOT_CODE_WINOSERR_CANT_SWITCH = SwitchResult.REBOOT_CODE_WINOSERR_CANT_SWITCH;
         const int REBOOT_CODE_WINOSERR_IN_WTS_SESSION = SwitchResult.REBOOT_CODE_WINOSERR_IN_WTS_SESSION;
         const int REBOOT_CODE_WINOSERR_IN_PRELOGIN_SESSION = SwitchResult.REBOOT_CODE_WINOSERR_IN_PRELOGIN_SESSION;
+
+        /// <summary>
+        /// The session's data model under the name the in-session handlers use.
+        /// </summary>
+        SessionDataModel SessionDataModel => _sessionDataModel;
 
         #region IStreamWrapperListener
         public void OnStreamFinish(string FileId)

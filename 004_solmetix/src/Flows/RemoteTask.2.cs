@@ -413,7 +413,7 @@ namespace solmetix.Flows
                                     }
                                     break;
                                 }
-                            case ERROR_RESULT.ERROR_REQPWD_WRONG_PASSWORD:
+                            case ERROR_RESULT.ERROR_REQPWD_WRONG_PWD:
                             case ERROR_RESULT.ERROR_REQPWD_WRONG_SECURITY_CODE:
                                 {
                                     errMessage = StringSources.IDS_AUTH_WRONG_PASSWORD;
@@ -464,7 +464,7 @@ namespace solmetix.Flows
                         }
                         // Applied once the first tab is ready, waiting up to 500, because the
                         // error can come before any tab exists.
-                        Tabs.ExecuteAfterFirstTabReady((tabVM) => { tabVM.Message = errMessage; }, 500);
+                        Tabs.ExecuteAfterFirstTabReady((tabVM) => { ShowModalMessageBox(Properties.Resources.IDS_COMMON_WARNING, errMessage, ModalMsgBoxType.Common, null, tabVM); }, 500);
                     }
                     break;
                 case SESSION_STATE.STATE_PROBE:

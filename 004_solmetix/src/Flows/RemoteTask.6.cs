@@ -795,7 +795,7 @@ namespace solmetix.Flows
         private void SendCtrlAltDelMsg()
         {
             ERROR_RESULT result = _sessionCtrl?.SendCtrlAltDelMsg() ?? ERROR_RESULT.ERROR_UNKNOWN;
-            if (result != ERROR_RESULT.NOERROR)
+            if (result != ERROR_RESULT.ERROR_SUCCESS)
             {
                 CLogger.LOG_INFO(ModuleName, "Failed to send CAD ({0})", result);
             }

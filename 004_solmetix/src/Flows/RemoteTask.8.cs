@@ -460,7 +460,7 @@ namespace solmetix.Flows
 
             // Both branches currently show the same promotion message and differ only in what they
             // log.
-            if (_sessionDataModel.TeamFeaturesInfo.IsSupportSessionRecording((TeamTypeCode)(_sessionDataModel.BaseSetting.IsSos ? TeamTypeCode.Sos : TeamTypeCode.Enterprise), _sessionDataModel.BaseSetting.IsSos) == false)
+            if (_sessionDataModel.TeamFeaturesInfo.IsSupportSessionRecording((TeamTypeCode)(_sessionDataModel.BaseSetting.IsSos ? TeamTypeCode.SOS : TeamTypeCode.STB), _sessionDataModel.BaseSetting.IsSos) == false)
             {
                 var status = _sessionDataModel.GetTeamTrialStatus();
                 if (status.Item1 == TrialStatusType.Triable)
@@ -528,7 +528,7 @@ namespace solmetix.Flows
                 return;
 
 
-            if (_sessionDataModel.TeamFeaturesInfo.IsSupportSessionRecording((TeamTypeCode)(_sessionDataModel.BaseSetting.IsSos ? TeamTypeCode.Sos : TeamTypeCode.Enterprise), _sessionDataModel.BaseSetting.IsSos))
+            if (_sessionDataModel.TeamFeaturesInfo.IsSupportSessionRecording((TeamTypeCode)(_sessionDataModel.BaseSetting.IsSos ? TeamTypeCode.SOS : TeamTypeCode.STB), _sessionDataModel.BaseSetting.IsSos))
             {
                 _sessionDataModel.PolicySrc.SecurityControl.GetSessionRecordingPolicy(_sessionDataModel.BaseSetting.IsSos);
                 // Recording starts automatically if the preference asks for it or the policy

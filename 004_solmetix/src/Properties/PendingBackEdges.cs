@@ -4,7 +4,6 @@
 using System.Collections.ObjectModel;
 
 // Namespaces that files in the build name in using lines, declared by folders not yet in the build.
-namespace solmetix.Cloud { }
 namespace solmetix.Flows { }
 namespace solmetix.PageControls { }
 

@@ -17,6 +17,11 @@ namespace solmetix.Sessions
 
         public string ModuleName => "SSHFlow";
 
+        // the last login failure the streamer notified, shown with the next credential prompt
+        public int ErrorCode { get; set; }
+        public string ErrorMsg { get; set; } = "";
+        public bool HasLoggedIn { get; set; }
+
         public SSHFlowController(SSHSessionCtrl sessionCtrl, SessionDataModel sessionDataModel, ISSHFlowControllListener listener)
         {
             _sessionCtrl = sessionCtrl;
@@ -24,19 +29,30 @@ namespace solmetix.Sessions
             _listener = listener;
         }
 
+        /// <summary>
+        /// With info, a new "sshOSC" request sets up the wrapper; without, the last one is asked
+        /// again (after a failed login).
+        /// </summary>
         public void HandleOSCRequest(FTCJsonInfo info)
         {
-            if (_sessionCtrl == null || info.Mode == null)
+            if (_sessionCtrl == null)
             {
-                CLogger.LOG_ERR(ModuleName, " not ssh session or no mode");
+                CLogger.LOG_ERR(ModuleName, " not ssh session");
                 return;
             }
 
-            _sessionCtrl.ProtocolWrapper = new SSHProtocolWrapper();
-            _sessionCtrl.ProtocolWrapper.SetOscMode((SSHDef.OscMode)info.Mode);
-            _sessionCtrl.ProtocolWrapper.SetUsers(info.DestinationCollection);
+            if (info != null)
+            {
+                if (info.Mode == null)
+                    return;
+                _sessionCtrl.ProtocolWrapper = new SSHProtocolWrapper();
+                _sessionCtrl.ProtocolWrapper.SetOscMode((SSHDef.OscMode)info.Mode);
+                _sessionCtrl.ProtocolWrapper.SetUsers(info.DestinationCollection);
+            }
+            if (_sessionCtrl.ProtocolWrapper == null)
+                return;
 
-            if (_listener != null && _listener.RequestOSCredential(info.Code ?? 0, info.Message, out OSCredential osc) && osc != null)
+            if (_listener != null && _listener.RequestOSCredential(ErrorCode, ErrorMsg, out OSCredential osc) && osc != null)
             {
                 _sessionCtrl.ProtocolWrapper.OSC = osc;
                 _sessionCtrl.DoLoginRequest(_sessionCtrl.ProtocolWrapper.PackAuthJson(0, 0));

@@ -537,7 +537,7 @@ namespace solmetix.Sessions
                     byte[] passwordInBytes = Encoding.UTF8.GetBytes(token);
                     key.AddRange(passwordInBytes);
                     // for desktop video
-                    byte[] sharedCredential = _envData.apiSrsInfo.SharedCredential.ToHexBytes();
+                    byte[] sharedCredential = StringOperation.ToHexBytes(_envData.apiSrsInfo.SharedCredential);
                     key.AddRange(sharedCredential);
                 }
                 else
@@ -548,7 +548,7 @@ namespace solmetix.Sessions
                     if ((_envData._Credential.ReqPwd & (long)Consts.PORTAL_ACC_OPER.PORTAL_ACC_OPER_CONNECT) == (long)Consts.PORTAL_ACC_OPER.PORTAL_ACC_OPER_CONNECT && _envData.apiSrsInfo.SharedCredential != null)
                     {
                         // for desktop video
-                        byte[] sharedCredential = _envData.apiSrsInfo.SharedCredential.ToHexBytes();
+                        byte[] sharedCredential = StringOperation.ToHexBytes(_envData.apiSrsInfo.SharedCredential);
                         key.AddRange(sharedCredential);
                     }
                     else

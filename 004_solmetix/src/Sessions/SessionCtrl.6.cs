@@ -161,6 +161,8 @@ namespace solmetix.Sessions
         private void CreateRemoteOP(REMOTEOP_TYPE type, string sessionId, string sessionKey)
         {
             DestroyRemoteOP(type);
+            _remoteOpSessionId = sessionId;
+            _remoteOpSessionKey = sessionKey;
             SRRemoteOPBase op;
             if (type == REMOTEOP_TYPE.CLIPBOARD2_OP)
                 op = _socketClipboard2OP = new SRClipboardOPCtrl(this, sessionId, sessionKey, _envData.apiSrsInfo?.Name, _envData.apiSrsInfo?.Key);

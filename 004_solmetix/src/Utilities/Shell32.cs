@@ -86,5 +86,48 @@ namespace solmetix.Utilities
             string pb = (b ?? "").Replace('/', '\\').TrimEnd('\\');
             return string.Equals(pa, pb, ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal) ? 0 : -1;
         }
+
+        public enum KnownFolder
+        {
+            UserDesktop,
+            Documents,
+            LocalAppData,
+        }
+
+        public static string GetKnownFolder(KnownFolder folder)
+        {
+            switch (folder)
+            {
+                case KnownFolder.UserDesktop: return Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory);
+                case KnownFolder.Documents: return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments);
+                default: return Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData);
+            }
+        }
+
+        /// <summary>
+        /// Writes an Internet shortcut (.url) to linkFile that opens targetUrl with that icon.
+        /// </summary>
+        public static bool CreateInternetShortcut(string linkFile, string targetUrl, string description, string iconFile, int iconIndex)
+        {
+            try
+            {
+                var sb = new System.Text.StringBuilder();
+                sb.AppendLine("[InternetShortcut]");
+                sb.AppendLine("URL=" + targetUrl);
+                if (!string.IsNullOrEmpty(iconFile))
+                {
+                    sb.AppendLine("IconFile=" + iconFile);
+                    sb.AppendLine("IconIndex=" + iconIndex);
+                }
+                if (!string.IsNullOrEmpty(description))
+                    sb.AppendLine("Comment=" + description);
+                System.IO.File.WriteAllText(linkFile, sb.ToString());
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
     }
 }

@@ -146,5 +146,34 @@ namespace solmetix.Utilities
                 return System.Linq.Enumerable.Any(fonts.Families, f => string.Equals(f.Name, fontName, StringComparison.OrdinalIgnoreCase));
             }
         }
-}
+
+        /// <summary>
+        /// The first letters of up to count words of a name ("john.doe@x" gives "J" for 1 and "JD"
+        /// for 2); words are split at spaces, '.', '_', '-' and '@'.
+        /// </summary>
+        public static string GetNameInitials(string name, bool upperCase, int count)
+        {
+            if (string.IsNullOrEmpty(name))
+                return string.Empty;
+            var sb = new StringBuilder();
+            foreach (string word in name.Split(new[] { ' ', '.', '_', '-', '@' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                if (sb.Length >= count)
+                    break;
+                sb.Append(word[0]);
+            }
+            return upperCase ? sb.ToString().ToUpperInvariant() : sb.ToString();
+        }
+
+        /// <summary>
+        /// "name=value" with the value of that public property of obj, the form in which a property
+        /// change travels between the modules.
+        /// </summary>
+        public static string MakePropValueString(string propName, object obj)
+        {
+            var prop = obj?.GetType().GetProperty(propName);
+            object value = prop?.GetIndexParameters().Length == 0 ? prop.GetValue(obj) : null;
+            return $"{propName}={value}";
+        }
+    }
 }

@@ -1,4 +1,6 @@
+using System;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace solmetix.Utilities
 {
@@ -76,5 +78,70 @@ namespace solmetix.Utilities
                 return false;
             }
         }
-}
+
+        /// <summary>
+        /// The first key whose value matches.
+        /// </summary>
+        public bool TryGetKey(Func<TValue, bool> match, out TKey key)
+        {
+            lock (_lock)
+            {
+                foreach (var pair in _dictionary)
+                {
+                    if (match(pair.Value))
+                    {
+                        key = pair.Key;
+                        return true;
+                    }
+                }
+                key = default(TKey);
+                return false;
+            }
+        }
+
+        public bool TryRemove(TKey key, out TValue value)
+        {
+            lock (_lock)
+            {
+                if (_dictionary.TryGetValue(key, out value))
+                    return _dictionary.Remove(key);
+                return false;
+            }
+        }
+
+        public void Clear()
+        {
+            lock (_lock)
+            {
+                _dictionary.Clear();
+            }
+        }
+
+        /// <summary>
+        /// The entries whose value matches, copied out under the lock.
+        /// </summary>
+        public List<KeyValuePair<TKey, TValue>> TryFindPairs(Func<TValue, bool> match)
+        {
+            lock (_lock)
+            {
+                return _dictionary.Where(p => match(p.Value)).ToList();
+            }
+        }
+
+        public List<KeyValuePair<TKey, TValue>> TryFindPairsByKey(Func<TKey, bool> match)
+        {
+            lock (_lock)
+            {
+                return _dictionary.Where(p => match(p.Key)).ToList();
+            }
+        }
+
+        public List<TValue> TryFindValues(Func<TValue, bool> match)
+        {
+            lock (_lock)
+            {
+                return _dictionary.Values.Where(match).ToList();
+            }
+        }
+    }
 }

@@ -248,5 +248,136 @@ namespace solmetix.Utilities
                     yield return win;
             }
         }
-}
+        public const int WM_ACTIVATE = 0x0006;
+        public const int WM_CLOSE = 0x0010;
+
+        public enum WM : uint
+        {
+            USER = 0x0400,
+        }
+
+        /// <summary>
+        /// Windows releases in version order (a later release compares greater).
+        /// </summary>
+        public enum OS_TYPE
+        {
+            UNKNOWN = 0,
+            WIN_2000,
+            WIN_XP,
+            WIN_2003,
+            WIN_VISTA,
+            WIN_2008,
+            WIN_7,
+            WIN_2008_R2,
+            WIN_8,
+            WIN_2012,
+            WIN_8_1,
+            WIN_2012_R2,
+            WIN_10,
+            WIN_SERVER_2016,
+        }
+
+        [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+        public struct OSVERSIONINFOEXW
+        {
+            public int dwOSVersionInfoSize;
+            public int dwMajorVersion;
+            public int dwMinorVersion;
+            public int dwBuildNumber;
+            public int dwPlatformId;
+            [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 128)]
+            public string szCSDVersion;
+            public ushort wServicePackMajor;
+            public ushort wServicePackMinor;
+            public ushort wSuiteMask;
+            public byte wProductType;
+            public byte wReserved;
+        }
+
+        private const byte VER_NT_WORKSTATION = 1;
+
+        [DllImport("ntdll.dll")]
+        private static extern int RtlGetVersion(ref OSVERSIONINFOEXW versionInfo);
+
+        /// <summary>
+        /// Fills osInfo with the running Windows version (RtlGetVersion, which is not shimmed by the
+        /// manifest) and names the release; UNKNOWN when it can't be read.
+        /// </summary>
+        public static OS_TYPE GetOSVerEx(ref OSVERSIONINFOEXW osInfo)
+        {
+            osInfo.dwOSVersionInfoSize = Marshal.SizeOf(typeof(OSVERSIONINFOEXW));
+            if (RtlGetVersion(ref osInfo) != 0)
+                return OS_TYPE.UNKNOWN;
+
+            bool workstation = osInfo.wProductType == VER_NT_WORKSTATION;
+            switch (osInfo.dwMajorVersion)
+            {
+                case 5:
+                    return osInfo.dwMinorVersion == 0 ? OS_TYPE.WIN_2000 : osInfo.dwMinorVersion == 1 ? OS_TYPE.WIN_XP : OS_TYPE.WIN_2003;
+                case 6:
+                    switch (osInfo.dwMinorVersion)
+                    {
+                        case 0: return workstation ? OS_TYPE.WIN_VISTA : OS_TYPE.WIN_2008;
+                        case 1: return workstation ? OS_TYPE.WIN_7 : OS_TYPE.WIN_2008_R2;
+                        case 2: return workstation ? OS_TYPE.WIN_8 : OS_TYPE.WIN_2012;
+                        default: return workstation ? OS_TYPE.WIN_8_1 : OS_TYPE.WIN_2012_R2;
+                    }
+                default:
+                    if (osInfo.dwMajorVersion > 6)
+                        return workstation ? OS_TYPE.WIN_10 : OS_TYPE.WIN_SERVER_2016;
+                    return OS_TYPE.UNKNOWN;
+            }
+        }
+
+        [DllImport("user32.dll", EntryPoint = "PostMessageW")]
+        private static extern bool PostMessageNative(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam);
+
+        public static bool PostMessage(IntPtr hWnd, uint msg, int wParam, int lParam)
+        {
+            return PostMessageNative(hWnd, msg, (IntPtr)wParam, (IntPtr)lParam);
+        }
+
+        [DllImport("user32.dll", SetLastError = true)]
+        public static extern bool OpenClipboard(IntPtr hWndNewOwner);
+
+        [DllImport("user32.dll", SetLastError = true)]
+        public static extern bool EmptyClipboard();
+
+        [DllImport("user32.dll", SetLastError = true)]
+        public static extern bool CloseClipboard();
+
+        [DllImport("user32.dll", EntryPoint = "GetClipboardOwner")]
+        private static extern IntPtr GetClipboardOwnerNative();
+
+        /// <summary>
+        /// The handle of the window that owns the clipboard now (0 when none), as the int the
+        /// callers keep their window handles in.
+        /// </summary>
+        public static int GetClipboardOwner()
+        {
+            return (int)GetClipboardOwnerNative();
+        }
+
+        [DllImport("user32.dll", EntryPoint = "BringWindowToTop")]
+        private static extern bool BringWindowToTopNative(IntPtr hWnd);
+
+        /// <summary>
+        /// Brings the top-level window with this title to the top; false when there is none.
+        /// </summary>
+        public static bool BringWindowToTop(string windowTitle)
+        {
+            IntPtr hwnd = FindWindow(null, windowTitle);
+            return hwnd != IntPtr.Zero && BringWindowToTopNative(hwnd);
+        }
+
+        /// <summary>
+        /// The bounds, in screen pixels, of the monitor under the point (the nearest one).
+        /// </summary>
+        public static System.Windows.Rect GetMonitorRectFromPointer(int x, int y)
+        {
+            MONITORINFO mi = new MONITORINFO { cbSize = Marshal.SizeOf(typeof(MONITORINFO)) };
+            GetMonitorInfo(MonitorFromPoint(new W32Point(x, y), (uint)MonitorType.MONITOR_DEFAULTTONEAREST), ref mi);
+            return new System.Windows.Rect(mi.rcMonitor.Left, mi.rcMonitor.Top, mi.rcMonitor.Width, mi.rcMonitor.Height);
+        }
+    }
 }

@@ -259,7 +259,7 @@ namespace solmetix.ViewModel
         ImageUrl = imageUrl,
         LinkText = linkText,
         ButtonVisibility = linkStyle == NotificationLinkStyle.Button && string.IsNullOrEmpty(linkText) == false ? Visibility.Visible : Visibility.Collapsed,
-        TextStyleVisibility = linkStyle == NotificationLinkStyle.Link && string.IsNullOrEmpty(linkText) == false ? Visibility.Visible : Visibility.Collapsed,
+        TextStyleVisibility = linkStyle == NotificationLinkStyle.Text && string.IsNullOrEmpty(linkText) == false ? Visibility.Visible : Visibility.Collapsed,
         URL = linkUrl,
         IsRead = isRead
       };

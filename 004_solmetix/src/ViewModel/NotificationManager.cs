@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text.Json.Nodes;
 using System.Threading.Tasks;
 using solmetix.Log;
+using solmetix.Notifications;
 using solmetix.Utilities;
 
 namespace solmetix.Notifications
@@ -16,11 +17,22 @@ namespace solmetix.Notifications
         public NotificationMessageBase(JsonNode node) : base(node) { }
 
         public int KeyId => (int)GetInt64Value(_jsonNode?["key_id"]);
+        public int Id => (int)GetInt64Value(_jsonNode?["id"]);
+        public string Text => GetStringValue(_jsonNode?["text"], "");
+        public string ImageUrl => GetStringValue(_jsonNode?["image_url"], "");
+        public string LinkText => GetStringValue(_jsonNode?["link_text"], "");
+        public string LinkUrl => GetStringValue(_jsonNode?["link_url"], "");
+        public NotificationLinkStyle? LinkStyle => _jsonNode?["link_style"] == null ? (NotificationLinkStyle?)null : (NotificationLinkStyle)GetInt64Value(_jsonNode["link_style"]);
+        public NotificationCategory Category => (NotificationCategory)GetInt64Value(_jsonNode?["category"]);
+        /// <summary>
+        /// When the message was sent, in local time ("since": seconds since 1970, UTC).
+        /// </summary>
+        public DateTime SinceLocal => DateTimeOffset.FromUnixTimeSeconds(GetInt64Value(_jsonNode?["since"])).LocalDateTime;
         public NotificationKind Kind => (NotificationKind)GetInt64Value(_jsonNode?["kind"]);
         public NotificationPlacement Placement => (NotificationPlacement)GetInt64Value(_jsonNode?["placement"]);
         public string Title => GetStringValue(_jsonNode?["title"], "");
         public string Content => GetStringValue(_jsonNode?["content"], "");
-        public bool IsRead { get; set; }
+        public NotificationReadFlag Read { get; set; } = NotificationReadFlag.Unread;
     }
 
     public class NotificationMessage : NotificationMessageBase
@@ -76,12 +88,16 @@ namespace solmetix.ViewModel
             }
         }
 
-        public List<NotificationMessageBase> GetNotification(NotificationKind kind, NotificationPlacement placement)
+        /// <summary>
+        /// The messages of a kind and placement (Undefined: any), unread ones only if asked.
+        /// </summary>
+        public List<NotificationMessage> GetNotification(NotificationKind kind, NotificationPlacement placement, bool unreadOnly = false)
         {
             lock (_messages)
             {
-                return _messages.Where(m => (kind == NotificationKind.Undefined || m.Kind == kind) &&
-                                            (placement == NotificationPlacement.Undefined || m.Placement == placement)).ToList();
+                return _messages.OfType<NotificationMessage>().Where(m => (kind == NotificationKind.Undefined || m.Kind == kind) &&
+                                            (placement == NotificationPlacement.Undefined || m.Placement == placement) &&
+                                            (!unreadOnly || m.Read == NotificationReadFlag.Unread)).ToList();
             }
         }
 
@@ -95,12 +111,15 @@ namespace solmetix.ViewModel
             _coolDown[kind] = DateTime.Now.AddHours(1);
         }
 
-        public void OnUpdateMessageReadState(int keyId, int filter, NotificationPlacement placement)
+        /// <summary>
+        /// Marks a message (key 0: all) read, or, when clicked, marked as read by the user.
+        /// </summary>
+        public void OnUpdateMessageReadState(ulong keyId, int filter, NotificationPlacement placement, bool clicked = false)
         {
             lock (_messages)
             {
-                foreach (var m in _messages.Where(m => keyId == 0 || m.KeyId == keyId))
-                    m.IsRead = true;
+                foreach (var m in _messages.Where(m => keyId == 0 || (ulong)m.KeyId == keyId))
+                    m.Read = clicked ? NotificationReadFlag.MarkAsRead : NotificationReadFlag.Read;
             }
         }
     }
@@ -109,11 +128,61 @@ namespace solmetix.ViewModel
 namespace solmetix.ViewModel
 {
     /// <summary>
-    /// The banners shown on the notification tab.
+    /// The banner of the computer list: its messages shown one page at a time.
     /// </summary>
     public class BannerViewModel : CommunityToolkit.Mvvm.ComponentModel.ObservableObject
     {
-        public System.Collections.ObjectModel.ObservableCollection<BannerItemViewModel> Items { get; } =
+        public System.Collections.ObjectModel.ObservableCollection<BannerItemViewModel> SubPages { get; } =
             new System.Collections.ObjectModel.ObservableCollection<BannerItemViewModel>();
+
+        public CommunityToolkit.Mvvm.Input.RelayCommand<string> CommandAction { get; set; }
+
+        private int _pageNo = 0;
+        /// <summary>
+        /// The page shown, from 1; 0 while there is none.
+        /// </summary>
+        public int PageNo
+        {
+            get => _pageNo;
+            private set
+            {
+                SetProperty(ref _pageNo, value);
+                OnPropertyChanged(nameof(CurrentPage));
+            }
+        }
+
+        public BannerItemViewModel CurrentPage => PageNo > 0 && PageNo <= SubPages.Count ? SubPages[PageNo - 1] : null;
+
+        public ulong BannerID => (ulong)(CurrentPage?.ID ?? 0);
+
+        /// <summary>
+        /// The command of the current page's link ("OpenUrl``url").
+        /// </summary>
+        public string BannerLinkCommand => $"OpenUrl``{CurrentPage?.LinkUrl}";
+
+        public void ResetMessages()
+        {
+            SubPages.Clear();
+            PageNo = 0;
+        }
+
+        public void AddMessage(NotificationMessageBase ntf)
+        {
+            SubPages.Add(new BannerItemViewModel(ntf) { CommandAction = CommandAction });
+            if (PageNo == 0)
+                PageNo = 1;
+        }
+
+        /// <summary>
+        /// Shows the next (or previous) page, round; the new page number, 0 without pages.
+        /// </summary>
+        public int AdvancePage(bool forward)
+        {
+            if (SubPages.Count == 0)
+                return 0;
+            int n = PageNo + (forward ? 1 : -1);
+            PageNo = n > SubPages.Count ? 1 : (n < 1 ? SubPages.Count : n);
+            return PageNo;
+        }
     }
 }

@@ -319,13 +319,13 @@ namespace solmetix.ViewModel
         public bool ShowRemoteCursor { get => Get(nameof(ShowRemoteCursor), true); set => Set(nameof(ShowRemoteCursor), value); }
         public int ShowRemoteCursorAccount { get => Get(nameof(ShowRemoteCursorAccount) + "|" + Account, -1); set => Set(nameof(ShowRemoteCursorAccount) + "|" + Account, value); }
 
-        public string AutoRedirectDevices { get => Get(nameof(AutoRedirectDevices), string.Empty); set => Set(nameof(AutoRedirectDevices), value); }
         /// <summary>
-        /// The hardware ids of the USB devices to redirect by themselves, separated by ';'.
+        /// The hardware ids of the USB devices to redirect by themselves (stored separated by ';').
         /// </summary>
+        public List<string> AutoRedirectDevices => new List<string>(Get(nameof(AutoRedirectDevices), string.Empty).Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
         public void SwitchAutoRedirect(string hardwareId, bool isAuto)
         {
-            var ids = new List<string>(AutoRedirectDevices.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
+            var ids = AutoRedirectDevices;
             ids.Remove(hardwareId);
             if (isAuto)
                 ids.Add(hardwareId);
@@ -399,7 +399,7 @@ namespace solmetix.ViewModel
             return null;
         }
 
-        public void UpdateDimension(uint windowId, System.Windows.Rect restoredRect, System.Windows.Rect rect, uint flags, int priority, SessionTypeDefs type)
+        public void UpdateDimension(uint windowId, System.Windows.Rect restoredRect, System.Windows.Rect rect, uint flags, uint priority, SessionTypeDefs type)
         {
             if (!AllowUpdatingDimension)
                 return;

@@ -28,6 +28,19 @@ namespace solmetix.ViewModel
         public const string UIKEY_DRAGGING_WINDOW = "ASpecialKeyForDraggingWindow";
         public virtual string ModuleName { get {  return "TabBase"; } }
 
+        /// <summary>
+        /// The hub's replies about a tab, by their "Response" number: 0 the page is up, 2 property
+        /// values, 7 pause or resume the video, 13 and 14 the window minimized and restored.
+        /// </summary>
+        public enum UIResponse
+        {
+            RequestInitialize = 0,
+            ParsePropertyChange = 2,
+            PauseVideo = 7,
+            ActivateWindow = 13,
+            DeActivateWindow = 14,
+        }
+
         public ObservableCollection<IconElement> TabIconCollection { get; }
 
         public void InvalidateTabIcons()

@@ -87,6 +87,26 @@ namespace solmetix.ViewModel
 
 		public enum SidePaneTarget { ViewSettings, GearSettings }
 
+		/// <summary>
+		/// Separates the fields of a page command.
+		/// </summary>
+		public const string CmdSeparator = "``";
+
+		// Page commands the home task builds by name.
+		public const string LaunchSession = "LaunchSession";
+		public const string ClearOsc = "ClearOsc";
+
+		/// <summary>
+		/// The streamer actions of the gear menu, numbered as the restart modes of the cloud API
+		/// (ApiSrcActionRestartSrs.RestartMode).
+		/// </summary>
+		public enum SRC_ACTION_ID
+		{
+			ACTION_ID_SRS_RESTART = 1,
+			ACTION_ID_WAKE_NORMAL_REBOOT = 2,
+			ACTION_ID_WAKE_SAFEMODE_REBOOT = 3,
+		}
+
 		public enum SortingColumnIndex
 		{
 			Name,

@@ -28,6 +28,12 @@ namespace solmetix.ViewModel
         bool IsHome { get; set; }
         bool TerminateMeAfterClose { get; set; }
         bool PageLoaded { get; set; }
+        string AutomationId { get; set; }
+        int MinWinWidth { get; set; }
+        int MinWinHeight { get; set; }
+        Action TabClosedHandler { get; set; }
+        Action InvalidateVisualHandler { get; set; }
+        void SetIcon(TabIconId id, bool visible);
         bool SetPropValue(string name, string value);
         bool SetPropValue(string name, object value);
         bool BgCommandAction(string Action);
@@ -208,6 +214,9 @@ namespace solmetix.ViewModel
         uint MonitorIdx { get; set; }
         bool CloseIndependently { get; set; }
         System.Drawing.Size Resolution { get; set; }
+        IntPtr VideoHWnd { get; set; }
+        IntPtr VideoHWndSpare { get; set; }
+        string UIKey { get; set; }
     }
 
     /// <summary>

@@ -49,6 +49,9 @@ namespace solmetix.Common.ToolSession
                 public AuthTokens AuthenticationTokens => new AuthTokens(_jsonNode?["auth_tokens"]);
                 public int? TwoFAVerified => _jsonNode?["two_fa_verified"]?.GetValue<int>();
                 public int? IdleLogout => _jsonNode?["idle_logout"]?.GetValue<int>();
+                public string Name => GetStringValue(_jsonNode?["name"], "");
+                public string StbAlias => GetStringValue(_jsonNode?["stb_alias"], "");
+                public int? AuthMethod => _jsonNode?["auth_method"]?.GetValue<int>();
 
                 public class AuthTokens : JsonInfoExt
                 {
@@ -135,6 +138,24 @@ namespace solmetix.Common.ToolSession
                 public string Name => GetStringValue(_jsonNode?["name"], "");
                 public int? SrsType => _jsonNode?["srs_type"]?.GetValue<int>();
                 public int? OS => _jsonNode?["os"]?.GetValue<int>();
+                public string DevUUID => GetStringValue(_jsonNode?["dev_uuid"], "");
+                public string RdsUuid => GetStringValue(_jsonNode?["rds_uuid"], "");
+                public string HostName => GetStringValue(_jsonNode?["host_name"], "");
+                public string Version => GetStringValue(_jsonNode?["version"], "");
+                public string PublicIP => GetStringValue(_jsonNode?["public_ip"], "");
+                public string PrivateIP => GetStringValue(_jsonNode?["private_ip"], "");
+                public string CapabilityHex => GetStringValue(_jsonNode?["capability_hex"], "");
+                public BitFlags SrsCapabilityFlags
+                {
+                    get
+                    {
+                        var flags = new BitFlags(64);
+                        flags.FromHexString(CapabilityHex);
+                        return flags;
+                    }
+                }
+                public List<int> TagIds => ((_jsonNode?["tags"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
+                public List<int> ScheduleIds => ((_jsonNode?["schedules"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
             }
 
             public List<Tag> Tags => ((_jsonNode?["tags"] as JsonArray) ?? new JsonArray()).Select(n => new Tag(n)).ToList();
@@ -142,6 +163,25 @@ namespace solmetix.Common.ToolSession
             public OOBE Oobe => new OOBE(_jsonNode?["oobe"]);
             public List<SRServer> Servers => ((_jsonNode?["servers"] as JsonArray) ?? new JsonArray()).Select(n => new SRServer(n)).ToList();
             public int ServerCount => (_jsonNode?["servers"] as JsonArray)?.Count ?? 0;
+
+            public SRServer GetServer(string uuid) => Servers.FirstOrDefault(s => s.DevUUID == uuid);
+            public IEnumerable<SRServer> GetServerByRdsId(string rdsId) => Servers.Where(s => s.RdsUuid == rdsId);
+            public IEnumerable<SRServer> GetServerByScheduleId(int id) => Servers.Where(s => s.ScheduleIds.Contains(id));
+            public IEnumerable<SRServer> GetServerByTagId(int id) => Servers.Where(s => s.TagIds.Contains(id));
+
+            private int _nextIndex = 0;
+
+            /// <summary>
+            /// The next count servers of the list; restart begins again from the first.
+            /// </summary>
+            public IEnumerable<SRServer> GetStreamerInfo(int count, bool restart)
+            {
+                if (restart)
+                    _nextIndex = 0;
+                var page = Servers.Skip(_nextIndex).Take(count).ToList();
+                _nextIndex += page.Count;
+                return page;
+            }
         }
     }
 }

@@ -628,8 +628,8 @@ namespace solmetix.ViewModel
 
     public class IconMenuItem : ToolMenuItem
     {
-        private int _width = 32;
-        private int _height = 32;
+        private double _width = 32;
+        private double _height = 32;
         private string _functionDescription = string.Empty;
         private Thickness _imageMargin = new Thickness(1, 1, 1, 1);
 
@@ -639,13 +639,13 @@ namespace solmetix.ViewModel
             IconUri = icon;
             Title = title;
         }
-        public int Width
+        public double Width
         {
             get => _width;
             set => SetProperty(ref _width, value);
         }
 
-        public int Height
+        public double Height
         {
             get => _height;
             set => SetProperty(ref _height, value);
@@ -695,7 +695,7 @@ namespace solmetix.ViewModel
     {
         private ImageSource _contentIcon;
         private ImageSource _contentIcon2;
-        private int _height = 32;
+        private double _height = 32;
         private string _contentIconUri = string.Empty;
         private Thickness _imageMargin = new Thickness(1, 1, 1, 1);
         private int _imageWidth = 24;
@@ -714,7 +714,7 @@ namespace solmetix.ViewModel
             ToolTip = title;
         }
 
-        public int Height
+        public double Height
         {
             get => _height;
             set => SetProperty(ref _height, value);
@@ -806,8 +806,8 @@ namespace solmetix.ViewModel
     {
         private ImageSource _contentIcon;
         private bool _contentIconVisible;
-        private int _width = 24;
-        private int _height = 24;
+        private double _width = 24;
+        private double _height = 24;
         private int _diameter = 24;
         private string _abbreviation = string.Empty;
         private Color _textColor = Colors.White;
@@ -821,13 +821,13 @@ namespace solmetix.ViewModel
             Title = title;
         }
 
-        public int Width
+        public double Width
         {
             get => _width;
             set => SetProperty(ref _width, value);
         }
 
-        public int Height
+        public double Height
         {
             get => _height;
             set => SetProperty(ref _height, value);
@@ -932,8 +932,8 @@ namespace solmetix.ViewModel
     public class DrawIconAndText : ToolMenuItem
     {
         private Thickness _margin = new Thickness(0, 0, 4, 0);
-        private int _width = 24;
-        private int _height = 24;
+        private double _width = 24;
+        private double _height = 24;
         private string _functionDescription = string.Empty;
         private Thickness _imageMargin = new Thickness(1, 1, 1, 1);
         private bool _reserveSpace4NonCheckable = true;
@@ -944,7 +944,7 @@ namespace solmetix.ViewModel
         protected string _checkMarkUri = string.Empty;
         protected string _subItemUri = string.Empty;
         private double _TextWidth = 300;
-        public DrawIconAndText(string title, string icon)
+        public DrawIconAndText(string title, string icon = "")
         {
             Type = "DrawIconAndText";
             IconUri = icon;
@@ -959,13 +959,13 @@ namespace solmetix.ViewModel
             set => SetProperty(ref _margin, value);
         }
 
-        public int Width
+        public double Width
         {
             get => _width;
             set => SetProperty(ref _width, value);
         }
 
-        public int Height
+        public double Height
         {
             get => _height;
             set => SetProperty(ref _height, value);

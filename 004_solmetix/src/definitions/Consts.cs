@@ -487,5 +487,53 @@ namespace solmetix.definitions
         public const int MAX_KEYSTORKES_LENGTH = 80;
 
         public const string URL_SHARESCREEN_LINK = "https://share.vendor.example/";
+
+        /// <summary>
+        /// Separates the fields of a page command ("RestartStreamer``1``uuid").
+        /// </summary>
+        public const string SPLITTER = "``";
+        public const string CMD_STR_OPEN_URL = "OpenUrl";
+
+        // The parameters a modal message box hands to its button handlers: the two plain buttons
+        // as ModalMsgBox names them, the others by their own name.
+        public const string MB_PARAM_OK = "OK";
+        public const string MB_PARAM_CANCEL = "Cancel";
+        public const string MB_PARAM_QI_OK = "QI_OK";
+        public const string MB_PARAM_QI_RUN_DIAGNOSTIC_TOOL = "QI_RUN_DIAGNOSTIC_TOOL";
+        public const string MB_PARAM_QI_DO_NOT_SHOW_AGAIN = "QI_DO_NOT_SHOW_AGAIN";
+        public const string MB_PARAM_HIDE_CHAT_POPUP = "HIDE_CHAT_POPUP";
+        public const string MB_PARAM_CLOSE_WARNING_BAR = "CLOSE_WARNING_BAR";
+        public const string MB_PARAM_CLICK_WARNING_BAR = "CLICK_WARNING_BAR";
+        public const string MB_PARAM_ENTER_OSC_BY_CLIENT = "ENTER_OSC_BY_CLIENT";
+        public const string MB_PARAM_ENTER_OSC_BY_REMOTE = "ENTER_OSC_BY_REMOTE";
+        public const string MB_PARAM_PRINT_SCREEN_REMOTE = "PRINT_SCREEN_REMOTE";
+        public const string MB_PARAM_PRINT_SCREEN_LOCAL = "PRINT_SCREEN_LOCAL";
+        public const string MB_PARAM_SHOW_TOOLBAR = "SHOW_TOOLBAR";
+        public const string MB_PARAM_RS_CHAT_MSG_ENTER = "RS_CHAT_MSG_ENTER";
+        public const string MB_PARAM_FILE_OVERWRITTEN = "FILE_OVERWRITTEN";
+        public const string MB_PARAM_SKIP_FILE_OVERWRITTEN = "SKIP_FILE_OVERWRITTEN";
+        public const string MB_PARAM_CANCEL_FT = "CANCEL_FT";
+        public const string MB_PARAM_TRIAL_NOW = "TRIAL_NOW";
+        public const string MB_PARAM_TRIAL_CLOSE = "TRIAL_CLOSE";
+        public const string MB_PARAM_SOS_AR_TEXT_SEND = "SOS_AR_TEXT_SEND";
+        public const string MB_PARAM_RDP_FT_WARNING_MSG = "RDP_FT_WARNING_MSG";
+        public const string MB_PARAM_HIDE_CLIPBOARD_SYNC_ALERT = "HIDE_CLIPBOARD_SYNC_ALERT";
+
+        /// <summary>
+        /// The UI key of a modal message box shown as a tab.
+        /// </summary>
+        public const string MODAL_TAB_MODAL_MSG_BOX = "ModalTabModalMsgBox";
+
+        /// <summary>
+        /// What a streamer's portal account may do without asking for a password (bits of
+        /// Credential.ReqPwd); this build's numbers.
+        /// </summary>
+        [System.Flags]
+        public enum PORTAL_ACC_OPER : long
+        {
+            PORTAL_ACC_OPER_CONNECT = 1,
+            PORTAL_ACC_OPER_CHAT = 2,
+            PORTAL_ACC_OPER_VIEW = 4,
+        }
     }
 }

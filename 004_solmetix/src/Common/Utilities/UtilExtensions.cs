@@ -302,7 +302,7 @@ namespace common.Utilities
 		/// <param name="func"></param>
 		/// <param name="defaultValue"></param>
 		/// <returns></returns>
-		public static T TryFinding<T>(this List<T> list, Predicate<T> func, T defaultValue)
+		public static T TryFinding<T>(this List<T> list, Predicate<T> func, T defaultValue = default)
 		{
 			// Find returns default(T) when nothing matches. defaultValue is returned only when
 			// Find throws, for example on a null predicate.
@@ -324,7 +324,7 @@ namespace common.Utilities
 		/// <param name="func"></param>
 		/// <param name="defaultValue"></param>
 		/// <returns></returns>
-		public static T TryFinding<T>(this ObservableCollection<T> collection, Func<T, bool> func, T defaultValue)
+		public static T TryFinding<T>(this ObservableCollection<T> collection, Func<T, bool> func, T defaultValue = default)
 		{
 			try
 			{

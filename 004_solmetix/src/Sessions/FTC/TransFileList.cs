@@ -1,13 +1,15 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using solmetix.Common;
 
 namespace solmetix.Sessions.FTC
 {
     /// <summary>
-    /// The queue of a folder transfer from the remote file manager (FileListCloud): the chosen files
-    /// and folders of the source folder, then, folder by folder, what each holds. A folder goes
+    /// The queue of a folder transfer, from the remote file manager (FileListCloud, fm given) or from
+    /// this computer's disk (FileList, no fm): the chosen files and folders of the source folder,
+    /// then, folder by folder, what each holds. A folder goes
     /// through NewFolderCreating (made at the destination), PathChanging (the source enters it and
     /// its list is asked for) and, when its content is done, Finished. Each GetReqTransferFile gives
     /// the next step; the file manager's responses move the queue on.
@@ -147,7 +149,8 @@ namespace solmetix.Sessions.FTC
         }
 
         /// <summary>
-        /// The source entered the folder being transferred: its list is asked for.
+        /// The source entered the folder being transferred: its list is asked for (remote) or read
+        /// from the disk (local).
         /// </summary>
         public bool ProcPathChg(FileManagerParamBase param, bool isSrcFolder)
         {
@@ -160,10 +163,38 @@ namespace solmetix.Sessions.FTC
                     return false;
                 _dirStatus = FileTransferStatus.ListRequesting;
             }
+            if (_fm == null)
+                return UpdateSubList(ListLocalFolder(_pendingSrcPath));
             int colon = _pendingSrcPath.IndexOf(':');
             return colon >= 0
                 ? _fm.RequestList(_pendingSrcPath.Substring(0, colon + 1), _pendingSrcPath.Substring(colon + 1).TrimStart(SrcSlash))
                 : _fm.RequestList(_pendingSrcPath, "");
+        }
+
+        private static FileManagerParamFiles ListLocalFolder(string path)
+        {
+            FileManagerParamFiles files = new FileManagerParamFiles(null);
+            try
+            {
+                uint seq = 0;
+                DirectoryInfo dir = new DirectoryInfo(path + "\\");
+                foreach (FileSystemInfo item in dir.GetDirectories().Cast<FileSystemInfo>().Concat(dir.GetFiles()))
+                {
+                    files.FileList.Add(new FileManagerFile
+                    {
+                        Label = item.Name,
+                        Seq = ++seq,
+                        Attribute = (uint)item.Attributes,
+                        Size = (item as FileInfo)?.Length ?? 0,
+                        DateModified = Utilities.Time.FromDateTime(item.LastWriteTime),
+                    });
+                }
+            }
+            catch (Exception e) when (e is IOException || e is UnauthorizedAccessException)
+            {
+                files.FuncResult = ERROR_RESULT.ERROR_FM_PATH;
+            }
+            return files;
         }
 
         /// <summary>
