@@ -49,6 +49,11 @@ namespace solmetix
 
         public bool StandAloneWindow { get; private set; }
 
+        /// <summary>
+        /// Where the window is to appear (a saved placement); empty leaves the placement to WPF.
+        /// </summary>
+        public Rect ExpectedShowRect { get; set; } = Rect.Empty;
+
         public virtual ResizeMode StResizeMode
         {
             get => ResizeMode;
@@ -68,6 +73,13 @@ namespace solmetix
         private void OnSourceInitialized(object sender, EventArgs args)
         {
             SourceInitialized -= OnSourceInitialized;
+            if (!ExpectedShowRect.IsEmpty)
+            {
+                Left = ExpectedShowRect.Left;
+                Top = ExpectedShowRect.Top;
+                Width = ExpectedShowRect.Width;
+                Height = ExpectedShowRect.Height;
+            }
             HWND = new WindowInteropHelper(this).Handle;
             if (_bgTask == null)
                 return;

@@ -496,7 +496,7 @@ namespace solmetix.Flows
 
             // The flags start from the block-back-ref mask. Shutdown notification is always added,
             // and the cmpt2-compatible bit only for the PowerShell session type.
-            var uint64Val = new Utilities.BitFlags((uint)FeatureOp.FeatureMask.MASK_FEATURE_OP_BLOCK_BACK_REF);
+            var uint64Val = new Utilities.BitFlags((int)FeatureOp.FeatureMask.MASK_FEATURE_OP_BLOCK_BACK_REF);
 
             uint64Val.SetFlag((uint)FeatureOp.FeatureMask.BIT_FEATURE_OP_NOTIFY_SHUT_DOWN, true);
 

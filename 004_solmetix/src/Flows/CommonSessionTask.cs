@@ -18,7 +18,7 @@ namespace solmetix.Flows
     /// page callbacks. The listener methods that only a remote desktop uses (video, audio,
     /// microphone, camera, print) do nothing here.
     /// </summary>
-    public class CommonSessionTask : BgTask, ISessionCtrlListener, IDataBindingNotification
+    public partial class CommonSessionTask : BgTask, ISessionCtrlListener, IDataBindingNotification
     {
         public CommonSessionTask(App app = null) : base(app)
         {

@@ -110,11 +110,11 @@ namespace solmetix.Flows {
             // swapped for the streamer the mouse last left, when one is recorded.
             if (sessionType == SessionTypeDefs.WebView || ((sessionType == SessionTypeDefs.CmptV2PowerShellX64) && isWin8x))
             {
-                if (!string.IsNullOrEmpty(StreamerDetails.LastStreamerIdThatMouseLeft))
+                if (!string.IsNullOrEmpty(solmetix.ViewModel.StreamerDetails.LastStreamerIdThatMouseLeft))
                 {
-                    CLogger.LOG_INFO(ModuleName, "replace srs:{0} with {1}", srs, StreamerDetails.LastStreamerIdThatMouseLeft);
+                    CLogger.LOG_INFO(ModuleName, "replace srs:{0} with {1}", srs, solmetix.ViewModel.StreamerDetails.LastStreamerIdThatMouseLeft);
                     org_srs = srs;
-                    srs = StreamerDetails.LastStreamerIdThatMouseLeft;
+                    srs = solmetix.ViewModel.StreamerDetails.LastStreamerIdThatMouseLeft;
                 }
             }
             else if (sessionType == SessionTypeDefs.Max)

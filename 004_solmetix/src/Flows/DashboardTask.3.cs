@@ -142,7 +142,7 @@ namespace solmetix.Flows
             var rdsUuid = string.Empty;
             var deviceType = (int)DEV_TYPE.DEV_TYPE_WINDOWS;
             var serverType = 2;
-            IEnumerable<ToolSession.APIDataComputerList.ComputerListData.SRServer> streamerInfo = ClientDataObj.GetStreamerInfo(srsUuid, ClientData.TypeOfUniqueID.Device);
+            IEnumerable<solmetix.Common.ToolSession.APIDataComputerList.ComputerListData.SRServer> streamerInfo = ClientDataObj.GetStreamerInfo(srsUuid, ClientData.TypeOfUniqueID.Device);
             if (streamerInfo.Count() > 0)
             {
                 var server = streamerInfo.First();

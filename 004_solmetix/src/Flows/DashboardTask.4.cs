@@ -112,6 +112,7 @@ namespace solmetix.Flows
                         if (verifyData.Result == 20200) {
                             ResetTokenTimer(verifyData.Data.UserData.AuthenticationTokens);
                             ClientDataObj.VerifyData = verifyData.Data;
+                            LoginTaskInfoGotten.Set();
                             // A login tab that is not in the middle of a logon means this reply
                             // came from a background re-verify, so only the new access token is
                             // applied and the first-logon steps are skipped.

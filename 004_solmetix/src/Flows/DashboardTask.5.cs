@@ -162,7 +162,7 @@ namespace solmetix.Flows
                         Height = _loginWindow.Height,
                     };
                     if (Tabs.FindFirst(out TabLogin tabVM))
-                        UpdateDimension(tabVM, rcWin);
+                        UpdateDimension(tabVM, rcWin, 0);
 
                     _loginWindow.ShowInTaskbar = false;
                     _loginWindow.Hide();
@@ -201,7 +201,7 @@ namespace solmetix.Flows
             Tabs.IterateTabAndDo<ITabBase>((tabVM) =>
             {
                 if (tabVM is TabLogin)
-                    HandleTabClosed(Tabs[tabVM.UIKey]);
+                    HandleTabClosed(Tabs[tabVM.UIKey], null);
                 else
                     RequestUIClose(tabVM.UIKey);
             });
@@ -225,7 +225,7 @@ namespace solmetix.Flows
                         if (Tabs.FindFirst(out TabLogin tabVM))
                         {
                             Rect rcWin = new(oldX, oldY, _loginWindow.ActualWidth, _loginWindow.ActualHeight);
-                            UpdateDimension(tabVM, rcWin);
+                            UpdateDimension(tabVM, rcWin, 0);
                         }
                     }
                 });
@@ -284,7 +284,7 @@ namespace solmetix.Flows
                             // The localized premium-tool name is the fallback when the uuid has no
                             // streamer info. Otherwise the first streamer's name is used.
                             string name = Properties.Resources.IDS_PREMIUM_TOOL;
-                            var streamers = ClientDataObj.GetStreamerInfo(uuid);
+                            var streamers = ClientDataObj.GetStreamerInfo(uuid, ClientData.TypeOfUniqueID.Device);
                             if (streamers.Count() > 0)
                             {
                                 name = streamers.First().Name;
@@ -685,7 +685,7 @@ namespace solmetix.Flows
                     {
                         var home = TryGetHomePage();
                         ShowModalMessageBox(Properties.Resources.IDS_CANNOT_CONNECT_HEADER,
-                            msg, ModalMsgBoxType.Common, parentTab: home);
+                            msg, ModalMsgBoxType.Common, tabBase: home);
                         // Brings the home window forward so the message box is not left behind
                         // other windows.
                         RequestSetWindowState(home?.UIKey, WinState.BringToFront);

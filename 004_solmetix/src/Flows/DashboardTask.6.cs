@@ -1,3 +1,4 @@
+using SRWebview.Prefrence;
 using common;
 using common.Utilities;
 using Microsoft.Web.WebView2.Wpf;
@@ -333,7 +334,7 @@ namespace solmetix.Flows
 
                                     // kids in streamer group info are unknown
                                     // so the streamer group expanded state won't be restored
-                                    StreamerDetails.StreamerGroupExpandState.Clear();
+                                    solmetix.ViewModel.StreamerDetails.StreamerGroupExpandState.Clear();
 
                                     // The flag is cleared and the timers are killed before
                                     // DoLogout, so no timer handler runs against a session that is
@@ -438,7 +439,7 @@ namespace solmetix.Flows
 
             if (Tabs.FindFirst<TabComputerList>(out var tabCL))
             {
-                var streamers = tabCL.VirtualStreamerCollection.GetStreamerInfo(srsUuid);
+                var streamers = tabCL.VirtualStreamerCollection.GetStreamerInfo(srsUuid, ClientData.TypeOfUniqueID.Device);
                 // SrsType 7 marks an SSH computer, so it defaults to an SSH session. Unknown ids
                 // stay Remote.
                 if (streamers.Count() > 0 && streamers.First().SrsType == 7)
@@ -544,7 +545,7 @@ namespace solmetix.Flows
 
                 CLogger.LOG_INFO(ModuleName, "[Shortcut] srs uuid:{0}, session:{1}, ext:{2}", streaming.DevUUID, (int)sessionType, ext);
                 // The last hovered streamer id is cleared before launch.
-                StreamerDetails.LastStreamerIdThatMouseLeft = string.Empty;
+                solmetix.ViewModel.StreamerDetails.LastStreamerIdThatMouseLeft = string.Empty;
                 tabHome?.CommandAction.Execute(content);
             }
             else
@@ -811,7 +812,7 @@ namespace solmetix.Flows
                 }
                 // tc comes from FindFirst, and the streamer found here is the one passed to
                 // RemoveStreamer after the backend confirms the delete.
-                var streamDetails = tc.VirtualStreamerCollection.GetStreamerInfo(srsUuid);
+                var streamDetails = tc.VirtualStreamerCollection.GetStreamerInfo(srsUuid, ClientData.TypeOfUniqueID.Device);
                 StreamerDetails sd = null;
                 if (streamDetails.Count() > 0)
                 {

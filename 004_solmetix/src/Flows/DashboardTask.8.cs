@@ -123,7 +123,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
                     {
                             new("OK", OnCallback_ModifyGroupName),
                             new("Cancel", OnCallback_GenerallyModalMessageCancel)
-                    }, vm: ti?.ViewModel);
+                    }, tabBase: ti?.ViewModel);
                 break;
             case TagOp.Delete:
                 // Delete shows the old name in the confirmation text. Nothing is removed until OK
@@ -133,7 +133,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
                     {
                                 new("OK", OnCallback_DeleteGroupOp),
                                 new("Cancel", OnCallback_GenerallyModalMessageCancel)
-                    }, vm: ti?.ViewModel);
+                    }, tabBase: ti?.ViewModel);
                 break;
             case TagOp.Create:
                 ShowModalMessageBox(Resources.IDS_GROUP_EDIT_CREATE_TTL, Resources.IDS_GROUP_EDIT_DESC, 
@@ -142,7 +142,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
                     {
                             new("OK", OnCallback_CreateGroupOp),
                             new("Cancel", OnCallback_GenerallyModalMessageCancel)
-                    }, vm: ti?.ViewModel);
+                    }, tabBase: ti?.ViewModel);
                 break;
             default:
                 CLogger.LOG_ERR(ModuleName, " error, group op:{0}", op);

@@ -1,3 +1,4 @@
+using solmetix.Components;
 using System;
 using System.Collections.Generic;
 using System.Globalization;

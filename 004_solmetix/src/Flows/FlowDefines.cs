@@ -204,3 +204,239 @@ namespace solmetix.ViewModel
         TEXT_CHAT_UI = 1,
     }
 }
+
+namespace solmetix.Flows
+{
+    // Bits of the permission and capability flags the session code tests (ClientFlags' BitFlags);
+    // the bit numbers are this build's own.
+    public static class AGGREGATE_PERMISSION_TYPE
+    {
+        public const uint PERMSSION_BIT_REMOTECONTROL_POSSIBLE = 24;
+        public const uint PHASE1_PERMSSION_BIT_CB_R2L = 25;
+    }
+
+    public static class AccessPermission
+    {
+        public const uint EnableSessionRecording = 20;
+    }
+
+    public static class Siflags
+    {
+        public const uint SF_CLIP_CP_UP = AggregatePermission.ClipboardSyncUp;
+    }
+
+    public static class CloudCapability
+    {
+        public const uint ANDROID_SOS = 40;
+    }
+
+    public static class FCAP
+    {
+        public const uint SESSION_NOTES = 41;
+    }
+
+    /// <summary>
+    /// Bits of ClientFlags.InSessionStatusFlagObj.
+    /// </summary>
+    public static class SIF
+    {
+        public const uint OVERRIDE_KEYBOARD_KEYS = 44;
+        public const uint ALLOW_USER_TO_ENABLE_PROMO = 45;
+    }
+
+    public enum AuthMethodType
+    {
+        Password = 1,
+        SSO = 2,
+        SSO_2FA = 3,
+    }
+
+    public enum BE_Pre_Connect_Response
+    {
+        BE_APREQUEST_RECV_PARAMETER = 1,
+    }
+
+    public enum COMMAND_WPARAM : byte
+    {
+        FRAMEREPLAY = 0x20,
+    }
+
+    public enum VIDEO_FPS_TYPE : uint
+    {
+        VIDEO_FPS_LOW = 0,
+        VIDEO_FPS_MID = 1,
+        VIDEO_FPS_HIGH = 2,
+    }
+
+    public enum DATA_CH_TYPE : uint
+    {
+        DATA_CH_FTC = 1,
+    }
+
+    public static class PluginMsg
+    {
+        public const ushort INPUT_DISPATCHER_ID = 1;
+    }
+
+    public enum SRC_IPC_REQUEST : uint
+    {
+        NotifyVoiceCall = 40,
+    }
+
+    public enum TimerSn
+    {
+        TSN_START_PERFORMANCE_LOG = 6,  // TimerId.StartVideoPerformanceLog
+    }
+
+    public enum SessionVideoProfileCode : uint
+    {
+        QualityPolicy = 0x10,
+    }
+
+    /// <summary>
+    /// Requests a web-view page sends its task.
+    /// </summary>
+    public enum WebViewReqMsgId
+    {
+        SWITCH_SYSTEM_TOOL = 1,
+    }
+
+    public enum ErrorCodes
+    {
+        ERR_CMPT_V1_OS_NOT_SUPPORTED = -2500,
+    }
+
+    public enum FeatureDataFlag
+    {
+        ClicksOffPrimaryScreen = 1,
+    }
+
+    /// <summary>
+    /// Command names the home task builds with nameof.
+    /// </summary>
+    public static class BaseCommandName
+    {
+        public const string OpenUrl = "OpenUrl";
+    }
+
+    public static class DevCommand
+    {
+        public const string LaunchSession = "LaunchSession";
+    }
+}
+
+namespace solmetix.ViewModel
+{
+    /// <summary>
+    /// Result codes of the run-task (script task) API.
+    /// </summary>
+    public enum APIErrorCode
+    {
+        RS_RESULT_OK = 20200,
+        RS_SCHEDULED_ACTION_UNAVAILABLE = 40401,
+        RS_RESULT_TRIGGER_SCRIPT_FAILED = 40402,
+        RS_RESULT_AUTHORITY_INVALID = 40403,
+    }
+
+    public enum WindowCloseReason
+    {
+        None,
+        ClosingRequest,
+    }
+}
+
+namespace solmetix.Flows
+{
+    /// <summary>
+    /// Cloud capability bits (GetCapDef: bit numbers of LoginInformation.CloudCapabilityObj) and the
+    /// feature bits a file-transfer session tells the streamer (GetZTACapDef, a mask).
+    /// </summary>
+    public static class CloudServiceApi
+    {
+        public enum GetCapDef : uint
+        {
+            CloudServiceCap_SupportSessionDiagnostic = 42,
+        }
+
+        [Flags]
+        public enum GetZTACapDef : uint
+        {
+            ZTACapSessionShownFlags_FileMgr = 0x01,
+            ZTACapSessionShownFlags_SessionDiagTool = 0x02,
+            ShareCommand_FeatureSessionPermEnabled = 0x04,
+            ShareCommand_SupportRestrictOSAdmin = 0x08,
+            ShareCommand_ClientSupportKVMSwitch = 0x10,
+        }
+    }
+
+    /// <summary>
+    /// Which parts of a frame's timing the video performance log holds.
+    /// </summary>
+    [Flags]
+    public enum VideoLog : byte
+    {
+        CAPTURE = 0x01,
+        DECODE = 0x02,
+        RRT = 0x04,
+    }
+
+    public partial class CommonSessionTask
+    {
+        /// <summary>
+        /// Set while a session reconnects after its connection broke.
+        /// </summary>
+        protected bool IsReconnecting { get; set; } = false;
+    }
+}
+
+namespace solmetix.ViewModel
+{
+    public static class Protocol
+    {
+        /// <summary>
+        /// The frame rates a session offers, by their value.
+        /// </summary>
+        public enum FrameRateSupport
+        {
+            FPS8 = 8,
+            FPS15 = 15,
+            FPS30 = 30,
+            FPS60 = 60,
+            FPS240 = 240,
+        }
+    }
+}
+
+namespace solmetix.URIOperation
+{
+    public static class SrvMgr
+    {
+        /// <summary>
+        /// A computer's platform, on DEV_TYPE's numbers.
+        /// </summary>
+        public enum DevType : uint
+        {
+            Win = solmetix.Iris.DEV_TYPE.DEV_TYPE_WINDOWS,
+            Mac = solmetix.Iris.DEV_TYPE.DEV_TYPE_MAC,
+            Linux = solmetix.Iris.DEV_TYPE.DEV_TYPE_LINUX,
+            Android = solmetix.Iris.DEV_TYPE.DEV_TYPE_ANDROID,
+        }
+    }
+}
+
+namespace solmetix.Flows
+{
+    /// <summary>
+    /// The feature bits a command-prompt session asks the streamer for (the session JSON's
+    /// "featureOp"); this build's bit numbers.
+    /// </summary>
+    public static class FeatureOp
+    {
+        public enum FeatureMask : uint
+        {
+            MASK_FEATURE_OP_BLOCK_BACK_REF = 0,
+            BIT_FEATURE_OP_NOTIFY_SHUT_DOWN = 1,
+            BIT_FEATURE_OP_CMPT2_COMPATIBLE = 2,
+        }
+    }
+}

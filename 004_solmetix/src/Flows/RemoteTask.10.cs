@@ -128,7 +128,7 @@ namespace solmetix.Flows
                     break;
 
                 case Consts.MB_PARAM_QI_RUN_DIAGNOSTIC_TOOL:
-                    RunDiagnosticTool(SessionDataModel.BaseSetting.SrsUUID);
+                    RequestRunDiagnostic();
                     break;
 
                 case Consts.MB_PARAM_ENTER_OSC_BY_CLIENT:
@@ -281,9 +281,9 @@ namespace solmetix.Flows
 
                         Task.Run(() =>
                         {
-                            // startTrial blocks, so it runs off the UI thread. Every later change
-                            // to the view model goes through the Dispatcher.
-                            var ret = IrisAPI.startTrial(SessionDataModel.BaseSetting.LoginInformation);
+                            // The trial request (UpgradeTrial) blocks, so it runs off the UI thread.
+                            // Every later change to the view model goes through the Dispatcher.
+                            var ret = UpgradeTrial(SessionDataModel.TeamId.ToString()) == (int)ServerResponseCode.BE_SUCCESS;
 
                             Action ModalMessageBoxClear = () =>
                             {
@@ -297,7 +297,8 @@ namespace solmetix.Flows
                                 CurrentApp.Dispatcher.Invoke(() =>
                                 {
                                     ModalMessageBoxClear();
-                                    SessionDataModel.TeamFeaturesInfo.Privilage = TeamPrivilege.TRIAL;
+                                    // The team's trial features come with its next feature list.
+                                    CLogger.LOG_INFO(ModuleName, "[TrialNow] trial started");
                                 });
                             }
                             else
@@ -306,9 +307,9 @@ namespace solmetix.Flows
                                 {
                                     ModalMessageBoxClear();
                                     mmbVM.InnerErrorMsgVisibility = System.Windows.Visibility.Visible;
-                                    // Uses the last logged network line as the error text, and
-                                    // falls back to the generic trial message when that is empty.
-                                    mmbVM.InnerErrorMsg = CLogger.GetLastLoggedLineInCategory(nameof(CLogger.CATEGORY.NET));
+                                    // The backend's reason is not kept, so the generic trial message
+                                    // is shown.
+                                    mmbVM.InnerErrorMsg = "";
 
                                     if (mmbVM.InnerErrorMsg == "")
                                     {
@@ -361,7 +362,7 @@ namespace solmetix.Flows
         {
             // The reboot and switch-user menu items apply only to SOS sessions. Other session
             // types leave the menus alone.
-            if (SessionDataModel.BaseSetting.SrsType != Constants.SRS_TYPE_SOS)
+            if (!SessionDataModel.BaseSetting.IsSos)
             {
                 return;
             }

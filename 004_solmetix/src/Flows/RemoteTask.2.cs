@@ -612,7 +612,7 @@ namespace solmetix.Flows
                         _reconnecting = true;
                         // A visible quality warning bar is closed and reported with the
                         // disconnected reason.
-                        if (_sessionDataModel.Preference.QualityIndicatorSettings.State != QUALITY_INDICATOR_STATE.OFF)
+                        if (_sessionDataModel.Preference.QualityIndicatorSettings.State != WarningBarState.Off)
                         {
                             NotifyWarningbarChanged(WarningBarState.Off);
                             _sessionCtrl.SendKibanaReportQualityIndicator(BenchmarkObj.AvgLastBadPingDuration, BenchmarkObj.WifiSignal, KIBANA_QUALITY_INDICATOR_WARNINGBAR_CLOSE_REASON.DISCONNECTED);

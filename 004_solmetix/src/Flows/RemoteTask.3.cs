@@ -94,23 +94,23 @@ namespace solmetix.Flows
 
                                         string title = Resources.IDS_MSG_DISABLE_VIEW_ONLY_TTL;
 
-                                        string msg = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
+                                        string msgText = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
                                             Resources.IDS_TOOLBAR_VIEW_ONLY_PEN);
                                         // The message names the laser pointer only for that
                                         // status. Every other positive status is reported as the
                                         // pen.
                                         if (annotationStatus == ViewOnlyAnnoStatus.LaserPointer)
                                         {
-                                            msg = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
+                                            msgText = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
                                                 Resources.IDS_TOOLBAR_VIEW_ONLY_LASER_POINTER);
                                         }
                                         else
                                         {
-                                            msg = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
+                                            msgText = string.Format(Resources.IDS_MSG_DISABLE_VIEW_ONLY_ANNOTATION_WHEN_UNAVAILABLE,
                                             Resources.IDS_TOOLBAR_VIEW_ONLY_PEN);
                                         }
 
-                                        ShowModalMessageBox(title, msg);
+                                        ShowModalMessageBox(title, msgText);
                                     }
                                 }
                                 else
@@ -768,7 +768,7 @@ namespace solmetix.Flows
                 $"OnReceiveAudioSample - sample:{format.sample} bitspersample:{format.bitspersample} framesize:{format.framesize}");
             // The player is built from the first reported format. Audio received before that is
             // not kept.
-            InitAudioPlayer(format);
+            InitAudioPlayer(format, null);
         }
     }
 }

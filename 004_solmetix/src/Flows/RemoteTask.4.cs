@@ -256,7 +256,7 @@ namespace solmetix.Flows
             byte[] sendBytes = Encoding.UTF8.GetBytes(clipboardData.ToJsonString());
 
             TcpPacketHeader tcpHeader = new TcpPacketHeader();
-            tcpHeader.packetType = (uint)TcpPacketType.PACKET_TYPE_CB2;
+            tcpHeader.packetType = (byte)solmetix.Sessions.TCP_PACKET_TYPE.TCP_PACKET_TYPE_DATA;
             // The header buffer is sized from the marshalled struct, so it follows any change to
             // the TcpPacketHeader layout.
             byte[] header = new byte[Marshal.SizeOf(typeof(TcpPacketHeader))];

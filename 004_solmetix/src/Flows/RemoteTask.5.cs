@@ -405,7 +405,7 @@ namespace solmetix.Flows
             _sessionDataModel.BaseSetting.SrsDevType = credential.OS;
             OSCredential cred = _sessionDataModel.Preference.GetOSCredential();
             bool usingHistory = false;
-            bool isSOS = _sessionDataModel.BaseSetting.SrsType == (uint)WORKING_TYPE.SOS_SESSION;
+            bool isSOS = _sessionDataModel.BaseSetting.IsSos;
             // User case check
             if (credential.OS == DEV_TYPE.DEV_TYPE_VNC)
             {
@@ -652,7 +652,7 @@ namespace solmetix.Flows
             ResetRemoteMicState();
             SessionEnvData env;
             _sessionDataModel.OutputSessionEnvData(out env);
-            env.NewWindowForSession = Utils.CurrentApp.NewWindowForSession;
+            env.NewWindowForSession = CurrentApp.NewWindowForSession;
 
             _sessionCtrl = new SessionCtrl(_sessionDataModel.BaseSetting.SrsUUID, env, this);
             _sessionCtrl.ConnectServer();
@@ -706,7 +706,7 @@ namespace solmetix.Flows
 
             // While annotation is allowed, only left-button down, up and mouse move pass, mapped
             // to their annotation-pen types; everything else is dropped.
-            if (_sessionDataModel.GetAnnotationStatus(true) > AnnotationStatus.Prohibited)
+            if (_sessionDataModel.GetAnnotationStatus(true) > ViewOnlyAnnoStatus.Off)
             {
                 bool isSOSiOS = _sessionDataModel.BaseSetting.IsSos &&
                                 _sessionDataModel.BaseSetting.SrsDevType == DEV_TYPE.DEV_TYPE_IPHONE;

@@ -697,7 +697,7 @@ namespace solmetix.Flows
             bool ShowUltraHigh = false;
             bool ShowTubo = false;
 
-            bool isSosSession = _sessionDataModel.BaseSetting.SrsType == (int)SessionTypeCode.ST_SOS;
+            bool isSosSession = _sessionDataModel.BaseSetting.IsSos;
 
             if (_sessionCtrl.IsRelayConnection())
             {
@@ -745,12 +745,12 @@ namespace solmetix.Flows
 
             // Trial availability can show Ultra and Turbo even when the relay or team rules above
             // hid them.
-            if (_sessionDataModel.GetTrialFeatures()[TrialFeatures.iTrialUltraFPS] == SessionDataModel.TrialType.ShowTrial)
+            if (_sessionDataModel.GetTrialFeatures()[(int)SessionDataModel.TrialFeatureType.VideoUltraHighFPS] == SessionDataModel.TrialType.ShowTrial)
             {
                 ShowUltraHigh = true;
             }
 
-            if (_sessionDataModel.GetTrialFeatures()[TrialFeatures.iTrialFpsTurbo] == SessionDataModel.TrialType.ShowTrial)
+            if (_sessionDataModel.GetTrialFeatures()[(int)SessionDataModel.TrialFeatureType.VideoTurbo240FPS] == SessionDataModel.TrialType.ShowTrial)
             {
                 ShowTubo = true;
             }
@@ -857,7 +857,7 @@ namespace solmetix.Flows
 
             if (_sessionCtrl != null && _sessionCtrl.GetStreamerInfo(out StreamerInfo streamerInfo))
             {
-                if (_sessionDataModel.BaseSetting.SrsType == (int)SessionTypeCode.ST_SOS &&
+                if (_sessionDataModel.BaseSetting.IsSos &&
                     streamerInfo.Info.Extra_Info?.OS == DEV_TYPE.DEV_TYPE_WINDOWS)
                 {
                     ShowModalMessageBox(Resources.IDS_TOOLBAR_ACT_BLANK_SCREEN, Resources.IDS_TOOLBAR_MSG_BS_NOT_SUPPORT_SOS, ModalMsgBoxType.Common);

@@ -48,7 +48,7 @@ namespace solmetix.Flows
                     string messageText = string.Format(StringSources.IDS_TOOLBAR_MSG_UPGRADE_SRS_FMT, Resources.IDS_TOOLBAR_ACT_LOCK_KM);
                     ShowModalMessageBox(Resources.IDS_TOOLBAR_ACT_LOCK_KM, messageText);
                 }
-                else if (_sessionDataModel.BaseSetting.SrsType == (int)SrsTypeCode.IrisSOS &&
+                else if (_sessionDataModel.BaseSetting.IsSos &&
                          _sessionDataModel.BaseSetting.IsSOSPrivileged == false)
                 {
                     ShowModalMessageBox(Resources.IDS_MSG_LOCK_KB_MOUSE_AS_ADMIN_CAP, Resources.IDS_MSG_LOCK_KB_MOUSE_AS_ADMIN_TXT);
@@ -492,7 +492,7 @@ namespace solmetix.Flows
                             }
                         }
 
-                        bool iamIS = _sessionDataModel.BaseSetting.SrsType == (int)SrsTypeCode.IrisSOS;
+                        bool iamIS = _sessionDataModel.BaseSetting.IsSos;
 
                         switch (monID)
                         {

@@ -51,7 +51,7 @@ namespace solmetix.Flows
             var trialFeatures = _sessionDataModel.GetTrialFeatures();
             // The one-trial case for this menu skips the policy bit check below, but it also turns
             // off the YUV444 choice.
-            bool isOneTrialOfVo420 = (trialFeatures[(int)TrialFeatureId.SettingMenuQuality] == TrialType.ShowTrial);
+            bool isOneTrialOfVo420 = (trialFeatures[(int)SessionDataModel.TrialFeatureType.VideoBestQuality444] == SessionDataModel.TrialType.ShowTrial);
 
             if ((_sessionDataModel.GetVideoProfile(TeamTypeCode.Max) & (uint)SessionVideoProfileCode.QualityPolicy) == 0 &&
                 !isOneTrialOfVo420)
@@ -722,9 +722,9 @@ namespace solmetix.Flows
             }
 
             if (tabBase is TabFileTransfer)
-                SetTabIcon(tabBase.UIKey, TabIconId.SessionFile);
+                SetTabIcon(tabBase.UIKey, TabIconId.SessionFile, true);
             else
-                SetTabIcon(tabBase.UIKey, TabIconId.SessionRemote);
+                SetTabIcon(tabBase.UIKey, TabIconId.SessionRemote, true);
 
             UpdateTabTitle(tabBase);
 

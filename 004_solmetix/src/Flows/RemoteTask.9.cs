@@ -143,7 +143,7 @@ namespace solmetix.Flows
             // The team features decide the mic status. With no features info the status is
             // NO_SUBSCRIPT. When a remote mic is supported for the Max team type it is
             // NOT_SUPPORT, and in every other case NO_SUBSCRIPT.
-            bool isMacSos = _sessionDataModel.BaseSetting.SrsType == CommonDefinitions.SrsType.MacSOS;
+            bool isMacSos = _sessionDataModel.BaseSetting.IsSos && _sessionDataModel.BaseSetting.SrsDevType == DEV_TYPE.DEV_TYPE_MAC;
             if (_sessionDataModel.TeamFeaturesInfo == null)
             {
                 _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.NO_SUBSCRIPT;
@@ -177,7 +177,7 @@ namespace solmetix.Flows
                 _isRemoteMicDisableByAdmin = true;
             }
 
-            Tabs.IterateTabAndDo((tabVM)=>{
+            Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
                 tabVM.UpdateRemoteMicUI(_remoteMicStatus, _remoteMicMgr?.Mute);
                 return;
             });
@@ -188,8 +188,8 @@ namespace solmetix.Flows
             // existing manager, starting only unmutes it.
             if (_remoteMicMgr == null)
             {
-                ErrorCode ret = _sessionCtrl.EnableRemoteMic();
-                if (ret != ErrorCode.SESSION_CONNECTED_SUCCESS)
+                ERROR_RESULT ret = _sessionCtrl.EnableRemoteMic();
+                if (ret != ERROR_RESULT.ERROR_SUCCESS)
                 {
                     _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.INIT_FAIL;
                 }
@@ -310,7 +310,7 @@ namespace solmetix.Flows
             {
                 // The USB remote operation must be ready or must start successfully before the
                 // camera init is sent.
-                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP) || _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP) == ErrorCode.SESSION_CONNECTED_SUCCESS)
+                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP) || _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP) == ERROR_RESULT.ERROR_SUCCESS)
                 {
                     if (_sessionCtrl != null)
                     {
@@ -342,7 +342,7 @@ namespace solmetix.Flows
  
         private void UpdateRemoteCameraUI()
         {
-            Tabs.IterateTabAndDo((tabVM) =>
+            Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
             {
                 // With no camera manager, every tab shows the camera as not supported and not
                 // capturing.
@@ -403,7 +403,7 @@ namespace solmetix.Flows
             {
                 Application.Current.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    Tabs.IterateTabAndDo((tr)=> {
+                    Tabs.IterateTabAndDo<TabRemote>((tr)=> {
                         tr.ShowVoiceCallView = System.Windows.Visibility.Visible;
                         tr.VoiceCallTips = "Hide Voice Call Panel";
                         return;
@@ -475,7 +475,7 @@ namespace solmetix.Flows
 
             Application.Current.Dispatcher.BeginInvoke(new Action(() =>
             {
-                Tabs.IterateTabAndDo((tr) =>
+                Tabs.IterateTabAndDo<TabRemote>((tr) =>
                 {
                     tr.VoiceCallDuration = "00:00:00";
                     tr.ShowVoiceCallView = System.Windows.Visibility.Visible;
@@ -505,7 +505,7 @@ namespace solmetix.Flows
             // the stop flag is set or the manager is cleared.
             _voiceCallTimer = new Thread(VoiceCallDurationTimer);
             _voiceCallTimer.Start();
-            Tabs.IterateTabAndDo((tabVM)=>{
+            Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
                 UpdateTabTips(tabVM);
                 return;
             });
@@ -541,7 +541,7 @@ namespace solmetix.Flows
             _voiceChatMgr = null;
 
             //will render the button's background
-            Tabs.IterateTabAndDo((tabVM) =>
+            Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
             {
                 tabVM.ShowVoiceCallView = System.Windows.Visibility.Collapsed;
                 tabVM.ShowVoiceCallIcon = System.Windows.Visibility.Collapsed;
@@ -559,7 +559,7 @@ namespace solmetix.Flows
             }
 
             _voiceChatMgr.SetState(IRISCommand.VOICE_CHAT_EVENT.ANSWER);
-            Tabs.IterateTabAndDo((tabVM)=>{
+            Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
                 tabVM.VoiceCallStatus = Properties.Resources.IDS_VOICECALL_BUSY;
                 tabVM.IsVoiceCallAudioEnabled = _voiceChatMgr.IsEnablePlayer();
                 tabVM.IsVoiceCallMicEnabled = _voiceChatMgr.IsEnableSource();
@@ -571,7 +571,7 @@ namespace solmetix.Flows
         {
             Application.Current.Dispatcher.BeginInvoke(new Action(() =>
             {
-                Tabs.IterateTabAndDo((tabVM) =>
+                Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                 {
                     tabVM.IsVoiceCallSrsMicMute = (state == IRISCommand.VOICE_CHAT_MIC_STATE.MUTE);
                     return;
@@ -591,7 +591,7 @@ namespace solmetix.Flows
                 _sessionCtrl.SendVoiceChatEvent(IRISCommand.VOICE_CHAT_EVENT.MIC_STATE, (uint)(_voiceChatMgr.IsSourceMute() ? 0:1));
                 Application.Current.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    Tabs.IterateTabAndDo((tabVM) =>
+                    Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                     {
                         tabVM.IsVoiceCallMicMute = _voiceChatMgr.IsSourceMute();
                         return;
@@ -608,7 +608,7 @@ namespace solmetix.Flows
                 
                 Application.Current.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    Tabs.IterateTabAndDo((tabVM) =>
+                    Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                     {
                         tabVM.IsVoiceCallAudioMute = _voiceChatMgr.IsPlayerMute();
                         return;
@@ -634,7 +634,7 @@ namespace solmetix.Flows
         {
             Application.Current.Dispatcher.BeginInvoke(new Action(() =>
             {
-                Tabs.IterateTabAndDo((tabVM) =>
+                Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                 {
                     tabVM.UpdateVoiceCallUI(_remoteMicStatus, false, status);
                     return;
@@ -646,7 +646,7 @@ namespace solmetix.Flows
         {
             Application.Current.Dispatcher.BeginInvoke(new Action(() =>
             {
-                Tabs.IterateTabAndDo((tr) =>
+                Tabs.IterateTabAndDo<TabRemote>((tr) =>
                 {
                     // Controls are refreshed only on tabs that show an answered call with the
                     // panel open.
@@ -705,7 +705,7 @@ namespace solmetix.Flows
                 // the WPF dispatcher so they change on the UI thread.
                 Application.Current.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    Tabs.IterateTabAndDo((tabVM) =>
+                    Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                     {
                         //format time span
                         var text = $"{_voiceCallTimeSpan.Hours:00}:{_voiceCallTimeSpan.Minutes:00}:{_voiceCallTimeSpan.Seconds:00}";
@@ -740,9 +740,9 @@ namespace solmetix.Flows
             {
                 return;
             }
-            Tabs.IterateTabAndDo((tabVM)=>{
-                // An Unknown state hides the network quality indicator. Any other state shows it.
-                if (state == WarningBarState.Unknown)
+            Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
+                // The Off state hides the network quality indicator. Any other state shows it.
+                if (state == WarningBarState.Off)
                 {
                     tabVM.SetNetworkQualityVisible(false);
                 }

@@ -444,7 +444,7 @@ namespace solmetix.Flows
                 TerminateAfterSessionNote = true;
             }
 
-            tabVM.OnShowSessionNote?.Invoke(forceShow, stopOperating, sendNotes, showArList: false);
+            tabVM.OnShowSessionNote?.Invoke(forceShow, stopOperating, sendNotes, false);
         }
 
         void TabVM_CommandRelay(ITabBase tabBase, string param)
@@ -738,11 +738,11 @@ namespace solmetix.Flows
                         SESSION_STATE ss = SESSION_STATE.STATE_UNKNOW;
                         if (_sessionCtrl != null)
                         {
-                            ss = _sessionCtrl.IsConnected().ss;
+                            ss = _sessionCtrl.IsConnected().Item2;
                         }
                         // When the link is already down, notes are sent silently and the session
                         // ends afterwards instead of the tab closing at once.
-                        if (ss >= SESSION_STATE.STATE_DISCONNECTED)
+                        if (ss >= SESSION_STATE.STATE_CLOSE)
                         {
                             TerminateAfterSessionNote = true;
                             tr.IsClosing = true;

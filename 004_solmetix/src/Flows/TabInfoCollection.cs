@@ -415,6 +415,11 @@ namespace solmetix.Flows
 
         public int TabCount => Count;
 
+        /// <summary>
+        /// Forgets the tab with that key, if there is one (a modal box shown as a tab).
+        /// </summary>
+        public bool TryExecClose(string key) => TryRemove(key, out _);
+
         public bool HasSosTab() => FindFirst(out TabSos _);
 
         public bool HasComputerListTab() => FindFirst(out TabComputerList _);

@@ -77,7 +77,7 @@ namespace solmetix.Flows
                     {
                         // HandleSosInviteCustomizeTemplate catches no exceptions, and this task is
                         // discarded, so any fault is not observed.
-                        _ = HandleSosInviteCustomizeTemplate(param, sosiVM).ConfigureAwaitFalse();
+                        _ = HandleSosInviteCustomizeTemplate(param, sosiVM);
                     }
                     ShowModalMessageBox(
                         Properties.Resources.IDS_INVITE_USER_UNSAVED_CHANGES,
@@ -375,7 +375,7 @@ namespace solmetix.Flows
                 await AsyncHelper.RunInUIThread(() =>
                 {
                     // create computer list page:
-                    CreateAndShowMainWindow(UITemplate.ComputerList, CurrentApp.IsStandAloneWindow);
+                    CreateAndShowMainWindow(UITemplate.ComputerList, CurrentApp.IsStandAloneWindow, "", false);
                 }, 0, System.Windows.Threading.DispatcherPriority.Normal);
 
                 if (Tabs.FindFirst(out TabSos tabSos))
@@ -388,7 +388,7 @@ namespace solmetix.Flows
             {
                 RequestSetWindowState(keySosPage, Communication.WinState.RestoreToNormal);
                 RestoreWindowPos(keySosPage);
-                _ = tabCL.ApplyColumnConfig(_sessionDataModel.Preference.SrsViewConfig);
+                tabCL.ApplyColumnConfig(_sessionDataModel.Preference.SrsViewConfig);
             }
         }
         public HomePageType HomePage { get; private set; }
@@ -402,7 +402,7 @@ namespace solmetix.Flows
             get
             {
                 int count = 0;
-                Tabs.IterateTabAndDo((tabBase) =>
+                Tabs.IterateTabAndDo<ITabBase>((tabBase) =>
                 {
                     switch (HomePage)
                     {
@@ -526,7 +526,7 @@ namespace solmetix.Flows
             {
                 ShowEntirePageLoading(false, tabHome);
                 // User may close the App while waiting
-                if (AppWindows.ContainsKey(KEY_TASK_TRAY))
+                if (!CurrentApp.IsMainWindowClosed)
                 {
                     await ProceedAfterLoggedOn(false);
                 }
@@ -588,9 +588,6 @@ namespace solmetix.Flows
                 return !bWaitBeforeCreatingHomePage;
             }, async () =>
             {
-                // Create a non-modal task tray - the main GUI of sosclient:
-                LockScreenHandler.CreateTaskTrayWindow();
-
                 /* Activator创建Sos/CL:
                  * 1. Load TabSos
                  * 2. Load TabComputerList
@@ -600,57 +597,21 @@ namespace solmetix.Flows
                     case HomePageType.ComputerList:
                         // For ComputerList, the page is created on the UI thread without awaiting.
                         // The Sos branch below creates its window directly instead.
-                        _ = AsyncHelper.RunInUIThread(async () => await CreateComputerListPage(), 0, System.Windows.Threading.DispatcherPriority.Input).ConfigureAwaitFalse();
+                        _ = AsyncHelper.RunInUIThread(async () => await CreateComputerListPage(), 0, System.Windows.Threading.DispatcherPriority.Input);
                         break;
                     case HomePageType.Sos:
                     case HomePageType.SosPlusComputerList:
                         // An existing Sos tab is reused, so a second Sos window is never created.
                         if (!Tabs.HasSosTab())
                         {
-                            string winKey = CreateSosWindow(CurrentApp.IsStandAloneWindow,
-                                firstLogin && _sessionDataModel.IsSosConnected,
-                                firstLogin && _sessionDataModel.Preference.SosBoardPreferences.RestorePreference);
-                            // The new Sos window follows the main window's state: it stays
-                            // minimized if the main window is minimized, otherwise it is restored
-                            // to its saved position.
-                            if (_windowControl.WindowState == WindowState.Minimized)
-                            {
-                                RequestSetWindowState(winKey, Communication.WinState.Minimize);
-                            }
-                            else
-                            {
-                                RequestSetWindowState(winKey, Communication.WinState.RestoreToNormal);
-                                // Restore pos of main window:
-                                RestoreWindowPos(winKey);
-                            }
+                            await ShowSosAsHome();
                         }
                         break;
                     default:
                         break;
                 }
-                //Medivh-Activation
-                try
-                {
-                    var hookMedivh = MedivhBridge.Instance;
-                    // Activation is requested only while the bridge is not yet active. A failure
-                    // is logged as a warning and does not stop the login flow.
-                    if (hookMedivh != null && !hookMedivh.Activated)
-                    {
-                        _ = hookMedivh.SendReqMedivhActiveSync(_sessionDataModel.SosSessionId, _sessionDataModel.AccountId);
-                    }
-                }
-                catch (Exception ex)
-                {
-                    _systemLogger.LOG_WARN(ModuleName, $"[medivh] fails to activate on login!Ex:{ex.Message}");
-                }
             }, () =>
             {
-                // When PC connected and firstLogin equals true then connect offline would not happen.
-                // In the below case, we call ConnectSosServer() to reconnect the connection,
-                // because the disconnected event would be triggered.
-                if (!firstLogin)
-                    _ = ConnectSosServer();
-
                 return Task.CompletedTask;
             });
         }
@@ -768,7 +729,7 @@ namespace solmetix.Flows
 
                 if (!string.IsNullOrEmpty(tabKey) && Tabs.FindByKey(tabKey, out TabInfo tabInfo))
                 {
-                    HandleTabClosed(tabInfo);
+                    HandleTabClosed(tabInfo, null);
                 }
             }
         }
@@ -817,7 +778,8 @@ namespace solmetix.Flows
                     win.DefaultWidth = 640;
                     win.DefaultHeight = 325;
 
-                    Rect rect = solmetix.Utilities.Screens.GetMonitorRectFromWindow(win.HWND);
+                    var monitor = solmetix.Utilities.Screens.GetMonitorRectFromWindow(win.HWND);
+                    Rect rect = new Rect(monitor.X, monitor.Y, monitor.Width, monitor.Height);
 
                     if (ownerWindow != null)
                     {

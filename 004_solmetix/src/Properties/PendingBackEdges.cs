@@ -27,15 +27,3 @@ namespace solmetix.ViewModel
         public string ContentIconUri2 { get; set; }
     }
 }
-
-namespace solmetix.SRRemoteOP
-{
-    // Until SRRemoteOP/ joins the build (batch 4). Nothing in the build makes one.
-    public class SRAPIHandler
-    {
-        public bool IsAlive() { return false; }
-        public bool IsRunning() { return false; }
-        public void SendLog(string msg) { }
-        public void Dispose() { }
-    }
-}

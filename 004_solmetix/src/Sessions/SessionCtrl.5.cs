@@ -691,7 +691,7 @@ namespace solmetix.Sessions
             // checks.
             _kibanaHelper = new KibanaReportHelper(_envData.AppVersion, KIBANA_ENDPOINT_TYPE.STB, _envData.DeviceUUID,
                 _envData.OEM, _envData._TeamInfo.Id, _envData._TeamInfo.Type,
-                (_envData._Settings.IsV3BackgroundMode) ? ComputerListVersion.V_3_Z : ComputerListVersion.V_3_X);
+                (_envData._Settings.IsV3BackgroundMode) ? ComputerListVersion.V3 : ComputerListVersion.V4);
             _kibanaHelper.UpdateFeatureFlag(KIBANA_FEATURE_ID.BLANK_SCREEN, (int)ScreenBlackType.DISABLE);
             _kibanaHelper.UpdateFeatureFlag(KIBANA_FEATURE_ID.LOCK_KB_MOUSE, (int)LockInputType.DISABLE);
             return true;
@@ -738,7 +738,7 @@ namespace solmetix.Sessions
             // This assumes InitKibanaHelper has already run; _kibanaHelper is used without a null
             // check.
             FeatureReport featureReport = _kibanaHelper.AttachFeatureReport();
-            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.APP_FRAMEWORK, (int)V4AppFramework.WebView2, autoUpdateFlag: false);
+            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.APP_FRAMEWORK, (int)V4AppFramework.WebView2, isDefault: false);
             string productVersion = string.Format("{0}\\{1}\\{2}", Consts.REG_KEY_PATH, _envData.Account, "V4");
             var settings = new solmetix.Utilities.CRegistry(RegistryHive.CurrentUser, productVersion);
 
@@ -753,10 +753,10 @@ namespace solmetix.Sessions
             {
                 flag = (flag == 0) ? (int)SessionToPlace.Window : (int)SessionToPlace.Tab;
             }
-            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.SESSION_START_PLACE, flag, autoUpdateFlag: false);
+            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.SESSION_START_PLACE, flag, isDefault: false);
 
             flag = (theme == ThemeMode.Dark) ? (int)KibanaTheme.Dark : (int)KibanaTheme.Light;
-            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.THEME, flag, autoUpdateFlag: false);
+            featureReport.UpdateFeatureFlag(KIBANA_FEATURE_ID.THEME, flag, isDefault: false);
         }
     }
 }

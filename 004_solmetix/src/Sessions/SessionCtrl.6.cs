@@ -56,6 +56,7 @@ namespace solmetix.Sessions
                     break;
 
                 CLogger.LOG_INFO(ModuleName, "reconnect after {0}", err);
+                _autoReconnect.AttempRetryCount();
                 _envData.SocketErr = ERROR_RESULT.ERROR_SUCCESS;
                 InternalReconnectReason = ERROR_RESULT.ERROR_SUCCESS;
                 _state = SESSION_STATE.STATE_RECONNECTING;
@@ -186,7 +187,7 @@ namespace solmetix.Sessions
             }
         }
 
-        private bool IsRemoteOpAlive(REMOTEOP_TYPE type)
+        public bool IsRemoteOpAlive(REMOTEOP_TYPE type)
         {
             SRRemoteOPBase op = (type == REMOTEOP_TYPE.CLIPBOARD2_OP) ? _socketClipboard2OP : _socketRemoteUsbOP;
             return op != null && op.IsAlive() && op.IsSocketStreamReady();

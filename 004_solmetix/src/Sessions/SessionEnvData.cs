@@ -21,6 +21,11 @@ namespace solmetix.Sessions;
 /// </summary>
 public class SessionEnvData: EnvData {
 
+    // Bits of _Settings.VideoProfile. Bit 0 is the performance (encoder) profile the team feature
+    // sets also test with 0x1; the HDR playback bit is not in the tree (this build takes 0x4).
+    public const uint VIDEO_PROFILE_CTRL_PERFORMACCE_MODE = 0x1;
+    public const uint VIDEO_PROFILE_CTRL_HDR_PLAYBACK_MODE = 0x4;
+
     private BitFlags _capabilityBE;
 
     private BitFlags _capabilitySRS;

@@ -177,3 +177,16 @@ namespace solmetix.Utilities
         }
     }
 }
+
+namespace solmetix.Utilities
+{
+    /// <summary>
+    /// The hex conversions of StringOperation in extension form.
+    /// </summary>
+    public static class HexExtensions
+    {
+        public static byte[] ToHexBytes(this string hex) => StringOperation.ToHexBytes(hex);
+        public static byte[] ToHexArray(this string hex) => StringOperation.ToHexBytes(hex);
+        public static string ToHexString(this byte[] data) => StringOperation.ToHexString(data);
+    }
+}

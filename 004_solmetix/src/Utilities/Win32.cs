@@ -34,8 +34,11 @@ namespace solmetix.Utilities
             }
         }
 
-        [DllImport("kernel32.dll")]
-        public static extern uint GetTickCount();
+        // Milliseconds since start-up, wrapping at 2^32: kernel32's GetTickCount, also where there is no kernel32.
+        public static uint GetTickCount()
+        {
+            return (uint)Environment.TickCount;
+        }
 
         /// <summary>
         /// The error code of the last failed native call on this thread.

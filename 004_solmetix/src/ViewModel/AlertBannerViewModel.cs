@@ -37,6 +37,28 @@ namespace solmetix.ViewModel
             DroidScreenCaptureRevoke,
         }
 
+        /// <summary>
+        /// The two lines of an alert.
+        /// </summary>
+        public static (string line1, string line2) GetAlertMessage(AlertMsgType type)
+        {
+            switch (type)
+            {
+                case AlertMsgType.TerminalSessionDisconnect: return (solmetix.Properties.Resources.IDS_RDP_INACTIVE_MSG1, solmetix.Properties.Resources.IDS_RDP_INACTIVE_MSG2);
+                case AlertMsgType.Airplay: return (solmetix.Properties.Resources.IDS_AIRPLAY_ON_MSG1, solmetix.Properties.Resources.IDS_AIRPLAY_ON_MSG2);
+                case AlertMsgType.DroidPermission: return (solmetix.Properties.Resources.IDS_DROID_PERMISSION_ON_MSG1, solmetix.Properties.Resources.IDS_DROID_PERMISSION_ON_MSG2);
+                case AlertMsgType.RDPConnection: return (solmetix.Properties.Resources.IDS_RDP_CNNT_MSG, "");
+                case AlertMsgType.VNCConnection: return (solmetix.Properties.Resources.IDS_VNC_CNNT_MSG, "");
+                case AlertMsgType.SosAR: return (solmetix.Properties.Resources.IDS_SOS_AR_UAC_MSG, "");
+                case AlertMsgType.TerminalSessionWait: return (solmetix.Properties.Resources.IDS_UAC_TERMINAL_SESSION_WAIT, "");
+                case AlertMsgType.TerminalSessionAccept: return (solmetix.Properties.Resources.IDS_UAC_TERMINAL_SESSION_ACCEPTS, "");
+                case AlertMsgType.TerminalSessionDeclines: return (solmetix.Properties.Resources.IDS_UAC_TERMINAL_SESSION_DECLINES, "");
+                case AlertMsgType.TerminalSessionExpired: return (solmetix.Properties.Resources.IDS_UAC_TERMINAL_SESSION_EXPIRED, "");
+                case AlertMsgType.DroidScreenCaptureRevoke: return (solmetix.Properties.Resources.IDS_UAC_DROID_SCREEN_CAPTURE_REVOKE, "");
+                default: return (solmetix.Properties.Resources.IDS_SOS_UAC_LOCK_MSG1, solmetix.Properties.Resources.IDS_SOS_UAC_LOCK_MSG2);
+            }
+        }
+
         public AlertBannerViewModel() : base()
         {
             // Fixed 590 by 480 size for the banner; set here so every alert opens at the same size

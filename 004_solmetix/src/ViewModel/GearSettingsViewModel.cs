@@ -2270,7 +2270,7 @@ public class GearSettingsViewModel : ObservableObject, IThemeAware, ILogSource
                 // 3725 gives "(01:02:05)". Hours are not limited to 24.
                 string text2 = $"({lastSession.Value.Duration / 3600:00}:{lastSession.Value.Duration % 3600 / 60:00}:{lastSession.Value.Duration % 60:00})";
                 arg = $"{lastSession.Value.ConnectedAt:yyyy-MM-dd HH:mm:ss} ({lastSession.Value.ConnectedBy})";
-                text = ComputerListReference?.GetMultiSessionFormatString(lastSession.Key, isLastSession: true) ?? "";
+                text = ComputerListReference?.GetMultiSessionFormatString(lastSession.Key, getLast: true) ?? "";
                 // Breaks the tooltip before the first '(' in the format string, so the bracketed
                 // part goes on its own line.
                 int num = text.IndexOf('(');
@@ -2305,7 +2305,7 @@ public class GearSettingsViewModel : ObservableObject, IThemeAware, ILogSource
             {
                 // The format string receives the connect time and the user. If
                 // ComputerListReference is not set, this value is null.
-                string multiSessionFormatString = ComputerListReference?.GetMultiSessionFormatString(currentSession.Key, isLastSession: false);
+                string multiSessionFormatString = ComputerListReference?.GetMultiSessionFormatString(currentSession.Key, getLast: false);
                 List<string> list = new List<string>();
                 foreach (ApiResultServer.ServerResultData.Info.Session item in currentSession.Value)
                 {

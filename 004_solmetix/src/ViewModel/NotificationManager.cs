@@ -16,7 +16,7 @@ namespace solmetix.Notifications
     {
         public NotificationMessageBase(JsonNode node) : base(node) { }
 
-        public int KeyId => (int)GetInt64Value(_jsonNode?["key_id"]);
+        public ulong KeyId => GetUInt64Value(_jsonNode?["key_id"]);
         public int Id => (int)GetInt64Value(_jsonNode?["id"]);
         public string Text => GetStringValue(_jsonNode?["text"], "");
         public string ImageUrl => GetStringValue(_jsonNode?["image_url"], "");
@@ -56,7 +56,7 @@ namespace solmetix.ViewModel
         private readonly List<NotificationMessageBase> _messages = new List<NotificationMessageBase>();
         private readonly Dictionary<NotificationKind, DateTime> _coolDown = new Dictionary<NotificationKind, DateTime>();
 
-        public int MessageVersion { get; private set; } = 0;
+        public string MessageVersion { get; private set; } = "0";
         public string Account { get; private set; } = string.Empty;
         public IntPtr HWND { get; private set; } = IntPtr.Zero;
 
@@ -81,7 +81,7 @@ namespace solmetix.ViewModel
             JsonNode root = info.GetRoot();
             lock (_messages)
             {
-                MessageVersion = (int)info.GetInt64Value(root["version"], MessageVersion);
+                MessageVersion = root["version"]?.ToString() ?? MessageVersion;
                 _messages.Clear();
                 foreach (JsonNode n in (root["messages"] as JsonArray) ?? new JsonArray())
                     _messages.Add(new NotificationMessage(n));
@@ -118,7 +118,7 @@ namespace solmetix.ViewModel
         {
             lock (_messages)
             {
-                foreach (var m in _messages.Where(m => keyId == 0 || (ulong)m.KeyId == keyId))
+                foreach (var m in _messages.Where(m => keyId == 0 || m.KeyId == keyId))
                     m.Read = clicked ? NotificationReadFlag.MarkAsRead : NotificationReadFlag.Read;
             }
         }

@@ -325,7 +325,7 @@ namespace solmetix.ViewModel
                                     }
                                     // Fields are joined with "``": LaunchSession, computer UUID,
                                     // session type and sub-session type as integers.
-                                    var navPara = string.Format("{1}{0}{2}{0}{3}{0}{4}", "``", "LaunchSession", TargetStreamer.UUID, (int)SessionType.TASKEXEC, (int)SubSessionTypes.TASKEXEC);
+                                    var navPara = string.Format("{1}{0}{2}{0}{3}{0}{4}", "``", "LaunchSession", TargetStreamer.UUID, (int)SessionTypeDefs.WebView, (int)ApiPremiumSession.Function.RunScriptTask);
                                     ParentTab?.CommandAction.Execute(navPara);
                                 }
                                 else

@@ -442,7 +442,7 @@ namespace solmetix.ViewModel
             return TeamFeaturesInfo?.GetVideoProfile(tcode, isSos) ?? 0;
         }
 
-        public bool IsSupportPPYUV444(bool checkH265)
+        public bool IsSupportPPYUV444(bool checkH265 = true)
         {
             bool bSupport = false;
             // Bit 2 of the video profile allows 4:4:4. The client must also have YUV444 turned on.
@@ -602,7 +602,7 @@ namespace solmetix.ViewModel
             return (trialStatus, isHost, forHighFee);
         }
 
-        public ViewOnlyAnnoStatus GetAnnotationStatus(bool local)
+        public ViewOnlyAnnoStatus GetAnnotationStatus(bool local = true)
         {
             int status;
             if (local)
@@ -620,7 +620,7 @@ namespace solmetix.ViewModel
             }
             else
             {
-                status = SRSSetting.Annotation;
+                status = SRSSetting.Annotation ?? 0;
             }
             if (!Enum.IsDefined(typeof(ViewOnlyAnnoStatus), status))
             {
@@ -1467,7 +1467,7 @@ namespace solmetix.ViewModel
             }
         }
 
-        public string GetAddNewComputerUrl(string regionCode, string oobeLink, bool isSos)
+        public string GetAddNewComputerUrl(string regionCode = "", string oobeLink = "", bool isSos = false)
         {
             string strOobeLink = string.Empty;
             if (RegionInformation != null)

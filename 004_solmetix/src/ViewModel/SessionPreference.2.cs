@@ -84,9 +84,11 @@ namespace solmetix.ViewModel
             LoadConfig();
         }
 
-        public void Init(string account)
+        public void Init(string account, string uuid = null)
         {
             Account = account ?? string.Empty;
+            if (uuid != null)
+                SrsUUID = uuid;
             LoadConfig();
         }
 
@@ -251,8 +253,8 @@ namespace solmetix.ViewModel
         public bool ShowDiagnosticTool { get => Get(nameof(PreferenceOptionId.ShowDiagnosticTool), false); set => Set(nameof(PreferenceOptionId.ShowDiagnosticTool), value); }
         public int DisplayMethod { get => Get(nameof(PreferenceOptionId.DisplayMethod), 0); set => Set(nameof(PreferenceOptionId.DisplayMethod), value); }
         public int VideoDataFormat { get => Get(nameof(PreferenceOptionId.VideoDataFormat), 0); set => Set(nameof(PreferenceOptionId.VideoDataFormat), value); }
-        public int DefaultClipboardSyncAttended { get => Get(nameof(PreferenceOptionId.DefaultClipboardSyncAttended), 0); set => Set(nameof(PreferenceOptionId.DefaultClipboardSyncAttended), value); }
-        public int DefaultClipboardSyncUnattended { get => Get(nameof(PreferenceOptionId.DefaultClipboardSyncUnattended), 0); set => Set(nameof(PreferenceOptionId.DefaultClipboardSyncUnattended), value); }
+        public PPClipboardSyncDirection DefaultClipboardSyncAttended { get => Get(nameof(PreferenceOptionId.DefaultClipboardSyncAttended), PPClipboardSyncDirection.BothOn); set => Set(nameof(PreferenceOptionId.DefaultClipboardSyncAttended), (int)value); }
+        public PPClipboardSyncDirection DefaultClipboardSyncUnattended { get => Get(nameof(PreferenceOptionId.DefaultClipboardSyncUnattended), PPClipboardSyncDirection.BothOn); set => Set(nameof(PreferenceOptionId.DefaultClipboardSyncUnattended), (int)value); }
         public bool DefaultFullControlAttended { get => Get(nameof(PreferenceOptionId.DefaultFullControlAttended), true); set => Set(nameof(PreferenceOptionId.DefaultFullControlAttended), value); }
         public bool DefaultFullControlUnattended { get => Get(nameof(PreferenceOptionId.DefaultFullControlUnattended), true); set => Set(nameof(PreferenceOptionId.DefaultFullControlUnattended), value); }
 
@@ -346,12 +348,12 @@ namespace solmetix.ViewModel
 
         #region computer list
         public uint StatusFilter { get => Get(nameof(StatusFilter), 0u); set => Set(nameof(StatusFilter), value); }
-        public void SaveStatusFilter(uint flag) { Set(nameof(StatusFilter), flag); Persist(nameof(StatusFilter)); }
+        public void SaveStatusFilter(long flag) { Set(nameof(StatusFilter), (uint)flag); Persist(nameof(StatusFilter)); }
         public uint SearchFilter { get => Get(nameof(SearchFilter), 0u); set => Set(nameof(SearchFilter), value); }
-        public void SaveSearchFilter(uint flag) { Set(nameof(SearchFilter), flag); Persist(nameof(SearchFilter)); }
+        public void SaveSearchFilter(long flag) { Set(nameof(SearchFilter), (uint)flag); Persist(nameof(SearchFilter)); }
         public bool SortGroupAscending { get => Get(nameof(SortGroupAscending), true); set => Set(nameof(SortGroupAscending), value); }
         public bool SortServerAscending { get => Get(nameof(SortServerAscending), true); set => Set(nameof(SortServerAscending), value); }
-        public int SortServerType { get => Get(nameof(SortServerType), 0); set => Set(nameof(SortServerType), value); }
+        public uint SortServerType { get => Get(nameof(SortServerType), 0u); set => Set(nameof(SortServerType), value); }
         public void SaveSortType() => Persist(nameof(SortGroupAscending), nameof(SortServerAscending), nameof(SortServerType));
         public bool IsScheduleAccessMode { get => Get(nameof(IsScheduleAccessMode), false); set => Set(nameof(IsScheduleAccessMode), value); }
         public void SaveScheduleAccessMode() => Persist(nameof(IsScheduleAccessMode));
@@ -380,30 +382,34 @@ namespace solmetix.ViewModel
         #endregion
 
         #region window dimensions
-        private readonly Dictionary<string, (System.Windows.Rect UIPos, uint Flags)> _dimensions = new Dictionary<string, (System.Windows.Rect, uint)>();
+        private readonly Dictionary<string, SessionDimension> _dimensions = new Dictionary<string, SessionDimension>();
 
         private static string DimensionName(uint windowId, SessionTypeDefs type) => $"Dimension|{(int)type}|{windowId}";
 
-        public (System.Windows.Rect UIPos, uint Flags)? GetDimension(uint windowId, SessionTypeDefs type)
+        /// <summary>
+        /// The saved placement of a window ("x,y,w,h,flags,zoom"), or null.
+        /// </summary>
+        public SessionDimension? GetDimension(uint windowId, SessionTypeDefs type)
         {
             string name = DimensionName(windowId, type);
             if (_dimensions.TryGetValue(name, out var d))
                 return d;
-            string s = Get(name, string.Empty);
-            string[] p = s.Split(',');
-            if (p.Length == 5 && double.TryParse(p[0], out double x) && double.TryParse(p[1], out double y) &&
-                double.TryParse(p[2], out double w) && double.TryParse(p[3], out double h) && uint.TryParse(p[4], out uint f))
+            string[] p = Get(name, string.Empty).Split(',');
+            if (p.Length == 6 && double.TryParse(p[0], out double x) && double.TryParse(p[1], out double y) &&
+                double.TryParse(p[2], out double w) && double.TryParse(p[3], out double h) &&
+                uint.TryParse(p[4], out uint f) && uint.TryParse(p[5], out uint zoom))
             {
-                return (new System.Windows.Rect(x, y, w, h), f);
+                var rect = new System.Windows.Rect(x, y, w, h);
+                return new SessionDimension(rect, rect, f, zoom);
             }
             return null;
         }
 
-        public void UpdateDimension(uint windowId, System.Windows.Rect restoredRect, System.Windows.Rect rect, uint flags, uint priority, SessionTypeDefs type)
+        public void UpdateDimension(uint windowId, System.Windows.Rect restoredRect, System.Windows.Rect rect, uint flags, uint zoomScale, SessionTypeDefs type)
         {
             if (!AllowUpdatingDimension)
                 return;
-            _dimensions[DimensionName(windowId, type)] = (restoredRect, flags);
+            _dimensions[DimensionName(windowId, type)] = new SessionDimension(restoredRect, rect, flags, zoomScale);
         }
 
         public void SaveDimensions(SessionTypeDefs type)
@@ -414,7 +420,7 @@ namespace solmetix.ViewModel
                 if (!pair.Key.StartsWith($"Dimension|{(int)type}|"))
                     continue;
                 var r = pair.Value.UIPos;
-                Set(pair.Key, $"{r.X},{r.Y},{r.Width},{r.Height},{pair.Value.Flags}");
+                Set(pair.Key, $"{r.X},{r.Y},{r.Width},{r.Height},{pair.Value.Flags},{pair.Value.ZoomScale}");
                 names.Add(pair.Key);
             }
             Persist(names.ToArray());
@@ -490,16 +496,31 @@ namespace solmetix.ViewModel
             private readonly SessionPreference _pref;
             public SessionRecording(SessionPreference pref) { _pref = pref; }
 
-            public bool AutoStart => _pref.Get(nameof(PreferenceOptionId.SessionRecordingAutoStart), false);
+            public bool AutoStart
+            {
+                get => _pref.Get(nameof(PreferenceOptionId.SessionRecordingAutoStart), false);
+                set => _pref.Set(nameof(PreferenceOptionId.SessionRecordingAutoStart), value);
+            }
             public string DefaultPath => System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyVideos), "Selrono");
             public string Path
             {
                 get => _pref.Get(nameof(PreferenceOptionId.SessionRecordingFilePath), string.Empty);
                 set => _pref.Set(nameof(PreferenceOptionId.SessionRecordingFilePath), value);
             }
-            public int MaxSize => _pref.Get(nameof(PreferenceOptionId.SessionRecordingMaxSize), 0);
-            public bool VP9 => _pref.Get(nameof(PreferenceOptionId.SessionRecordingCodec), 0) == 1;
-            public List<string> SrcUUIDExemption { get; } = new List<string>();
+            public int MaxSize
+            {
+                get => _pref.Get(nameof(PreferenceOptionId.SessionRecordingMaxSize), 0);
+                set => _pref.Set(nameof(PreferenceOptionId.SessionRecordingMaxSize), value);
+            }
+            public bool VP9
+            {
+                get => _pref.Get(nameof(PreferenceOptionId.SessionRecordingCodec), 0) == 1;
+                set => _pref.Set(nameof(PreferenceOptionId.SessionRecordingCodec), value ? 1 : 0);
+            }
+            /// <summary>
+            /// The client (UUID) that records no sessions.
+            /// </summary>
+            public string SrcUUIDExemption => _pref.Get(nameof(SrcUUIDExemption), string.Empty);
         }
 
         public class VideoFps

@@ -997,7 +997,7 @@ namespace solmetix.ViewModel
         /// Shared across rows and the only member here typed for thread safety. The key type and
         /// the tuple's meaning are not defined here.
         /// </summary>
-        public static ThreadSafeDictionary<string, (UInt64, bool)> StreamerGroupExpandState = new ThreadSafeDictionary<string, (UInt64, bool)>();
+        public static ThreadSafeDictionary<string, (UInt64 groupId, bool isExpanded)> StreamerGroupExpandState = new ThreadSafeDictionary<string, (UInt64 groupId, bool isExpanded)>();
 
         private int _onlineCount;
         public int OnlineCount

@@ -360,7 +360,7 @@ namespace solmetix.ViewModel
                 if (SortDescriptions.ContainsKey(SortingKey.Column2))
                 {
                     TabComputerList.SortingColumnIndex index = TabComputerList.SortingColumnIndex.GroupTree;
-                    index = TabComputerList.FromPropertyName(SortDescriptions[SortingKey.Column2].PropertyName);
+                    index = FromPropertyName(SortDescriptions[SortingKey.Column2].PropertyName);
                     v |= 1U << (int)index;
                     session.SessionData.Preference.SortServerAscending = (SortDescriptions[SortingKey.Column2].Direction == ListSortDirection.Ascending);
                 }
@@ -369,7 +369,7 @@ namespace solmetix.ViewModel
                 if (SortDescriptions.ContainsKey(SortingKey.Column1))
                 {
                     TabComputerList.SortingColumnIndex index = TabComputerList.SortingColumnIndex.GroupTree;
-                    index = TabComputerList.FromPropertyName(SortDescriptions[SortingKey.Column1].PropertyName);
+                    index = FromPropertyName(SortDescriptions[SortingKey.Column1].PropertyName);
                     v |= 1U << (int)index;
                     session.SessionData.Preference.SortServerAscending = (SortDescriptions[SortingKey.Column1].Direction == ListSortDirection.Ascending);
                 }

@@ -131,8 +131,8 @@ namespace solmetix.ViewModel
 			ShowOfflineOnline = Online,
 			IsInternalUser = InternalPriority,
 			IsCustomGroup = GroupCustomPriority,
-			// There is no last-visit column; sorting by it sorts by name.
-			LastVisitAt = Name
+			// A column of a later list layout, not shown here.
+			LastVisitAt = GroupCustomPriority + 1
 		}
 
 		public enum SortingKey

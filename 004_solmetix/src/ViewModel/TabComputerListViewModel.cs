@@ -1,3 +1,4 @@
+using static solmetix.ViewModel.SessionPreference;
 using System;
 using System.Linq;
 using System.Threading.Tasks;
@@ -194,7 +195,7 @@ namespace solmetix.ViewModel
                             default_enable = SessionData.IsEnableQuic(GearSettings.UUID, false);
                             // The DPI scale defaults to 100 percent when the per-account,
                             // per-device option cannot be read.
-                            if (sessionData.Preference.GetOption(PreferenceOptionId.DpiScale, sessionData.BaseSetting.LoginInformation.Account, GearSettings.UUID, out object result) == SessionPreference.Result.SUCCESS) {
+                            if (sessionData.Preference.GetOption(PreferenceOptionId.DpiScale, sessionData.BaseSetting.LoginInformation.Account, GearSettings.UUID, out object result) == (int)SessionPreference.Result.SUCCESS) {
                                 GearSettings.DpiScale = (int)result;
                             } else {
                                 GearSettings.DpiScale = 100;

@@ -287,16 +287,16 @@ namespace solmetix.ViewModel
                 // by index, so idx must match the list's current order.
                 path = flistBase.GetFilePath((byte)0, idx, ref folderName, ref fileName, ref typeStr, null); 
             }
-            DirectoryItemInfo dii = new DirectoryItemInfo(isSysObj: fi.IsSystem, 
-                                                                  label: fi.Label, 
-                                                                  path: path, 
-                                                                  typeName: fi.TypeName, 
-                                                                  isFolder: fi.IsDirectory(), 
-                                                                  size: fi.IsDirectory() ? -1L : (long)fi.FileSize, 
-                                                                  sortKeyOfTime: ((long)fi.ModifyTime.dwHighDateTime << 32) + fi.ModifyTime.dwLowDateTime, 
-                                                                  dateModified: (fi.ModifyTime.dwHighDateTime == 0 && fi.ModifyTime.dwLowDateTime == 0) ? "" : Utilities.Time.FromFILETIME(fi.ModifyTime).ToString(_dateTimeFormat),
-                                                                  icon: null, 
-                                                                  idx: idx);
+            DirectoryItemInfo dii = new DirectoryItemInfo(fi.IsSystem, 
+                                                                  fi.Label, 
+                                                                  path, 
+                                                                  fi.TypeName, 
+                                                                  fi.IsDirectory(), 
+                                                                  fi.IsDirectory() ? -1L : (long)fi.FileSize, 
+                                                                  ((long)fi.ModifyTime.dwHighDateTime << 32) + fi.ModifyTime.dwLowDateTime, 
+                                                                  (fi.ModifyTime.dwHighDateTime == 0 && fi.ModifyTime.dwLowDateTime == 0) ? "" : Utilities.Time.FromFILETIME(fi.ModifyTime).ToString(_dateTimeFormat),
+                                                                  null, 
+                                                                  idx);
 
             if (type == 0)
             {
@@ -342,7 +342,7 @@ namespace solmetix.ViewModel
 
                     if (mgr != null)
                     {
-                        ImageSource icon = mgr.GetIconByCloudIdx(fi.IconIdx);
+                        ImageSource icon = mgr.GetIconByCloudIdx((uint)fi.IconIdx);
                         if (icon != null)
                         {
                             dii.Icon = icon;

@@ -1,3 +1,4 @@
+using solmetix.Components;
 using common.Utilities;
 using System;
 using System.Linq;

@@ -1546,15 +1546,15 @@ namespace solmetix.ViewModel
                 {
                     case SessionPreference.AudioQuality.AudioQualityOption.LOW:
                         AudioQualityMenuItem.Title = Resources.IDS_TOOLBAR_AUDIO_QUALITY + Resources.IDS_TOOLBAR_AUDIO_QUALITY_LOW;
-                        chIt = ModelHelper.ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityLow);
+                        chIt = ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityLow);
                         break;
                     case SessionPreference.AudioQuality.AudioQualityOption.MEDIUM:
                         AudioQualityMenuItem.Title = Resources.IDS_TOOLBAR_AUDIO_QUALITY + Resources.IDS_TOOLBAR_AUDIO_QUALITY_MEDIUM;
-                        chIt = ModelHelper.ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityMedium);
+                        chIt = ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityMedium);
                         break;
                     case SessionPreference.AudioQuality.AudioQualityOption.HIGH:
                         AudioQualityMenuItem.Title = Resources.IDS_TOOLBAR_AUDIO_QUALITY + Resources.IDS_TOOLBAR_AUDIO_QUALITY_HIGH;
-                        chIt = ModelHelper.ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityHigh);
+                        chIt = ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityHigh);
                         break;
                     case SessionPreference.AudioQuality.AudioQualityOption.ULTRAHIGH_256K:
                         AudioQualityMenuItem.Title = Resources.IDS_TOOLBAR_AUDIO_QUALITY + Resources.IDS_TOOLBAR_AUDIO_QUALITY_ULTRAHIGH2;
@@ -1562,7 +1562,7 @@ namespace solmetix.ViewModel
                         break;
                     case SessionPreference.AudioQuality.AudioQualityOption.ULTRAHIGH_384K:
                         AudioQualityMenuItem.Title = Resources.IDS_TOOLBAR_AUDIO_QUALITY + Resources.IDS_TOOLBAR_AUDIO_QUALITY_ULTRAHIGH1;
-                        chIt = ModelHelper.ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityUltraHigh1);
+                        chIt = ToolMenuItem.FindWithModelName(AudioQualityMenuItem.Children, KeyAudioQualityUltraHigh1);
                         break;
                 }
 

@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
@@ -26,6 +27,10 @@ namespace solmetix.Common.ToolSession
         {
             public CommandsData(JsonNode node) : base(node) { }
             public bool? ForceLogoff => _jsonNode?["force_logoff"] == null ? (bool?)null : GetBooleanValue(_jsonNode["force_logoff"]);
+            /// <summary>
+            /// The period (ms) to poll the notifications at, when the backend sets one.
+            /// </summary>
+            public uint? UpdateNotification => _jsonNode?["update_notification"] == null ? (uint?)null : (uint)GetUInt64Value(_jsonNode["update_notification"]);
         }
     }
 
@@ -40,6 +45,10 @@ namespace solmetix.Common.ToolSession
             public VerifyData(JsonNode node) : base(node) { }
 
             public User UserData => new User(_jsonNode?["user"]);
+            /// <summary>
+            /// The token an SSO sign-in gives, to verify with.
+            /// </summary>
+            public string XAuthToken => GetStringValue(_jsonNode?["xauth_token"], "");
             public Backend BackendInformation => new Backend(_jsonNode?["backend"]);
 
             public class User : JsonInfoExt
@@ -68,6 +77,7 @@ namespace solmetix.Common.ToolSession
             {
                 public Backend(JsonNode node) : base(node) { }
                 public string SrcCapabilityHex => GetStringValue(_jsonNode?["src_capability_hex"]);
+                public string SrsCapabilityHex => GetStringValue(_jsonNode?["srs_capability_hex"]);
             }
         }
     }
@@ -116,7 +126,8 @@ namespace solmetix.Common.ToolSession
             {
                 public Tag(JsonNode node) : base(node) { }
                 public int? Id => _jsonNode?["id"]?.GetValue<int>();
-                public string Name => GetStringValue(_jsonNode?["name"]);
+                public string Name { get => GetStringValue(_jsonNode?["name"]); set => _jsonNode["name"] = value; }
+                public int? ConnectionPool => _jsonNode?["connection_pool"]?.GetValue<int>();
             }
 
             public class Schedule : JsonInfoExt
@@ -124,12 +135,17 @@ namespace solmetix.Common.ToolSession
                 public Schedule(JsonNode node) : base(node) { }
                 public int? Id => _jsonNode?["id"]?.GetValue<int>();
                 public int? TimeSlotId => _jsonNode?["time_slot_id"]?.GetValue<int>();
-                public string Name => GetStringValue(_jsonNode?["name"]);
+                public string ScheduleName => GetStringValue(_jsonNode?["name"], "");
+                public string TimeSlotName => GetStringValue(_jsonNode?["time_slot_name"], "");
+                public DateTime? StartTime => DateTime.TryParse(GetStringValue(_jsonNode?["start_time"], ""), out DateTime t) ? t : (DateTime?)null;
+                public DateTime? EndTime => DateTime.TryParse(GetStringValue(_jsonNode?["end_time"], ""), out DateTime t) ? t : (DateTime?)null;
+                public int? ConnectionPool => _jsonNode?["connection_pool"]?.GetValue<int>();
             }
 
             public class OOBE : JsonInfoExt
             {
                 public OOBE(JsonNode node) : base(node) { }
+                public string Link => GetStringValue(_jsonNode?["link"], "");
             }
 
             public class SRServer : JsonInfoExt
@@ -183,5 +199,49 @@ namespace solmetix.Common.ToolSession
                 return page;
             }
         }
+    }
+
+    /// <summary>
+    /// The broker's envelope of a reply: which request it answers and how the HTTP call went.
+    /// </summary>
+    public class APIBrokerReturnParam : JsonInfoExt
+    {
+        public APIBrokerReturnParam(string jstr) : base(jstr) { }
+        public int? Request => _jsonNode?["request"]?.GetValue<int>();
+        public int? HttpCode => _jsonNode?["http_code"]?.GetValue<int>();
+        public int? PlayerErrorCode => _jsonNode?["player_error_code"]?.GetValue<int>();
+    }
+
+    /// <summary>
+    /// The team features (request 4) and the source initialisation (request 3).
+    /// </summary>
+    public class APIFeature : APIDataBase
+    {
+        public APIFeature(string jstr) : base(jstr) { }
+        public solmetix.Iris.ClientDataFeatures Data => new solmetix.Iris.ClientDataFeatures(_jsonNode?["data"]?.ToJsonString() ?? "");
+    }
+
+    /// <summary>
+    /// The source policy (request 6).
+    /// </summary>
+    public class APIPolicySrc : APIDataBase
+    {
+        public APIPolicySrc(string jstr) : base(jstr) { }
+        public PolicyData Data => new PolicyData(_jsonNode?["data"]);
+
+        public class PolicyData : JsonInfoExt
+        {
+            public PolicyData(JsonNode node) : base(node) { }
+            public solmetix.Iris.PolicySrcInfo Policy => new solmetix.Iris.PolicySrcInfo(_jsonNode?["policy"]?.ToJsonString() ?? "");
+        }
+    }
+
+    /// <summary>
+    /// A Kibana report the broker hands on with its heartbeat.
+    /// </summary>
+    public class HBSendKibana : JsonInfoExt
+    {
+        public HBSendKibana(string jstr) : base(jstr) { }
+        public string Body => GetStringValue(_jsonNode?["body"], "");
     }
 }

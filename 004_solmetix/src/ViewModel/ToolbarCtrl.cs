@@ -118,6 +118,11 @@ namespace solmetix.ViewModel
             set => SetProperty(ref _type, value);
         }
 
+        /// <summary>
+        /// The icon as set now (read back when the menu is rebuilt).
+        /// </summary>
+        public string GetIconUri() => IconUri;
+
         public virtual string IconUri
         {
             get => _iconUri;
@@ -599,7 +604,7 @@ namespace solmetix.ViewModel
             MenuItems.Add(item);
         }
 
-        public bool AddComponentPair(ToolMenuItem item, object[] userControl = null)
+        public bool AddComponentPair(ToolMenuItem item, params object[] userControl)
         {
             bool ret = false;
             // Returns false in every case, so callers cannot use the result to tell whether the

@@ -114,7 +114,7 @@ namespace solmetix.ViewModel
             set
             {
                 SetProperty(ref _Activate, value);
-                var winState = value ? WinState.Activate : WinState.DeActivate;
+                var winState = value ? WinState.Activated : WinState.Deactivated;
                 foreach (var t in ItemCollection) { 
                     SendTabWinEvent(t, winState);
                 }
