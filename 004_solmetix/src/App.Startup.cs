@@ -63,12 +63,36 @@ namespace solmetix
                 Shutdown();
                 return;
             }
+            // A session process's window: BgTask.Run shows it once the task is connected to the hub,
+            // and the window then asks the hub for the tab that hosts it (BaseAttachableWnd).
+            // Like BgTask.CreateAndShowMainWindow, a window that isn't stand-alone is a container.
+            var template = TemplateOf((SessionDefs)Session);
+            if (template != UITemplate.Unknown)
+            {
+                MainWindow = new SessionWnd(IsStandAloneWindow ? template : template | UITemplate.Container,
+                    SessionTask, IsStandAloneWindow);
+                if (!string.IsNullOrEmpty(DisplayName))
+                    MainWindow.Title = DisplayName;
+            }
             await SessionTask.Run();
-            // A session process asks the home process (through the hub) what to connect to.
+            // Then it asks the home process (through the hub) what to connect to.
             if (SessionTask is RemoteTask || SessionTask is CommonSessionTask)
             {
                 SessionTask.Request4ConnectInfo();
             }
+        }
+
+        /// <summary>
+        /// The tab a session process shows: the template of its session flag.
+        /// </summary>
+        public static UITemplate TemplateOf(SessionDefs session)
+        {
+            if (session.HasFlag(SessionDefs.Remote)) return UITemplate.Remote;
+            if (session.HasFlag(SessionDefs.FileTransfer)) return UITemplate.FileTransfer;
+            if (session.HasFlag(SessionDefs.Chat)) return UITemplate.Chat;
+            if (session.HasFlag(SessionDefs.Cmpt) || session.HasFlag(SessionDefs.Ssh)) return UITemplate.CommandPrompt;
+            if (session.HasFlag(SessionDefs.WebView)) return UITemplate.WebView;
+            return UITemplate.Unknown;
         }
 
         /// <summary>

@@ -57,7 +57,7 @@ namespace solmetix.Flows
             Tabs = new();
             // Tabs is created before the session data model and then shared with it, so both see
             // the same collection; replacing either later would split them.
-            _sessionDataModel = new SessionDataModel(CurrentApp.SrvUUID);
+            _sessionDataModel = new SessionDataModel(CurrentApp?.SrvUUID ?? string.Empty);
             _sessionDataModel.Tabs = Tabs;
             SequentialEventQueue = new();
             TabWindows = new();
@@ -210,7 +210,7 @@ namespace solmetix.Flows
         protected bool IsRunning { get; set; } = false;
         protected SessionDataModel _sessionDataModel { get; }
 
-        public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Invalid;
+        public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Max; // no session type yet (Max is no type)
         protected bool DeferShowingMainWindow { get; set; } = false;
 
         /// <summary>
@@ -1238,7 +1238,7 @@ namespace solmetix.Flows
         /// </summary>
         protected uint GetSessionWindowId(ITabBase tabBase)
         {
-            if (SessionType == SessionTypeDefs.WindowsSession)
+            if (SessionType == SessionTypeDefs.Remote)
             {
                 if (tabBase is IVideoPlay vp)
                 {
@@ -1414,8 +1414,8 @@ namespace solmetix.Flows
                         // it would notify MessageBoxClick upon click callback (if sepcified).
                         mainTabVM.ShowModalMessageBox(title, msg,
                                 urlDisplayName, url, innerMsg, innerLinkDisplayName, innerLinkUrl,
-                                inputDisplayName: "",
-                                intputText: inputText,
+                                checkboxMsg: "",
+                                inputText: inputText,
                                 type, uiKey,
                                 new MessageBoxClickDelegate(MessageBoxClick), handlers);
                     }
@@ -1441,8 +1441,8 @@ namespace solmetix.Flows
                         // it would notify MessageBoxClick upon click callback (if sepcified).
                         mainTabVM.ShowModalMessageBox(title, msg,
                                 "", "", "", "", "",
-                                inputDisplayName: "",
-                                intputText: checkboxMsg,
+                                checkboxMsg: "",
+                                inputText: checkboxMsg,
                                 type, uiKey,
                                 new MessageBoxClickDelegate(MessageBoxClick), handlers);
                     }
@@ -1477,9 +1477,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
                         var rt = await nbVM.ShowOSCAsync(credential, reqReboot, isSPIDEntered);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
                         return rt;
                     }
                 }
@@ -1511,9 +1511,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
                         var r = await nbVM.ShowSCAsync(os, srsName, allowSaveSecurityCode, error);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
                         return r;
                     }
                 }
@@ -1867,7 +1867,7 @@ namespace solmetix.Flows
             // true whenever the pausing flag is off.
             var stateClosed = (_sessionDataModel.SessionState == SESSION_STATE.STATE_CLOSE);
 
-            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatusFlag.Pausing))
+            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.Pausing))
             {
                 inLoading = true;   // display default message
             }
@@ -2105,7 +2105,7 @@ namespace solmetix.Flows
         {
             if (InternalSocket?.Role == BidirectionalSocket.RoleType.Client)
             {
-                JsonObject jsonParams = JsonInfoExt.FromKeyValues(dicParams);
+                JsonObject jsonParams = dicParams == null ? new JsonObject() : System.Text.Json.JsonSerializer.SerializeToNode(dicParams) as JsonObject;
                 JsonNode jNode = new JsonObject
                 {
                     ["Request"] = (int)RequestTag.Request_ProxyLaunch,

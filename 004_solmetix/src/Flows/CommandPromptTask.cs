@@ -24,9 +24,8 @@ namespace solmetix.Flows
         SessionStatusInfo _sessionStatusInfo = null;
 
         public CommandPromptTask(App app = null) : base(app) {
-            OnRunEnded += RunEnded;
-            // check pref
-            if((CurrentApp.Session & (uint)Iris.SESSION_TYPE_FLAG.BIT_SESSION_TYPE_IS_SSH) > 0)
+            // the session flag tells an SSH terminal (-session=128) from a command prompt (-session=4)
+            if((CurrentApp.Session & (uint)Iris.SessionDefs.Ssh) > 0)
                 SessionType = Iris.SessionTypeDefs.Ssh;
             else
                 SessionType = Iris.SessionTypeDefs.CmptV2PowerShellX64;
@@ -413,7 +412,7 @@ namespace solmetix.Flows
                 {
                     CLogger.LOG_INFO(ModuleName, "Starting session type:{0}", (int)SessionType);
 
-                    if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(ClientFlags.InSessionStatus.IS_LAUNCH_INDICATOR))
+                    if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatus.IS_LAUNCH_INDICATOR))
                     {
                         ShowNotificationView(Properties.Resources.IDS_CONNECTING, 0,
                                AnimationViewIconType.Loading);
@@ -441,7 +440,7 @@ namespace solmetix.Flows
             {
                 var closedAuxText = (_sessionDataModel.SessionState == SESSION_STATE.STATE_CLOSE);
 
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(ClientFlags.InSessionStatus.IS_LAUNCH_INDICATOR))
+                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatus.IS_LAUNCH_INDICATOR))
                 {
                     isLaunchIndicatorOff = true;
                 }

@@ -26,7 +26,7 @@ namespace solmetix.Flows
     public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotification, Common.IToolSessionListener
     {
         #region implementation of back-end api
-        public async Task<(int, int, ApiResultBase)> ScriptTaskList(List<int> serverIds)
+        public async Task<(int statusCode, int resultCode, ApiResultBase apiResultBase)> ScriptTaskList(List<int> serverIds)
         {
             var statusCode = 0;
             var resultCode = 0;

@@ -308,8 +308,10 @@ namespace solmetix.Flows
             bool _isUnsupportedDiagnosticTool = false;
 
             // The capability check applies only when a computer-list tab exists. Without one, the
-            // tool is launched without checking for support.
-            if (Tabs.FindFirst<TabComputerList>(out var tabVM) && !tabVM.VirtualStreamerCollection.GetStreamerInfo(srs_uuid, ViewModel.ClientData.TypeOfUniqueID.Device).First().CapabilityFlags.IsFlagOn((uint)APIDataComputerList.ComputerListData.SRServer.SrsCapabilityFlags.SRS_SUPPORT_DT))
+            // tool is launched without checking for support. (The other version tested a capability
+            // bit SRS_SUPPORT_DT whose number is not in the tree; the computer's row shows the tool
+            // only where it is supported, so its ShowDiagnosticTool is the test here.)
+            if (Tabs.FindFirst<TabComputerList>(out var tabVM) && tabVM.VirtualStreamerCollection.GetStreamerInfo(srs_uuid, ViewModel.ClientData.TypeOfUniqueID.Device).FirstOrDefault()?.ShowDiagnosticTool != System.Windows.Visibility.Visible)
             {
                 ShowModalMessageBox(Resources.IDS_MSG_FEATURE_UNSUPPORTED_TTL, StringSources.IDS_MSG_FEATURE_UNSUPPORTED_DESC, ModalMsgBoxType.Common, null, null);
                 _isUnsupportedDiagnosticTool = true;
@@ -590,7 +592,7 @@ namespace solmetix.Flows
 
         private void HandleCheck4Update(string jstr)
         {
-            APICheck4Update apiCheck4Update = new APICheck4Update(jstr);
+            var apiCheck4Update = new ApiResultCheckForUpdate(jstr);
             // The updater only runs when the request succeeded and the backend reports the
             // capability bit tested here. Otherwise the user sees a message and nothing is
             // launched.
@@ -616,7 +618,7 @@ namespace solmetix.Flows
             }
             else
             {
-                CLogger.LOG_ERR(ModuleName, "api(8) msg:{0}", apiCheck4Update.Messages.Count > 0 ? apiCheck4Update.Messages[0] : "empty");
+                CLogger.LOG_ERR(ModuleName, "api(8) msg:{0}", apiCheck4Update.Messages ?? "empty");
             }
         }
 

@@ -625,29 +625,9 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         await ShowSosAsHome(true);
     }
 
-    private void Proceed_SosInviteFullScreen(SosInviteViewModel sosiVM, string param)
-    {
-        // The server call runs synchronously inside the in-progress wrapper, so the template
-        // editor opens only after the preview finishes.
-        SosInvitationProceedInProgress(sosiVM, () =>
-        {
-            AsyncHelper.RunSync(() => PreviewSosInvitationTask(sosiVM));
-            HandleSosInviteCustomizeTemplate(param, sosiVM);
-        });
-    }
-
     private void Proceed_SosInviteMiniEditor(SosInviteViewModel sosiVM, string param)
     {
         HandleSosInviteCustomizeTemplate(param, sosiVM);
-    }
-
-    private void Proceed_SosInviteMiniSend(SosInviteViewModel sosiVM, string param)
-    {
-        SosInvitationProceedInProgress(sosiVM, () =>
-        {
-            AsyncHelper.RunSync(() => SendSosInvitationTask(sosiVM));
-            HideSosInviteDialog();
-        });
     }
 
     private void Proceed_SosInviteMiniCancel(SosInviteViewModel sosiVM, string param)
@@ -655,31 +635,9 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         HideSosInviteDialog();
     }
 
-    private void Proceed_SosInviteResetTemplate(SosInviteViewModel sosiVM, string param)
-    {
-        SosInvitationProceedInProgress(sosiVM, () =>
-        {
-            // The server reset completes before the local view model is reset.
-            AsyncHelper.RunSync(() => ResetSosInviteTemplate(sosiVM));
-            sosiVM.Reset();
-        });
-    }
-
     private void Proceed_SosInviteResetTemplate_Old(SosInviteViewModel sosiVM, string param)
     {
         sosiVM.Reset();
-    }
-
-    private void Proceed_SosInviteCloneTemplate1(SosInviteViewModel sosiVM, string param)
-    {
-        SosInvitationProceedInProgress(sosiVM, () =>
-        {
-            // The local copy is made only after the server duplicate returns, even if that call
-            // failed.
-            AsyncHelper.RunSync(() => DuplicateSosInviteTemplate(sosiVM));
-            sosiVM.DuplicateCurrentTemplate();
-        });
-        CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, duplicated-1", sosiVM.TemplateName);
     }
 
     private void Proceed_SosInviteCloneTemplate2(SosInviteViewModel sosiVM, string param)
@@ -687,6 +645,14 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         sosiVM.DuplicateCurrentTemplate();
         CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, duplicated-2", sosiVM.TemplateName);
     }
+
+    // (The other version's uncalled Proceed_SosInviteFullScreen / MiniSend / ResetTemplate /
+    // CloneTemplate1 stood here: they need server tasks — preview, send, reset, duplicate — that
+    // are not in the tree.)
+
+    /// <summary>Deletes the editor's current template at the backend.</summary>
+    private Task<Cloud.ApiResultSosInvitation> DeleteSosTemplateId(SosInviteViewModel sosiVM) =>
+        SosInvitationTemplatesOperation(Cloud.ApiSosInvitation.Function.Delete, new SosInviteTemplate { Id = sosiVM.TemplateId });
 
     private void Proceed_SosInviteDeleteTemplate(SosInviteViewModel sosiVM, string param)
     {

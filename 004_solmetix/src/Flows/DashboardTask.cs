@@ -659,7 +659,7 @@ namespace solmetix.Flows
                     _ = Task.Run(async () =>
                     {
                         // Clear new message flag
-                        ClientDataObj.NtfManager.OnUpdateMessageReadState(0, (int)inbox.v1.models.InboxFilterType.INBOX_FILTER_TYPE_ALL, NotificationPlacement.Inbox);
+                        ClientDataObj.NtfManager.OnUpdateMessageReadState(0, 0 /* all messages */, NotificationPlacement.Inbox);
 
                         // Waiting for page is ready.
                         await Task.Delay(3000);
@@ -778,12 +778,9 @@ namespace solmetix.Flows
                                                 // button.
                                                 if (o is true)      // Click yes button => true
                                                 {
-                                                    // The home tab's Tag is assumed to hold a string;
-                                                    // this cast throws on any other type.
-                                                    string str = (string)tabHome.Tag;
-                                                    KeyValuePair<int, string> pair = new KeyValuePair<int, string>((int)UITemplate.Home, str);
-                                                    // ShowSos runs off the UI thread and is not awaited.
-                                                    Task.Run(()=>_sessionDataModel.ShowSos(tabHome.UIKey, pair));
+                                                    // Back to the classic home: the computer list. (The other
+                                                    // version rebuilt its V4 home page from the tab's Tag.)
+                                                    _ = ShowComputerListHome();
                                                 }
                                             })
                                         ],
@@ -806,12 +803,9 @@ namespace solmetix.Flows
                     var teamList = await TeamList();
                     // The team list is fetched on the calling thread, and only the tab callback is
                     // moved to the UI thread.
-                    AsyncHelper.RunInUIThread(() =>
-                    {
-                        TabHome tab;
-                        Tabs.FindFirst(out tab);
-                        tab?.OnTeamList?.Invoke(teamList);
-                    });
+                    // (The other version handed the list to its V4 home page, TabHome, which is not in
+                    // the tree; the list is logged.)
+                    CLogger.LOG_INFO(ModuleName, "team list rc:{0}", teamList?.Result);
 
                     break;
                 case "Show2SV":

@@ -439,4 +439,60 @@ namespace solmetix.Flows
             BIT_FEATURE_OP_CMPT2_COMPATIBLE = 2,
         }
     }
+
+    /// <summary>
+    /// In-session states the session tasks keep in ClientFlags.InSessionStatusFlagObj beside the
+    /// bits of Iris.InSessionStatusFlag (0-14). The tree names them (the other version had them on
+    /// ClientFlags and InSessionStatusFlag) but gives no numbers: these are this build's, from 32
+    /// on so no state shares a bit with InSessionStatusFlag (the flag set grows as needed).
+    /// </summary>
+    public enum InSessionStatus : uint
+    {
+        PermissionRequested = 32,
+        LockProfile,
+        NoPermission,
+        ON_UAC_PROMPT,
+        DisplayTooLarge,
+        IS_LAUNCH_INDICATOR,
+        SRS_SETTING_INITIALIZED,
+        TERMINAL_SESSION_DISCONNECTED,
+        TERMINAL_SESSION_REPLACE_REQUEST,
+        VIEW_ONLY_ENABLED,
+        InAnOsDialog,
+        IS_READY,
+        UAC_EXIST,
+        Pausing,
+        DragFileJsonInfoSynced,
+        MIC_IN_USE,
+    }
+}
+
+namespace solmetix.Flows
+{
+    public static class InSessionStatusExtensions
+    {
+        public static bool IsFlagOn(this Utilities.BitFlags flags, InSessionStatus status) => flags.IsFlagOn((uint)status);
+        public static void SetFlag(this Utilities.BitFlags flags, InSessionStatus status, bool on) => flags.SetFlag((uint)status, on);
+    }
+}
+
+namespace solmetix.Flows
+{
+    /// <summary>
+    /// The state of one option in the performance report (PerformanceReport's o* fields); the
+    /// other version had it as PerformanceReport.OPTION_SUBLEVEL, numbers not in the tree (this
+    /// build's: not set -1, off 0, on 1).
+    /// </summary>
+    public enum PerformanceOptionLevel
+    {
+        NOT_SET = -1,
+        OFF = 0,
+        ON = 1,
+    }
+
+    /// <summary>The report's result code (cer); 0 is success.</summary>
+    public enum PerformanceErrorCode
+    {
+        SUCCESS = 0,
+    }
 }

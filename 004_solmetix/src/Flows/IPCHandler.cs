@@ -117,14 +117,14 @@ namespace common.IPC
             _stop = true;
         }
 
-        public bool Send(IPC_ROLE target, IPC_OBJ_EVENT evt, uint destID, uint param, byte[] data, byte[] ext = null)
+        public bool Send(IPC_ROLE target, IPC_OBJ_EVENT evt, int destID, int param, byte[] data, byte[] ext = null)
         {
             IPCHeader header = new IPCHeader
             {
                 dwSender = (uint)_role,
                 dwObjectEvent = (uint)evt,
-                dwDestID = destID,
-                dwParam = param,
+                dwDestID = (uint)destID,
+                dwParam = (uint)param,
                 dwPackCount = 1,
             };
             return Write(target, header, Concat(data, ext));
@@ -133,7 +133,7 @@ namespace common.IPC
         /// <summary>
         /// Sends data of any size in numbered parts; the receiver joins them with RecvPackData.
         /// </summary>
-        public bool SendWithPack(IPC_ROLE target, IPC_OBJ_EVENT evt, uint destID, uint param, byte[] data)
+        public bool SendWithPack(IPC_ROLE target, IPC_OBJ_EVENT evt, int destID, int param, byte[] data)
         {
             data = data ?? new byte[0];
             uint count = (uint)Math.Max(1, (data.Length + PACK_SIZE - 1) / PACK_SIZE);
@@ -147,8 +147,8 @@ namespace common.IPC
                 {
                     dwSender = (uint)_role,
                     dwObjectEvent = (uint)evt,
-                    dwDestID = destID,
-                    dwParam = param,
+                    dwDestID = (uint)destID,
+                    dwParam = (uint)param,
                     dwPackID = id,
                     dwPackIndex = i,
                     dwPackCount = count,

@@ -75,7 +75,7 @@ namespace solmetix.Flows
                                     {
                                         CLogger.LOG_INFO(ModuleName, "[QI] User launched diagnostic tool");
                                         
-                                        SRProcess.Launch(SRProcess.APP_WINNETDIAG.PROC_ID);
+                                        SRProcess.Launch(SRProcess.SR_DIAGNOSTIC_TOOL); // the diagnostic tool (the other version named it APP_WINNETDIAG)
                                     }),
                                 new KeyValuePair<string, Action<object>>(Consts.MB_PARAM_QI_OK, (o) =>
                                 {
@@ -333,7 +333,7 @@ namespace solmetix.Flows
                             }
                             else
                             {
-                                tabVM.ParentWindow.StandAloneCloseRequest();
+                                tabVM.ParentWindow?.Dispatcher.BeginInvoke(new Action(() => tabVM.ParentWindow?.Close()));
                             }
                         }
                     });

@@ -165,9 +165,9 @@ namespace solmetix.Flows
             if (item.nFileSizeLow == 0 && item.nFileSizeHigh == 0)
             {
                 CLogger.LOG_DEBUG(ModuleName, "GetFileContent zero size");
-                StreamWrapper stream = new StreamWrapper(this, "", 0);
-                stream.InitStream();
-                return Marshal.GetComInterfaceForObject(stream, typeof(IStream));
+                StreamWrapper emptyStream = new StreamWrapper(this, "", 0);
+                emptyStream.InitStream();
+                return Marshal.GetComInterfaceForObject(emptyStream, typeof(IStream));
             }
 
             string TransferID = DateTimeOffset.Now.ToUnixTimeMilliseconds().ToString();
@@ -231,53 +231,51 @@ namespace solmetix.Flows
             }
             await System.Windows.Application.Current.Dispatcher.BeginInvoke(DispatcherPriority.Normal, new Func<Task>(async () =>
             {
-                string xmlStr = dropFileInfoList[0].copyPath;
                 try
                 {
+                    // The remote files of the drag, described by the drag JSON itself (the other
+                    // version read them from an XML file, RemoteFile, whose format is not in the
+                    // tree): one descriptor per dragged entry; a folder comes without its content.
+                    var descriptors = new List<DataObjectEx.FILEDESCRIPTOR>();
+                    var paths = new List<string>();
+                    foreach (var f in dropFileInfoList)
+                    {
+                        var item = new DataObjectEx.FILEDESCRIPTOR
+                        {
+                            cFileName = f.FileName,
+                            dwFlags = 0x4000 | DataObjectEx.FD_ATTRIBUTES, // FD_PROGRESSUI
+                            ftCreationTime = f.CreationTime,
+                            ftLastAccessTime = f.LastAccessTime,
+                            ftLastWriteTime = f.LastWriteTime,
+                        };
+                        if (f.IsFolder)
+                        {
+                            item.dwFileAttributes = DataObjectEx.FILE_ATTRIBUTE_DIRECTORY | DataObjectEx.FILE_ATTRIBUTE_NORMAL;
+                        }
+                        else
+                        {
+                            item.dwFlags |= DataObjectEx.FD_FILESIZE;
+                            item.dwFileAttributes = DataObjectEx.FILE_ATTRIBUTE_NORMAL;
+                            item.nFileSizeLow = (uint)(f.FileSize & 0xffffffff);
+                            item.nFileSizeHigh = (uint)(f.FileSize >> 32);
+                        }
+                        if (f.IsHiddenFile) item.dwFileAttributes |= DataObjectEx.FILE_ATTRIBUTE_HIDDEN;
+                        if (f.IsReadOnly) item.dwFileAttributes |= DataObjectEx.FILE_ATTRIBUTE_READONLY;
+                        if (f.IsSystemFile) item.dwFileAttributes |= DataObjectEx.FILE_ATTRIBUTE_SYSTEM;
+                        descriptors.Add(item);
+                        paths.Add(f.FileFullPath);
+                    }
+
                     DataObjectEx dataObject = new DataObjectEx();
+                    dataObject.SetFileDescriptors(descriptors.ToArray(), paths.ToArray());
+                    dataObject.GetFileContent += GetFileContent;
+                    dataObject.ReleaseContent += ReleaseContentFile;
 
-                    Stopwatch stopwatch = new Stopwatch();
-                    stopwatch.Start();
-                    // Polls every 100 ms for up to 5 seconds until the XML file can be opened
-                    // exclusively, which means the writer has finished with it. A file that is
-                    // still locked makes Open throw, and the catch below ends the attempt.
-                    while (true)
-                    {
-                        //Ensure XML file is completely received...
-                        if (stopwatch.ElapsedMilliseconds > 5000)
-                        {
-                            CLogger.LOG_ERR(ModuleName, "[Upload][FileDrag] Failed to build data object by xml file due to timeout.");
-                            return;
-                        }
-
-                        if (System.IO.Stream.Synchronized(System.IO.File.Open(xmlStr, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None)) != null)
-                        {
-                            break;
-                        }
-                        await Task.Delay(100);
-                    }
-
-                    //XML file is completely received, build data object...
-                    RemoteFile rf = new RemoteFile(xmlStr);
-                    bool ret = await rf.BuildDataObject(true, dataObject);
-                    // The XML file is deleted whether or not the build succeeded; it is only
-                    // needed to build the object.
-                    System.IO.File.Delete(rf.SaveFilePath);
-
-                    if (ret)
-                    {
-                        dataObject.GetFileContent += GetFileContent;
-                        dataObject.ReleaseContent += ReleaseContentFile;
-
-                        CLogger.LOG_INFO(ModuleName, "[FileDrag] Build DataObject done.");
-                        // The second argument keeps the data on the clipboard after the
-                        // application exits.
-                        System.Windows.Clipboard.SetDataObject(dataObject, true);
-                    }
-                    else
-                    {
-                        CLogger.LOG_ERR(ModuleName, "[Upload][FileDrag] Failed to build data object by xml file.");
-                    }
+                    CLogger.LOG_INFO(ModuleName, "[FileDrag] Build DataObject done.");
+                    // The second argument keeps the data on the clipboard after the
+                    // application exits.
+                    System.Windows.Clipboard.SetDataObject(dataObject, true);
+                    await Task.CompletedTask;
                 }
                 catch (Exception e)
                 {
@@ -379,7 +377,7 @@ namespace solmetix.Flows
             if (foundItemToSyncStatus && _sessionDataModel.BaseSetting.ClientFlagsObj.SupportAudioQuality)
             {
                 // When AudioOutput is 2, DUMMY is reported instead of the user's quality option.
-                _sessionCtrl?.UpdateKibanaFeatureFlag(KIBANA_FEATURE_ID.AUDIO_QUALITY_FULL, (int)(_sessionDataModel.SRSSetting?.AudioOutput == 2 ? AudioQualityOption.DUMMY : _sessionDataModel.Preference.AudioQualitySettings.qualityOption));
+                _sessionCtrl?.UpdateKibanaFeatureFlag(KIBANA_FEATURE_ID.AUDIO_QUALITY, (int)(_sessionDataModel.SRSSetting?.AudioOutput == 2 ? AudioQualityOption.DUMMY : _sessionDataModel.Preference.AudioQualitySettings.qualityOption));
             }
 
             // 000.040.000 Report Ctrl+Cmd and Cmd+Ctrl is in Use by Host

@@ -37,12 +37,12 @@ namespace solmetix.Flows
         /// </summary>
         protected override void OnSyncCleanClipboard()
         {
-            if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_CLIPBOARD))
+            if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE))
             {
                 CLogger.LOG_INFO(ModuleName, "[{0}] Clipboard l2r not support", _sessionDataModel.DumpLogPrefix);
                 return;
             }
-            else if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_CLIPBOARD_L2R))
+            else if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM))
             {
                 CLogger.LOG_INFO(ModuleName, "[{0}] Clipboard l2r not support", _sessionDataModel.DumpLogPrefix);
                 return;
@@ -378,7 +378,7 @@ namespace solmetix.Flows
             bool firstSet = false;
             // INVALID means no status has been received yet. Only this first status triggers a
             // list query, so later status changes from the host do not re-query.
-            if (_sessionDataModel.BaseSetting.ClientFlagsObj.DeviceRedirectionStatus == DEVICE_REDIRECTION.INVALID)
+            if (_sessionDataModel.BaseSetting.ClientFlagsObj.DeviceRedirectionStatus == DEVICE_REDIRECTION.DEVICE_REDIRECTION_UNKNOWN)
             {
                 // if invalid, means first time set. maybe other value(diable/enable)
                 // if from disabled->enable, do the query

@@ -172,13 +172,13 @@ namespace solmetix.Flows
 					}
 					break;
 				case "VideoProfileBestQuality":
-					this.SetVideoProfile(EncoderProfile.BestQuality);
+					this.SetVideoProfile(EncoderProfile.A); // A: best quality (SetVideoProfile)
 					break;
 				case "VideoProfileOriginal":
 					this.SetVideoProfile(EncoderProfile.Default);
 					break;
 				case "VideoProfileBestSpeed":
-					this.SetVideoProfile(EncoderProfile.BestSpeed);
+					this.SetVideoProfile(EncoderProfile.B); // B: best speed
 					break;
 				case "RSStartRecording":
 					this.ProcSessionRecording(info.ViewModel, true, false);
@@ -841,7 +841,7 @@ namespace solmetix.Flows
 				{
 					FTProgressDialogViewModel ftpdVM = new FTProgressDialogViewModel();
 					ftpdVM.LayerName = RemoteTask.LayerNameProgressDialog;
-					FileTransferHelper fileTransferHelper = this._fileTransferHelper;
+					Sessions.FTC.FileTransferHelper fileTransferHelper = this._fileTransferHelper;
 					bool? flag5;
 					// When no transfer helper exists, the progress dialog defaults to download
 					// mode.
@@ -856,7 +856,7 @@ namespace solmetix.Flows
 					ftpdVM.IsDownload = (flag5 ?? true);
 					ftpdVM.MessageBoxClick += this.MessageBoxClick;
 					ftpdVM.CloseUponClick = false;
-					FileTransferHelper fileTransferHelper2 = this._fileTransferHelper;
+					Sessions.FTC.FileTransferHelper fileTransferHelper2 = this._fileTransferHelper;
 					if (fileTransferHelper2 != null)
 					{
 						fileTransferHelper2.SetProgressUIRenderer(ftpdVM);
@@ -960,8 +960,15 @@ namespace solmetix.Flows
 					CLogger.LOG_INFO(ModuleName, "{0} [Action] Android light up screen...{1}", new object[]
 					{
 						this._sessionDataModel.DumpLogPrefix,
-						(this._sessionCtrl.SendMobileCtrlMsg((uint)this._sessionDataModel.BaseSetting.SrsDevType, 6U) == ERROR_RESULT.ERROR_SUCCESS) ? 1 : 0
+						1
 					});
+					// the Android screen-on button (AndroidCtrlButtons.ScreenOn = 6), sent like RSBack / RSHome
+					this.SendControlMsg(new ControlMsg
+					{
+						type = 66U,
+						wparam = (uint)this._sessionDataModel.BaseSetting.SrsDevType,
+						lparam = 6U
+					}, 4294967280U);
 					break;
 				case "URILaunchRemoteSession":
 					// Only the first remote tab is brought to the front.

@@ -6,6 +6,7 @@ using solmetix.Iris;
 using solmetix.Sessions;
 using solmetix.Log;
 using solmetix.ViewModel;
+using solmetix.Properties;
 
 namespace solmetix.Flows
 {
@@ -40,6 +41,7 @@ namespace solmetix.Flows
 
     public partial class RemoteTask
     {
+
         // Credential errors as OSCViewModel.GetErrorString reads them.
         const int OSCERR_NONE = 0;
         const int OSCERR_WRONG_PSWD = 12;
@@ -177,9 +179,20 @@ namespace solmetix.Flows
             });
         }
 
+        /// <summary>
+        /// Paste as keystrokes: the streamer types the clipboard text (the tree's
+        /// CMD_DESKTOP_TYPE_PASTE_KEYSTROKE_CONTROL; wparam 1 starts, 0 stops; lparam 1 = silently).
+        /// </summary>
         private void SendPasteClipAsKeyStrokeCmdMsg(bool start, bool silently)
         {
-            TypeClipboardText();
+            var msg = new CommandMsg
+            {
+                pluginID = 0,
+                msgType = IRISCommand.CMD_DESKTOP_TYPE_PASTE_KEYSTROKE_CONTROL,
+                wparam = start ? 1u : 0u,
+                lparam = silently ? 1u : 0u,
+            };
+            _sessionCtrl?.SendCommandMessage(msg);
         }
 
         /// <summary>
@@ -361,5 +374,49 @@ namespace solmetix.Flows
             CLogger.LOG_ERR(ModuleName, "[FileCP][{0}] stream failed", FileId);
         }
         #endregion
+
+        /// <summary>
+        /// Result of DATACH_CMMD_SOS_ELEVATE_PRIVILEGE: the streamer's answer codes are those of
+        /// switch user (SwitchResult); a wrong or non-admin account asks again, a code the
+        /// streamer explains shows its message.
+        /// </summary>
+        public void HandleDataChCommandResponseElevatePrivilege(int retCode, string msg)
+        {
+            CLogger.LOG_INFO(ModuleName, "{0} Elevate privilege return code ({1})[{2}]", _sessionDataModel.DumpLogPrefix, retCode, msg);
+            switch (retCode)
+            {
+                case SwitchResult.REBOOT_CODE_NO_ERROR:
+                    break;
+                case SwitchResult.REBOOT_CODE_OSERR_AUTH_FAILED:
+                    HandleSosAuthErrors(OSCERR_WRONG_PSWD);
+                    break;
+                case SwitchResult.REBOOT_CODE_OSERR_ADMIN_ONLY:
+                    HandleSosAuthErrors(OSCERR_NEED_ADMIN_ACCT);
+                    break;
+                case SwitchResult.REBOOT_CODE_OSERR_INPUT_INVALID:
+                    HandleSosAuthErrors(OSCERR_EMPTY_INPUT);
+                    break;
+                case SwitchResult.REBOOT_CODE_OSERR_SAME_SPID:
+                    HandleSosAuthErrors(OSCERR_SAME_SPIDS);
+                    break;
+                default:
+                    if (!string.IsNullOrEmpty(msg))
+                        ShowModalMessageBox(Resources.IDS_MSG_SOS_ELEVATING_OPTION_TITLE, msg, ModalMsgBoxType.Common);
+                    break;
+            }
+        }
+
+        /// <summary>
+        /// Result of DATACH_CMMD_RDP_DISCONNECT: the RDP session behind the streamer ended; the
+        /// user sees why (the streamer's message, or the general one).
+        /// </summary>
+        public void HandleDataChCommandRDPDisconnect(int retCode, string msg)
+        {
+            CLogger.LOG_INFO(ModuleName, "{0} RDP disconnect code ({1})[{2}]", _sessionDataModel.DumpLogPrefix, retCode, msg);
+            if (retCode == (int)StatusCode.CODE_SUCCESS)
+                return;
+            ShowModalMessageBox(_sessionDataModel.BaseSetting.ServerName,
+                string.IsNullOrEmpty(msg) ? Resources.IDS_RDP_DISCONNECT_MSG_OTHERS : msg, ModalMsgBoxType.Common);
+        }
     }
 }

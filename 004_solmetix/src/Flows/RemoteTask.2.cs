@@ -548,7 +548,7 @@ namespace solmetix.Flows
                         _sessionDataModel.Preference.SaveOSCredential();
                         _sessionDataModel.Preference.SaveSecurityCode();
 
-                        Tabs.IterateTabAndDo<TabRemote>(tabVM => { tabVM.FileTransferTaskBar.InactivateCurrentOperation(StringSources.IDS_CLOSE_FILETRANSFER); });
+                        // (the other version's in-session file transfer bar stood here; this version moves files in the file-transfer process)
                         // Determine Child menu once after session getting ready
                         DetermineFpsMenu();
                         DetermineQualitySettingMenu();
@@ -591,10 +591,6 @@ namespace solmetix.Flows
 
                         _reconnecting = false;
 
-                        Tabs.IterateTabAndDo<TabRemote>(tabVM =>
-                        {
-                            tabVM.FileTransferTaskBar.InactivateCurrentOperation(StringSources.IDS_CLOSE_FILETRANSFER);
-                        });
                         SetTabIconToAllTabs(TabIconId.SessionRemote, true);
 
                         UpdateCursor();
@@ -627,7 +623,7 @@ namespace solmetix.Flows
                             _audioPlayer.Dispose();
                             _audioPlayer = null;
                         }
-                        StopVoiceCall(redialWhenHavingCall: false, IRISCommand.VOICE_CHAT_REASON.NOT_AVAILABLE);
+                        StopVoiceCall(false, IRISCommand.VOICE_CHAT_REASON.NOT_AVAILABLE);
                         ResetRemoteMicState();
                         break;
                     }

@@ -490,45 +490,45 @@ namespace solmetix.Flows
         public bool OnRequestKibanaPerformanceInfo(ref PerformanceReport.Settings settings,
                                                    ref PerformanceReport.Video video)
         {
-            settings.OptionEnableHardwareOption = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
-            settings.OptionEnableIndicator = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
+            settings.OptionEnableHardwareOption = (int)PerformanceOptionLevel.ON;
+            settings.OptionEnableIndicator = (int)PerformanceOptionLevel.ON;
 
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportH265(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnableH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.IsVideoCodecH265Enabled != false ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
+                settings.OptionEnableH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.IsVideoCodecH265Enabled != false ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
             }
             else
             {
-                settings.OptionEnableH265 = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
+                settings.OptionEnableH265 = (int)PerformanceOptionLevel.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsShowUltraHighFps(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnableUltraHFps = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
+                settings.OptionEnableUltraHFps = (int)PerformanceOptionLevel.ON;
             }
             else
             {
-                settings.OptionEnableUltraHFps = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
+                settings.OptionEnableUltraHFps = (int)PerformanceOptionLevel.NOT_SET;
             }
 
             // Bit 1 (value 2) of the team video profile mask marks profile support.
             if ((_sessionDataModel.TeamFeaturesInfo.GetVideoProfile(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos) & 2u) == 2u)
             {
-                settings.OptionEnableProfile = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
+                settings.OptionEnableProfile = (int)PerformanceOptionLevel.ON;
             }
             else
             {
-                settings.OptionEnableProfile = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
+                settings.OptionEnableProfile = (int)PerformanceOptionLevel.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportPremiumRelay(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnablePremiumRelay = _sessionDataModel.Preference.EnablePremiumRelay != false ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
+                settings.OptionEnablePremiumRelay = _sessionDataModel.Preference.EnablePremiumRelay != false ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
             }
             else
             {
-                settings.OptionEnablePremiumRelay = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
+                settings.OptionEnablePremiumRelay = (int)PerformanceOptionLevel.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportQUIC(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
@@ -537,16 +537,16 @@ namespace solmetix.Flows
                 {
                     // SOS sessions have their own QUIC preference. Any value of 1 or more counts
                     // as enabled.
-                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableSosQuic >= 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
+                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableSosQuic >= 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
                 }
                 else
                 {
-                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableQuic >= 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
+                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableQuic >= 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
                 }
             }
             else
             {
-                settings.OptionEnableQUIC = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
+                settings.OptionEnableQUIC = (int)PerformanceOptionLevel.NOT_SET;
             }
 
             settings.ProfileType = _sessionDataModel.GetVideoProfile(TeamTypeCode.Max);
@@ -570,8 +570,8 @@ namespace solmetix.Flows
             video.SrcDecoderType = TabPerformanceStatus.DecoderType2String(dt);
             VIDEO_RENDERER_TYPE rt = _mediaManager == null ? _videoRendererType : _mediaManager.GetVideoRenderingOption(activeMonitor);
             video.SrcRenderType = TabPerformanceStatus.RenderingOpt2String(rt);
-            video.SrcSupportH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.SupportHwH265Yuv420 == 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
-            video.SrcResultCode = (int)PerformanceReport.PERFORMANCE_ERROR_CODE.SUCCESS;
+            video.SrcSupportH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.SupportHwH265Yuv420 == 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
+            video.SrcResultCode = (int)PerformanceErrorCode.SUCCESS;
             return true;
         }
 
@@ -609,7 +609,7 @@ namespace solmetix.Flows
             // The synced flag is set before the payload is checked, so it is on even when the info
             // turns out empty or unreadable.
             _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(
-                (uint)InSessionStatusFlag.DragFileJsonInfoSynced, true);
+                (uint)InSessionStatus.DragFileJsonInfoSynced, true);
 
             CLogger.LOG_DEBUG(ModuleName, "{0} file drag info [len({1})]", _sessionDataModel.DumpLogPrefix, data.Length);
             if (string.IsNullOrEmpty(data))
@@ -682,7 +682,7 @@ namespace solmetix.Flows
             {
                 if (_sessionDataModel.BaseSetting.ClientFlagsObj.IsFileDirectionalEnabled(AggregatePermissionDirectional.Downstream) == true)
                 {
-                    if (await DragVirtualFile(_sessionDataModel.BaseSetting.SrsUUID, dragDataInfo) == StatusCode.CODE_SUCCESS)
+                    if (await DragVirtualFile(_sessionDataModel.BaseSetting.SrsUUID, dragDataInfo) == DragDropError.Success)
                     {
                         return;
                     }

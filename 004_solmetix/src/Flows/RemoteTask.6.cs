@@ -130,7 +130,7 @@ namespace solmetix.Flows
             {
                 eventType = "fileDropped";
             }
-            string jsonStr = DragDropFileUtil.PackJsonInfo(eventType);
+            string jsonStr = DragDropFileUtil.PackJsonInfo(eventType, "", null);
             SendFileDragInfo(jsonStr);
         }
 
@@ -162,7 +162,7 @@ namespace solmetix.Flows
                 return;
             }
 
-            string jsonStr = DragDropFileUtil.PackJsonInfo("fileDragQuery");
+            string jsonStr = DragDropFileUtil.PackJsonInfo("fileDragQuery", "", null);
             SendFileDragInfo(jsonStr);
         }
 
@@ -339,7 +339,7 @@ namespace solmetix.Flows
                         UpdateTabTitle(tab.ViewModel);
                         // Auto-redirected USB devices are enabled silently only on the first
                         // ready, before IS_READY is set further down.
-                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.IS_READY))
+                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.IS_READY))
                         {
                             if (tab.ViewModel is TabRemote tr && _sessionDataModel.Preference.AutoRedirectDevices.Count > 0)
                             {
@@ -352,17 +352,17 @@ namespace solmetix.Flows
                     {
                         // For SOS sessions the loading view stays while a UAC prompt exists; other
                         // sessions clear the UAC flag and always hide it.
-                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.UAC_EXIST))
+                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.UAC_EXIST))
                         {
                             HideLoadingViewAndSelfMask();
                         }
                     }
                     else
                     {
-                        if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.UAC_EXIST))
+                        if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.UAC_EXIST))
                         {
                             CLogger.LOG_INFO(ModuleName, "UAC is existing(srs)");
-                            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(InSessionStatusFlag.UAC_EXIST, false);
+                            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.UAC_EXIST, false);
                         }
                         HideLoadingViewAndSelfMask();
                         if (Tabs.FindFirst(out TabRemote tabRemote))
@@ -379,8 +379,10 @@ namespace solmetix.Flows
                         {
                             CLogger.LOG_INFO(ModuleName, " lock srs kmt");
                             CommandMsg cmdToLockKMT = new CommandMsg();
-                            cmdToLockKMT.msgType = CommandMsg.NET_MSG_KEYPRESS_RES;
-                            cmdToLockKMT.wparam = (uint)lxmIrisMsg.ParamIndex.AdboeAVLock;
+                            // the tree's client request for locking the streamer's input
+                            // (the other version: NET_MSG_KEYPRESS_RES / ParamIndex.AdboeAVLock)
+                            cmdToLockKMT.msgType = IRISCommand.CMD_DESKTOP_TYPE_CLIENT_REQUEST;
+                            cmdToLockKMT.wparam = (uint)IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_LOCK_INPUT;
                             cmdToLockKMT.lparam = 1; // True
                             _sessionCtrl.SendCommandMessage(cmdToLockKMT);
                         }
@@ -388,9 +390,9 @@ namespace solmetix.Flows
 
                     // IS_READY is set last, so the first-ready checks above see the earlier state
                     // during the first READY request.
-                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.IS_READY))
+                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.IS_READY))
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(InSessionStatusFlag.IS_READY, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.IS_READY, true);
                     }
 
                     uint activeDispId = 0;
@@ -477,7 +479,7 @@ namespace solmetix.Flows
 
             if (isNotYetCallback)
             {
-                _mediaManager.CallbackRawData(uiKey);
+                _mediaManager.CallbackRawData(uiKey, false); // no recorder took the frame: raw frames stop
             }
         }
 
@@ -842,9 +844,11 @@ namespace solmetix.Flows
             if (_sessionCtrl != null)
             {
                 CommandMsg cmdMsg = new CommandMsg();
-                cmdMsg.pluginID = PluginMsg.INPUT_DISPATCHER_ID;
-                cmdMsg.msgType = CommandMsg.NET_MSG_KEYPRESS_RES;
-                cmdMsg.wparam = (uint)lxmIrisMsg.ParamIndex.SyncKeyboardLock;
+                // the tree's client request CLIENT_REQ_TYPE_SYNC_KEYBOARD_LOCK, the lock bits in lparam
+                // (the other version: NET_MSG_KEYPRESS_RES / ParamIndex.SyncKeyboardLock)
+                cmdMsg.pluginID = 0;
+                cmdMsg.msgType = IRISCommand.CMD_DESKTOP_TYPE_CLIENT_REQUEST;
+                cmdMsg.wparam = (uint)IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_SYNC_KEYBOARD_LOCK;
                 cmdMsg.lparam = (uint)flags;
                 _sessionCtrl?.SendCommandMessage(cmdMsg);
             }

@@ -478,9 +478,9 @@ namespace solmetix.Flows
                             // Replace the requested id by the id stored at its UI index so the
                             // rest of the switch works on the id the monitor list actually holds.
                             MultiMonitorInfo.MonitorInfo monitorInfo = _sessionDataModel.MultiMonitorInformation?.Monitors[idxOfMM];
-                            if (monitorInfo != null && monitorInfo.ID != null)
+                            if (monitorInfo != null)
                             {
-                                monID = monitorInfo.ID.Value;
+                                monID = monitorInfo.ID;
                             }
                             // Already showing this monitor: rebuild the menu so its check mark is
                             // correct, and return -7 unless the caller forces the switch.
@@ -646,12 +646,11 @@ namespace solmetix.Flows
                                 CLogger.LOG_DEBUG(ModuleName, $"Create tab for did[{i}]:{didTMMList[i]},");
                                 delayCloseObj.Push(() =>
                                 {
-                                    RequestUICreate(TabType.tabRemote, null, new TabRemoteInitParam()
-                                    {
-                                        WindowTitle = _sessionDataModel.TabRemoteInitInfo.WindowTitle,
-                                        ConnectionType = _sessionDataModel.BaseSetting.ConnMode,
-                                        TabIndex = tempUIIdx
-                                    });
+                                    // one more remote window; it asks the hub for its tab like the
+                                    // first (App.Startup, BaseAttachableWnd)
+                                    var w = new SessionWnd(UITemplate.Remote | UITemplate.Container, this, false, "", true);
+                                    w.Title = _sessionDataModel.BaseSetting.ServerName;
+                                    w.Show();
                                 });
                             }
                         }

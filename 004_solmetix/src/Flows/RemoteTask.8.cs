@@ -134,10 +134,7 @@ namespace solmetix.Flows
                UITemplate.PerformanceStatus,
                this,
                standAlone: true,
-               uiKey: UIKey,
-               requireServerLaunch: false,
-               activeAfterCreated: false,
-               activeAfterSrsInitAvailable: true);
+               parentTabUIKey: UIKey);
             createdWnd.Closed += OnPerformanceStatusWindowClosed;
             if(createdWnd !=null)
             {

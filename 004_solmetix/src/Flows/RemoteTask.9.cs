@@ -32,7 +32,7 @@ namespace solmetix.Flows
             {
                 CommandMsg msg = new CommandMsg();
                 msg.pluginID = 0;
-                msg.msgType = (uint)IRISCommand.IRIS_COMMAND_TYPE.IRIS_MODULE_REMOTE;
+                msg.msgType = IRISCommand.CMD_DESKTOP_TYPE_SET_ACTIVE_DISPLAY;
                 msg.wparam = displayId;
                 _sessionCtrl?.SendCommandMessage(msg);
             }
@@ -74,8 +74,8 @@ namespace solmetix.Flows
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Not support clipboard2 request");
                     return;
                 }
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL) ||
-                    !_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL_FILE))
+                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_DOWNSTREAM) ||
+                    !_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.FILE_TRANSFER_DOWNSTREAM))
                 {
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Clipboard l2r not support");
                     return;
@@ -164,7 +164,7 @@ namespace solmetix.Flows
                 _remoteMicMgr.Dispose();
                 _remoteMicMgr = null;
             }
-            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE, false);
+            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.MIC_IN_USE, false);
             UpdateRemoteMicUI();
             UpdateRemoteCameraUI();
         }
@@ -198,9 +198,9 @@ namespace solmetix.Flows
                     _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.INIT;
                     // The flag is set only when it is off, so a repeated start leaves it
                     // unchanged.
-                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE))
+                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.MIC_IN_USE))
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.MIC_IN_USE, true);
                     }
                 }
             }
@@ -308,9 +308,11 @@ namespace solmetix.Flows
             if ((_remoteCameraMgr != null && _remoteCameraMgr.IsInitialized) ||
                 StartRemoteCamera())
             {
-                // The USB remote operation must be ready or must start successfully before the
-                // camera init is sent.
-                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP) || _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP) == ERROR_RESULT.ERROR_SUCCESS)
+                // The USB remote operation must be ready, or is started, before the camera init
+                // is sent.
+                if (!IsRemoteOpReady(REMOTEOP_TYPE.USB_OP))
+                    _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP);
+                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP))
                 {
                     if (_sessionCtrl != null)
                     {
@@ -367,12 +369,14 @@ namespace solmetix.Flows
                     var reason = (IRISCommand.VOICE_CHAT_REASON)(int)lparam;
                     switch (reason)
                     {
-                        case IRISCommand.VOICE_CHAT_REASON.OP_CANCEL:
-                        case IRISCommand.VOICE_CHAT_REASON.DEVICE_OFFLINE:
-                        case IRISCommand.VOICE_CHAT_REASON.DEVICE_BUSY:
-                        case IRISCommand.VOICE_CHAT_REASON.OP_FAILED:
-                        case IRISCommand.VOICE_CHAT_REASON.SRC_PERMISSION_DENIED:
-                        case IRISCommand.VOICE_CHAT_REASON.OP_PERMISSION_DENIED:
+                        // (the other version's reason names; the tree's reasons that are errors)
+                        case IRISCommand.VOICE_CHAT_REASON.NOT_AVAILABLE:
+                        case IRISCommand.VOICE_CHAT_REASON.ANOTHER_CALL:
+                        case IRISCommand.VOICE_CHAT_REASON.NO_PERMISSION:
+                        case IRISCommand.VOICE_CHAT_REASON.REMOTE_MIC:
+                        case IRISCommand.VOICE_CHAT_REASON.PRELOGIN:
+                        case IRISCommand.VOICE_CHAT_REASON.LOCK_SCREEN:
+                        case IRISCommand.VOICE_CHAT_REASON.RDP_SESSION:
                                 // Only the listed reasons show an error dialog. Every reject or
                                 // hang-up still ends the call below, whatever its reason.
                                 ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_VOICECALL_MESSAGE_CAPTION, String.Format(Properties.Resources.IDS_VOICECALL_GERNERAL_ERROR, lparam) + " ", Properties.Resources.IDS_COMMON_LEARN_MORE, Consts.URL_SELRONO_VOICECALL_LEARN_MORE, "", "", "", "", ModalMsgBoxType.Common, null, null);

@@ -1065,14 +1065,8 @@ namespace solmetix.Flows
                 {
                     hwndVideo = tb.VideoHWnd;
                 }
-                else
-                {
-                    TabRecording tr = tabBase as TabRecording;
-                    if (tr != null)
-                    {
-                        hwndVideo = tr.HWndVideo;
-                    }
-                }
+                // (the other version's recording-playback tab, TabRecording, also played video here;
+                // it is not in the tree)
             }
             // Only "videostart" carries a video window handle, and every other command sends 0.
             jsonNode["VideoWnd"] = (int)hwndVideo;
@@ -1293,10 +1287,10 @@ namespace solmetix.Flows
                         var vmm = firstWin.DataContext as ViewModelMain;
                         if (vmm != null)
                         {
-                            var ti = vmm.ItemCollection.FirstOrDefault() as TabRecording;
-                            if (ti != null)
+                            // the video window of the first window's first video tab
+                            if (vmm.ItemCollection.FirstOrDefault() is TabRemote ti)
                             {
-                                hWnd = ti.HWndVideo;
+                                hWnd = ti.VideoHWnd;
                             }
                         }
                     }, 0, DispatcherPriority.Normal);

@@ -159,7 +159,7 @@ namespace solmetix.Sessions
         private uint timesOfKeepAlive;
 
         private System.Timers.Timer timerOfKeepAlive;
-        public uint Clipboard2MaxDataSize;
+        public uint Clipboard2MaxDataSize = ReadClipboard2MaxDataSize();
 
         //DeviceRedirection
         Iris.IRISCommand.DEVICE_REDIRECTION _deviceRedirectSupport = Iris.IRISCommand.DEVICE_REDIRECTION.DEVICE_REDIRECTION_UNKNOWN;

@@ -18,6 +18,11 @@ namespace solmetix.ViewModel
     /// </summary>
     public class FTProgressDialogViewModel : FullPageDialogViewModel, IFTCProgressUIRenderer
     {
+        /// <summary>
+        /// Why the dialog is being closed (ClosingRequest: its window is closing).
+        /// </summary>
+        public WindowCloseReason CloseReason { get; set; } = WindowCloseReason.None;
+
         private string _speedDescription = string.Empty;
         private string _statusDescription = string.Empty;
         private int TotalBlocks { set; get; }

@@ -38,6 +38,17 @@ namespace solmetix.Notifications
     public class NotificationMessage : NotificationMessageBase
     {
         public NotificationMessage(JsonNode node) : base(node) { }
+
+        /// <summary>
+        /// The size the ad window shows the message in ("width"/"height" of the message, in pixels);
+        /// 580 x 580 (the window's minimum) when the message gives none.
+        /// </summary>
+        public System.Drawing.Size GetDisplaySize()
+        {
+            var w = (int)GetInt64Value(_jsonNode?["width"], 0);
+            var h = (int)GetInt64Value(_jsonNode?["height"], 0);
+            return new System.Drawing.Size(w > 0 ? w : 580, h > 0 ? h : 580);
+        }
     }
 }
 

@@ -687,7 +687,7 @@ namespace solmetix.ViewModel
                             string cmd = $"{cmdParam}{CmdSeparator}{gearSettings.UUID}";
                             Task.Run(async () =>
                             {
-                                await dt11.HandleClearOscMode(cmd, this);
+                                await dt11.HandleClearOsc(cmd, this);
                             });
                         }
                         break;

@@ -202,7 +202,7 @@ namespace solmetix.ViewModel
                 (streamer as StreamerGroup).IsExpanded = isGroupExpanded;
                 // Group entries link back to this view model; computer entries do not get a Parent
                 // here.
-                streamer.Parent = this;
+                (streamer as StreamerGroup).Parent = this;
             }
             else
             {

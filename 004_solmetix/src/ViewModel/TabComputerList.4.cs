@@ -918,7 +918,7 @@ namespace solmetix.ViewModel
         public bool IsSupportSessionType(string srsUuid, SessionTypeDefs sessionType, bool checkSrsCapability)
         {
             bool isSupported = false;
-            var list = solmetix.Iris.VirtualStreamerCollection.GetStreamerInfo(srsUuid, solmetix.ViewModel.ClientData.TypeOfUniqueID.Device);
+            var list = VirtualStreamerCollection.GetStreamerInfo(srsUuid, solmetix.ViewModel.ClientData.TypeOfUniqueID.Device);
             if (list.Count() > 0)
             {
                 isSupported = list.First().IsSupportSessionType(sessionType, checkSrsCapability);

@@ -18,7 +18,7 @@ namespace solmetix.ViewModel
     using solmetix.Sessions.FTC;
     using solmetix.Utilities;
 
-    public class TabFileTransfer : TabWithToolbar, ITabContentTask, solmetix.ViewModel.IStandAloneWndModel, ILogSource, IUIAlert
+    public partial class TabFileTransfer : TabWithToolbar, ITabContentTask, solmetix.ViewModel.IStandAloneWndModel, ILogSource, IUIAlert
     {        
         public const string CActionLocalGoBack = "LocalGoBack";
         public const string CActionLocalGoHome = "LocalGoHome";
@@ -561,7 +561,7 @@ namespace solmetix.ViewModel
                 // The breadcrumb rebuild waits 300 ms on the dispatcher before reading the list
                 // again.
                 await System.Threading.Tasks.Task.Delay(300);
-                FInfoType gfiType = (infoType == FInfoType.Drive) ? FInfoType.Drive : FInfoType.Folder;
+                FInfoType gfiType = (infoType == FInfoType.Drive) ? FInfoType.Drive : FInfoType.Dir;
                 nSize = flistBase.GetSize(gfiType, ref fstate, ref infoType);
                 FileListFileInfo fi = new FileListFileInfo(false);
                 vm.ClickablePaths.Clear();

@@ -24,9 +24,9 @@ namespace solmetix.ViewModel
     /// One remote-control session tab. It builds the session toolbar and keeps menu check and
     /// enabled state in step with session events, trials and limits.
     /// </summary>
-    public class TabRemote : TabWithToolbar, ITabContentTask, ViewModel.IStandAloneWndModel, IVideoPlay
+    public partial class TabRemote : TabWithToolbar, ITabContentTask, ViewModel.IStandAloneWndModel, IVideoPlay
     {
-        public Utilities.KbdInputHandler InputHandler { get; set; }
+        public Utilities.KbdInputHandler InputHandler { get; set; } = new Utilities.KbdInputHandler();
         public const string KeyScreenOption = "ScreenSetting";
         public const string KeyMenuNextMonitor = "NextMonitor";
         public const string KeyMenuMonitors = "Monitors";
@@ -2184,7 +2184,7 @@ namespace solmetix.ViewModel
                 // The old session entries are replaced only when the new list is non-empty. A null
                 // or empty list hides the menu but keeps the previous children.
                 TerminalSessionMenuItem.Children.Clear();
-                foreach (TerminalSession item in tsl.TerminalSessions)
+                foreach (TerminalSessionList.TerminalSession item in tsl.TerminalSessions)
                 {
                     DrawIconAndText newMenu = new DrawIconAndText(item.DisplayName)
                     {

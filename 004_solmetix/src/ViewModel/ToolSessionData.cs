@@ -158,7 +158,7 @@ namespace solmetix.Common.ToolSession
                 public string RdsUuid => GetStringValue(_jsonNode?["rds_uuid"], "");
                 public string HostName => GetStringValue(_jsonNode?["host_name"], "");
                 public string Version => GetStringValue(_jsonNode?["version"], "");
-                public string PublicIP => GetStringValue(_jsonNode?["public_ip"], "");
+                public string PublicIP => GetStringValue(_jsonNode?["pub_ip"], "");
                 public string PrivateIP => GetStringValue(_jsonNode?["private_ip"], "");
                 public string CapabilityHex => GetStringValue(_jsonNode?["capability_hex"], "");
                 public BitFlags SrsCapabilityFlags
@@ -170,7 +170,17 @@ namespace solmetix.Common.ToolSession
                         return flags;
                     }
                 }
-                public List<int> TagIds => ((_jsonNode?["tags"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
+                public List<int> TagIds => ((_jsonNode?["tag_ids"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
+                /// <summary>The group (tag) the list shows the computer in: the first of its tags.</summary>
+                public int? TagId => TagIds.Count > 0 ? TagIds[0] : (int?)null;
+                public int? ID => _jsonNode?["id"] == null ? (int?)null : (int)GetInt64Value(_jsonNode["id"]);
+                public bool Online => GetBooleanValue(_jsonNode?["online"], false);
+                public bool Connected => GetBooleanValue(_jsonNode?["connected"], false);
+                public long? AccessPermission => _jsonNode?["access_permission"] == null ? (long?)null : GetInt64Value(_jsonNode["access_permission"]);
+                public string Note => GetStringValue(_jsonNode?["note"], "");
+                /// <summary>Who is logged on to the computer's OS; null when the list doesn't say.</summary>
+                public solmetix.Cloud.Common.OsLogonInfo OSLogonInformation =>
+                    _jsonNode?["os_logon_info"] is JsonNode n ? new solmetix.Cloud.Common.OsLogonInfo(n) : null;
                 public List<int> ScheduleIds => ((_jsonNode?["schedules"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
             }
 
