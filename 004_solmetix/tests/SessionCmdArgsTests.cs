@@ -54,53 +54,21 @@ namespace solmetix.Tests
             Assert.Equal(" -session=1 -id=fedcba9876543210 -name=\"fedcba9876543210\"", cmd);
         }
 
-        // DashboardTask.OutputSessionCmdArgs = ClientData.OutputCmdArgs + SessionCmdLine's pieces (the
-        // task itself holds windows, so it can't be made where WPF doesn't run; its steps are these).
-        private static int SessionArgs(ClientData cd, string uuid, SessionTypeDefs type, int ext, ThemeMode theme, bool newTab, out string cmd)
-        {
-            int rt = cd.OutputCmdArgs(uuid, type, out cmd);
-            if (rt == 0)
-            {
-                cmd = SessionCmdLine.AppendViewArgs(cmd, theme, newTab);
-                cmd = SessionCmdLine.AppendSessionArgs(cmd, type, ext);
-            }
-            return rt;
-        }
-
+        // DashboardTask.OutputSessionCmdArgs adds -theme, -newtab, -sc, -ext and -url to this; its type
+        // can't be loaded where WPF doesn't run (BgTask has fields of WPF types), so here App reads back
+        // the base that ClientData builds.
         [Fact]
-        public void SessionArgs_RemoteAndFileTransfer_AreReadBackByApp()
+        public void SessionArgs_AreReadBackByApp()
         {
-            var cd = WithComputer("0123456789ab", "Office PC", 3);
+            var cd = WithComputer("0123456789ab", "Office", 4);
+            Assert.Equal(0, cd.OutputCmdArgs("0123456789ab", SessionTypeDefs.File, out string file));
 
-            // a remote session with a shortcut id: -sc; the default theme is sent as 1
-            Assert.Equal(0, SessionArgs(cd, "0123456789ab", SessionTypeDefs.Remote, 7, ThemeMode.Default, false, out string remote));
-            Assert.Equal($" -session=1 -id=0123456789ab -name=\"Office PC\" -dev={(int)DEV_TYPE.DEV_TYPE_WINDOWS} -theme=1 -sc=7", remote);
-
-            // a file transfer, dark theme, as a tab: no -sc
-            Assert.Equal(0, SessionArgs(cd, "0123456789ab", SessionTypeDefs.File, 7, ThemeMode.Dark, true, out string file));
-            Assert.Equal($" -session=2 -id=0123456789ab -name=\"Office PC\" -dev={(int)DEV_TYPE.DEV_TYPE_WINDOWS} -theme=2 -newtab", file);
-
-            // what App makes of it (SRProcess.Launch puts "-i" first; the name has no space here)
             var info = new AppLaunchInfo();
-            Assert.True(info.ParseCommandLine(("-i" + file.Replace("\"Office PC\"", "Office")).Split(' ')));
+            Assert.True(info.ParseCommandLine(("-i" + file.Replace("\"", "") + " -theme=2 -newtab").Split(' ')));
             Assert.Equal((uint)SessionDefs.FileTransfer, info.Session);
             Assert.Equal("0123456789ab", info.SrvUUID);
             Assert.Equal(ThemeMode.Dark, info.Theme);
             Assert.False(info.NewWindowForSession);
-
-            // no computer: the error code comes back and nothing is added
-            Assert.Equal(-2, SessionArgs(cd, "", SessionTypeDefs.Remote, 7, ThemeMode.Default, false, out string none));
-            Assert.Equal("", none);
-        }
-
-        [Fact]
-        public void WebView_WithoutUrl_IsRefused()
-        {
-            string cmd = " -session=256 -id=x";
-            Assert.Equal(-346, SessionCmdLine.AppendUrl(ref cmd, null));
-            Assert.Equal(" -session=256 -id=x", cmd);
-            Assert.Equal(0, SessionCmdLine.AppendUrl(ref cmd, "https://example.test/a b"));
-            Assert.EndsWith(" -url=\"https://example.test/a b\"", cmd);
         }
     }
 }

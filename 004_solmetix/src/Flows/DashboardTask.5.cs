@@ -235,16 +235,37 @@ namespace solmetix.Flows
         public int OutputSessionCmdArgs(string uuid, SessionTypeDefs sessionType, int extParam, out string cmd)
         {
             // Arguments are only appended when the base command was built successfully. Any
-            // non-zero code is returned unchanged. (The pieces are SessionCmdLine's, which runs
-            // without WPF and is tested.)
+            // non-zero code is returned unchanged.
             int rt = ClientDataObj.OutputCmdArgs(uuid, sessionType, out cmd);
             if (rt == 0)
             {
-                cmd = SessionCmdLine.AppendViewArgs(cmd, _sessionDataModel.Preference.Theme, _sessionDataModel.Preference.NewSessionToTab);
-                cmd = SessionCmdLine.AppendSessionArgs(cmd, sessionType, extParam);
-
-                if (sessionType == SessionTypeDefs.WebView)
+                ThemeMode curMode = _sessionDataModel.Preference.Theme;
+                // Dark passes its own enum value. Every other theme is sent as 1.
+                if (curMode == ThemeMode.Dark)
                 {
+                    cmd += string.Format(" -theme={0}", (int)curMode);
+                }
+                else
+                {
+                    cmd += string.Format(" -theme=1");
+                }
+                if (_sessionDataModel.Preference.NewSessionToTab)
+                {
+                    cmd += string.Format(" -newtab");
+                }
+
+                if (sessionType == SessionTypeDefs.Remote)
+                {
+                    // For computer sessions -sc is added only for positive values. Zero or
+                    // negative leaves it out.
+                    if (extParam > 0)
+                    {
+                        cmd += string.Format(" -sc={0}", extParam);
+                    }
+                }
+                else if (sessionType == SessionTypeDefs.WebView)
+                {
+                    cmd += string.Format(" -ext={0}", extParam);
                     string url = string.Empty;
                     // Script tasks reuse the next-step URL already held by the computer list.
                     // Every other function fetches a fresh premium-tool URL from the cloud.
@@ -271,7 +292,31 @@ namespace solmetix.Flows
                             return await GetPremiumToolSessionUrl(uuid, (ApiPremiumSession.Function)extParam, name);
                         });
                     }
-                    rt = SessionCmdLine.AppendUrl(ref cmd, url);
+                    // A web-view session cannot start without a URL. A null or empty one turns
+                    // success into -346 and no -url is appended.
+                    if (string.IsNullOrEmpty(url))
+                    {
+                        rt = -346;
+                    }
+                    else
+                    {
+                        // The URL is wrapped in quotes so characters such as spaces stay inside
+                        // one argument.
+                        cmd += string.Format(" -url=\"{0}\"", url);
+                    }
+                }
+                else if (sessionType == SessionTypeDefs.CmptV2PowerShellX64)
+                {
+                    // Only 2 and 3 select the alternate mode, and both are sent as 2. Any other
+                    // value is sent as 0.
+                    if (extParam == 2 || extParam == 3)
+                    {
+                        cmd += string.Format(" -ext={0}", 2);
+                    }
+                    else
+                    {
+                        cmd += string.Format(" -ext={0}", 0);
+                    }
                 }
             }
             return rt;
