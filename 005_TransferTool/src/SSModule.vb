@@ -177,9 +177,8 @@ Module SSModule
     '
     Public Sub AddChildNodes(ByVal tn As TreeNode, ByVal DirPath As String, ByRef iconList As System.Windows.Forms.ImageList)
         ' Failures from reading the folder surface inside the Try and are shown in a message box.
-        Dim di As DirectoryInfo = New DirectoryInfo(DirPath)
-
         Try
+            Dim di As DirectoryInfo = New DirectoryInfo(DirPath)
             ' ============ handle sub folders first ============
             ' Add child directory nodes.
             Dim dir As DirectoryInfo

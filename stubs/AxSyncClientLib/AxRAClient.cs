@@ -277,14 +277,23 @@ namespace AxSyncClientLib
 
             public void Upload(string path, string file, Action<SyncState, string, string, int, int> raise)
             {
-                FileStream input;
-                try
+                // The tool appends to the log it sends (FileOpen, PrintLine, FileClose, holding the file
+                // alone for that moment): read with sharing, and wait out such a hold.
+                FileStream input = null;
+                for (int tries = 0; input == null; tries++)
                 {
-                    input = File.OpenRead(file);
-                }
-                catch (Exception ex)
-                {
-                    throw new IOException("Error opening file for reading: " + file + ". " + ex.Message);
+                    try
+                    {
+                        input = new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
+                    }
+                    catch (IOException) when (tries < 50 && File.Exists(file))
+                    {
+                        Thread.Sleep(20);
+                    }
+                    catch (Exception ex)
+                    {
+                        throw new IOException("Error opening file for reading: " + file + ". " + ex.Message);
+                    }
                 }
                 using (input)
                 {
