@@ -1939,6 +1939,11 @@ namespace solmetix.Flows
             // The first 8 bytes hold the relay header. Write loads the header from the buffer, and
             // Read writes the edited header back into it.
             header.Write(data, 0, 8);
+            // The home process relays with the default target, -1, to reach the sessions, as -2.
+            if (header.Target == -1 && socketId == InternalSocket.HubSocketId)
+            {
+                header.Target = -2;
+            }
             short nTarget = header.Target;
             // A Target of -2 broadcasts to every socket except the hub, the sender and this task
             // itself. Each copy is rewritten with its own target before it is sent, so the shared
