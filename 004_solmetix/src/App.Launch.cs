@@ -8,8 +8,8 @@ namespace solmetix
     /// <summary>
     /// The program. One exe runs as several processes joined over the local hub socket: started
     /// without a session flag it is the UI process (the hub, UITask), which starts the home process
-    /// (-session=64, DashboardTask); the home process starts one process per session with the
-    /// arguments that ClientData.OutputCmdArgs and DashboardTask.OutputSessionCmdArgs build
+    /// (-session=64 -port= -theme=, DashboardTask); the home process starts one process per session
+    /// with the arguments that ClientData.OutputCmdArgs and DashboardTask.OutputSessionCmdArgs build
     /// (-i -session=&lt;SessionDefs&gt; -id= -name= -dev= -theme= -newtab -sc= -ext= -url=); a URI
     /// (st-business-v4:, or a st-business:// shortcut) starts a background-actions process that hands
     /// the launch to the home process.

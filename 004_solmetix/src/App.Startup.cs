@@ -46,11 +46,12 @@ namespace solmetix
             if (Session == 0)
             {
                 uiTask = new UITask();
-                // The home process connects to the hub once it listens.
+                // The home process connects to the hub once it listens, with the arguments of this
+                // process that it reads.
                 _ = Task.Run(async () =>
                 {
                     await Task.Delay(500);
-                    SRProcess.Launch(SRProcess.SR_UI, $"-session={(uint)SessionDefs.Dashboard}");
+                    SRProcess.Launch(SRProcess.SR_UI, LaunchInfo.HomeProcessArgs());
                 });
                 await uiTask.Run();
                 return;

@@ -27,13 +27,14 @@ namespace solmetix
         /// <summary>-newtab asks for the session in a tab of the home window.</summary>
         public bool NewWindowForSession { get; set; } = true;
         public bool IsStandAloneWindow { get; set; } = false;
-        /// <summary>-ext (web view function, command prompt mode) or -sc.</summary>
+        /// <summary>-ext (web view function, command prompt mode).</summary>
         public int ExtraInfo { get; set; } = 0;
         public string Url { get; set; } = string.Empty;
+        /// <summary>-sc, the service category of a computer session.</summary>
         public ServiceCategoryDefines ServiceCategory { get; set; } = ServiceCategoryDefines.SERVICE_ID_NONE;
         /// <summary>
         /// Port of the V3 client's API broker on 127.0.0.1 (-port=; the tree does not say where the
-        /// V3 client gives it).
+        /// V3 client gives it), which the UI process hands on to the home process.
         /// </summary>
         public int LocalAPIPort { get; set; } = 0;
         public TabDraggingStyle DraggingStyle { get; set; } = TabDraggingStyle.WithContent;
@@ -82,7 +83,6 @@ namespace solmetix
                             Theme = (ThemeMode)theme;
                         break;
                     case "newtab": NewWindowForSession = false; break;
-                    case "sc":
                     case "ext":
                         int.TryParse(value, out int ext);
                         ExtraInfo = ext;
@@ -92,13 +92,22 @@ namespace solmetix
                         int.TryParse(value, out int port);
                         LocalAPIPort = port;
                         break;
-                    case "category":
+                    case "sc":
                         if (int.TryParse(value, out int category))
                             ServiceCategory = (ServiceCategoryDefines)category;
                         break;
                 }
             }
             return true;
+        }
+
+        /// <summary>
+        /// The arguments the UI process starts the home process with: those of its own that the
+        /// home process reads (the API broker's port, the theme).
+        /// </summary>
+        public string HomeProcessArgs()
+        {
+            return $"-session={(uint)SessionDefs.Dashboard} -port={LocalAPIPort} -theme={(int)Theme}";
         }
 
         /// <summary>
