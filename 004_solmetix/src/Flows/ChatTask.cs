@@ -293,6 +293,19 @@ namespace solmetix.Flows
             base.StartSession(setPos);
         }
 
+        public override void OnReceiveChatData(string msg)
+        {
+            // What the other side writes is queued on the dispatcher for every chat tab, under the
+            // computer's name.
+            Tabs.IterateTabAndDo<TabChat>((tabVM) =>
+            {
+                Application.Current.Dispatcher.BeginInvoke(new Action(() =>
+                {
+                    tabVM.MoveChatMsgToList(_sessionDataModel.BaseSetting.ServerName, msg, false, false, false);
+                }));
+            });
+        }
+
         protected override bool GetPermission(ITabBase tabVM, string cmd)
         {
             bool retVal = true;
