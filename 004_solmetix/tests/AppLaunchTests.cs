@@ -24,6 +24,21 @@ namespace solmetix.Tests
         }
 
         [Fact]
+        public void HomeProcess_IsStartedWithTheArgumentsOfTheUIProcess()
+        {
+            // the V3 client gives the UI process its API broker's port
+            var ui = new AppLaunchInfo();
+            Assert.True(ui.ParseCommandLine(new[] { "-i", "-port=3641", "-theme=2" }));
+
+            // as App starts the home process, through SRProcess.Launch(SR_UI, ...), which puts -i first
+            var home = new AppLaunchInfo();
+            Assert.True(home.ParseCommandLine(("-i " + ui.HomeProcessArgs()).Split(' ')));
+            Assert.Equal((uint)SessionDefs.Dashboard, home.Session);
+            Assert.Equal(3641, home.LocalAPIPort);
+            Assert.Equal(ThemeMode.Dark, home.Theme);
+        }
+
+        [Fact]
         public void CommandLine_WithoutSession_IsTheUIProcess()
         {
             var info = new AppLaunchInfo();

@@ -6,6 +6,7 @@ using System.Threading;
 using System.Threading.Tasks;
 using solmetix.Communication;
 using solmetix.Flows;
+using solmetix.Iris;
 using Xunit;
 
 namespace solmetix.Tests
@@ -20,6 +21,7 @@ namespace solmetix.Tests
             public readonly TaskCompletionSource<JsonNode> Json = new TaskCompletionSource<JsonNode>();
             public readonly TaskCompletionSource<(UIReqTag, string)> Raw = new TaskCompletionSource<(UIReqTag, string)>();
             public BidirectionalSocket Socket => InternalSocket;
+            public int HubPort => Port;
 
             protected override bool OnReceiveJson(JsonNode jNode, int socketId = 0)
             {
@@ -31,8 +33,12 @@ namespace solmetix.Tests
                 Json.TrySetResult(jNode);
                 return true;
             }
-            protected override void OnReceiveRaw(UIReqTag tag, byte[] data, int bytesReceived, int socketId = 0) =>
+            public byte[] RawData;
+            protected override void OnReceiveRaw(UIReqTag tag, byte[] data, int bytesReceived, int socketId = 0)
+            {
+                RawData = data;
                 Raw.TrySetResult((tag, Encoding.UTF8.GetString(data, 0, bytesReceived)));
+            }
             protected override bool InitLogger() => true;
             protected override void OnSyncCleanClipboard() { }
             protected override void OnUpdateVoiceCallStatus(bool status) { }
@@ -97,6 +103,43 @@ namespace solmetix.Tests
             finally
             {
                 client.Socket.Close();
+                hub.Socket.Close();
+            }
+        }
+
+        // UITask, BgTask and DashboardTask hold fields of WPF types and don't load here, so neither
+        // the hub's routing (UITask.HandleRelay) nor the home process's answer can run: this is the
+        // session's request as BgTask.Request4ConnectInfo sends it, with the one-argument RelaySend,
+        // reaching the hub addressed to -1, which HandleRelay sends on to HubSocketId, the home
+        // process (the first client).
+        [Fact]
+        public async Task ConnectInfoRequestOfASession_IsForTheHomeProcess()
+        {
+            var (hub, home) = await StartPair();
+            var session = new Task4Test(BidirectionalSocket.RoleType.Client, hub.HubPort);
+            try
+            {
+                await session.Run();
+                string request = new JsonObject
+                {
+                    ["Request"] = (int)RequestTag.Request_SessionConnectInfo,
+                    ["UniqueId"] = "0123456789ab",
+                    ["SessionType"] = (int)SessionTypeDefs.Remote,
+                }.ToJsonString();
+                Assert.True(session.Socket.RelaySend(request) > 0);
+
+                var (tag, _) = await hub.Raw.Task.WithTimeout();
+                Assert.Equal(UIReqTag.Relay, tag);
+                var header = new RelayHeader();
+                header.Write(hub.RawData, 0, RelayHeader.SIZE);
+                Assert.Equal(-1, header.Target);
+                Assert.Equal(request, Encoding.UTF8.GetString(hub.RawData, RelayHeader.SIZE, header.Length));
+                Assert.Equal(1, hub.Socket.HubSocketId);
+            }
+            finally
+            {
+                session.Socket.Close();
+                home.Socket.Close();
                 hub.Socket.Close();
             }
         }
