@@ -21,6 +21,9 @@ namespace solmetix.Tests
             }
         }
 
+        // ChatTask and TabChat hold fields of WPF types and don't load here, so the chat tab's list
+        // (ChatTask.OnReceiveChatData, TabChat.MoveChatMsgToList) can't be reached: this is the
+        // message arriving through the session control and handed to its session.
         [Fact]
         public void ChatOfTheOtherSide_ReachesTheSession()
         {
