@@ -243,13 +243,10 @@ namespace solmetix.Communication
 
         /// <summary>
         /// With the defaults the json goes to the home process (the hub sends a target of -1 to
-        /// HubSocketId), or from the home process to every session (UITask.HandleRelay); the server
-        /// sends it to the home process itself.
+        /// HubSocketId), or from the home process to every session (UITask.HandleRelay).
         /// </summary>
         public int RelaySend(string json, int source = -1, int target = -1, int socketId = 0)
         {
-            if (Role == RoleType.Server && target == -1)
-                target = socketId = HubSocketId;
             var bytes = Encoding.UTF8.GetBytes(json);
             return RelaySend(bytes, bytes.Length, source, target, socketId);
         }
