@@ -185,6 +185,7 @@ namespace solmetix.Controls
 
             digitControl.TextChanged += TextBox_TextChanged;
             digitControl.PreviewKeyDown += TextBox_PreviewKeyDown;
+            digitControl.PreviewTextInput += TextBox_PreviewTextInput;
 
             // Turning the input method off keeps composed input out of a box, so characters arrive
             // one at a time.
