@@ -65,11 +65,11 @@ namespace solmetix.ViewModel
         public Action ArTextSendRequested { get; set; }
         public void ClickArTextButton() => ArTextSendRequested?.Invoke();
 
-        /// <summary>Set by the view: types the account name into the remote logon screen.</summary>
+        /// <summary>Set by the view: offers auto-login with the account name of the remote logon screen.</summary>
         public Action<string> AutoLoginRequested { get; set; }
         public void RequestAutoLogin(string accountName) => AutoLoginRequested?.Invoke(accountName);
 
-        /// <summary>Set by the view: searches again in its find bar.</summary>
+        /// <summary>Set by the view: opens its find bar, again with the clipboard's text (kFindAgain).</summary>
         public Action<SearchNextMode> SearchNextRequested { get; set; }
         public void RequestSearchNext(SearchNextMode mode) => SearchNextRequested?.Invoke(mode);
 

@@ -1,0 +1,68 @@
+using System;
+using System.Windows;
+using System.Windows.Controls;
+using solmetix.ViewModel;
+
+namespace solmetix.PageControls
+{
+    /// <summary>
+    /// Interaction logic for PageRemote.xaml
+    /// The view of a remote session tab (TabRemote): the rendering plane, the session toolbar and
+    /// its panels. It sets the requests that RemoteTask hands to the tab for its view.
+    /// </summary>
+    public partial class PageRemote : UserControl
+    {
+        TabRemote _dataContext;
+
+        public PageRemote()
+        {
+            InitializeComponent();
+            Loaded += OnLoaded;
+        }
+
+        private void OnLoaded(object sender, RoutedEventArgs args)
+        {
+            if (DataContext is TabRemote tabRemote)
+            {
+                _dataContext = tabRemote;
+                tabRemote.ArTextSendRequested = () => ButtonArText_Click(ButtonArText, new RoutedEventArgs());
+                tabRemote.AutoLoginRequested = ShowAutoLogin;
+                tabRemote.SearchNextRequested = SearchNext;
+                tabRemote.OnRefreshSQI = () => ImageSqi.Visibility = tabRemote.SQIVisibility;
+            }
+        }
+
+        private void ButtonArText_Click(object sender, RoutedEventArgs args)
+        {
+            _dataContext?.CommandAction.Execute(CommandActions.SosArTextSend);
+        }
+
+        /// <summary>
+        /// Opens the auto-login prompt for the account of the remote logon screen; its OK and Cancel
+        /// send RSAutoLoginConfirm and RSAutoLoginCancel.
+        /// </summary>
+        private void ShowAutoLogin(string accountName)
+        {
+            _dataContext.OSCAccountName = accountName;
+            _dataContext.ShowAutoLogin = Visibility.Visible;
+        }
+
+        /// <summary>
+        /// kFindAgain takes the text that the caller has just put on the clipboard into the find
+        /// bar; kFindFirst opens the bar empty.
+        /// </summary>
+        private void SearchNext(TabRemote.SearchNextMode mode)
+        {
+            Dispatcher.BeginInvoke(new Action(() =>
+            {
+                TextBoxFind.Text = (mode == TabRemote.SearchNextMode.kFindAgain && Clipboard.ContainsText()) ? Clipboard.GetText() : string.Empty;
+                FindBar.Visibility = Visibility.Visible;
+            }));
+        }
+
+        private void ButtonFindClose_Click(object sender, RoutedEventArgs args)
+        {
+            FindBar.Visibility = Visibility.Collapsed;
+        }
+    }
+}
