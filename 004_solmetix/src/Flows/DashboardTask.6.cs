@@ -261,7 +261,7 @@ namespace solmetix.Flows
             SetInSessionFlag(InSessionStatusFlag.SessionHasBeenEstablishedSuccessfully, false);
 
             // remove account in registry
-            if (ClientDataObj.ReasonForLogout == LogoutReason.EndSession)
+            if (ClientDataObj.ReasonForLogout == LogoutReason.Request)
             {
                 _sessionDataModel.BaseSetting.LoginInformation.DeleteCredentialFromRegistry(ClientRegKeys.RegKeyPathType.Both, ClientBaseSetting.LoginInfo.CredentialData.Password);
             }

@@ -82,6 +82,8 @@ namespace solmetix.Flows
         public DashboardTask(App app = null) : base(app)
         {
             SessionType = SessionTypeDefs.Dashboard;
+            // Back to the classic home page: the computer list.
+            _sessionDataModel.ShowPage = (uiKey, page) => AsyncHelper.RunInUIThread(async () => await ShowComputerListHome());
         }
 
         public override string ModuleName => "Dashboard task";
@@ -527,7 +529,7 @@ namespace solmetix.Flows
                         ModalMsgBoxType msgBoxType = ModalMsgBoxType.OKCancel;
                         // A user-initiated logout also offers a checkbox to clear the saved
                         // account; other reasons only ask to switch users.
-                        if (ClientDataObj.ReasonForLogout == LogoutReason.EndSession)
+                        if (ClientDataObj.ReasonForLogout == LogoutReason.LogoutByUser)
                         {
                             title = Properties.Resources.IDS_MSG_LOGOUT_DESC;
                             content = Properties.Resources.IDS_MSG_BOX_ASK_CLEAR_ACCOUNT;
@@ -659,7 +661,7 @@ namespace solmetix.Flows
                     _ = Task.Run(async () =>
                     {
                         // Clear new message flag
-                        ClientDataObj.NtfManager.OnUpdateMessageReadState(0, 0 /* all messages */, NotificationPlacement.Inbox);
+                        ClientDataObj.NtfManager.OnUpdateMessageReadState(0, (int)inbox.v1.models.InboxFilterType.INBOX_FILTER_TYPE_ALL, NotificationPlacement.Inbox);
 
                         // Waiting for page is ready.
                         await Task.Delay(3000);
@@ -778,9 +780,12 @@ namespace solmetix.Flows
                                                 // button.
                                                 if (o is true)      // Click yes button => true
                                                 {
-                                                    // Back to the classic home: the computer list. (The other
-                                                    // version rebuilt its V4 home page from the tab's Tag.)
-                                                    _ = ShowComputerListHome();
+                                                    // The home tab's Tag is assumed to hold a string;
+                                                    // this cast throws on any other type.
+                                                    string str = (string)tabHome.Tag;
+                                                    KeyValuePair<int, string> pair = new KeyValuePair<int, string>((int)UITemplate.Home, str);
+                                                    // ShowSos runs off the UI thread and is not awaited.
+                                                    Task.Run(()=>_sessionDataModel.ShowSos(tabHome.UIKey, pair));
                                                 }
                                             })
                                         ],
@@ -803,9 +808,12 @@ namespace solmetix.Flows
                     var teamList = await TeamList();
                     // The team list is fetched on the calling thread, and only the tab callback is
                     // moved to the UI thread.
-                    // (The other version handed the list to its V4 home page, TabHome, which is not in
-                    // the tree; the list is logged.)
-                    CLogger.LOG_INFO(ModuleName, "team list rc:{0}", teamList?.Result);
+                    AsyncHelper.RunInUIThread(() =>
+                    {
+                        TabHome tab;
+                        Tabs.FindFirst(out tab);
+                        tab?.OnTeamList?.Invoke(teamList);
+                    });
 
                     break;
                 case "Show2SV":

@@ -28,6 +28,7 @@ using solmetix.ViewModel;
 using static solmetix.ViewModel.SessionPreference;
 using static solmetix.ViewModel.SessionPreference.AudioQuality;
 using Size = System.Drawing.Size;
+using ClipboardHelper = common.ClipboardHelper;
 
 namespace solmetix.Flows
 {
@@ -359,9 +360,15 @@ namespace solmetix.Flows
             if (_sessionCtrl == null)
                 return false;
 
-            // (The other version also sent the streamer an admin-action command first; its
-            // message and action numbers are not in the tree. The backend's UpgradeSRS asks the
-            // streamer to update.)
+            var cmd = new CommandMsg()
+            {
+                pluginID = 0,
+                msgType = (ushort)Iris.IRISCommand.MSG_TYPE.MSG_TYPE_ADMIN_ACTION,
+                wparam = (uint)IRISCommand.CTRL_ID.ADMIN_ACTION_FORCE_UPGRADE_SRS,
+                lparam = 0,
+            };
+            _sessionCtrl.SendCommandMessage(cmd);
+
             return await _sessionCtrl.UpgradeSRS();
         }
 
@@ -478,11 +485,16 @@ namespace solmetix.Flows
         /// </summary>
         public bool SendDynamicResolutionChange(int w, int h)
         {
-            // The streamer's admin-action command for a new RDP resolution (the other version's
-            // MSG_TYPE_ADMIN_ACTION / ADMIN_ACTION_DYNAMIC_RESOLUTION) has no numbers in the tree:
-            // nothing is sent and the remote keeps its resolution.
-            CLogger.LOG_INFO(ModuleName, "dynamic resolution {0}x{1}: no command for it in this build", w, h);
-            return false;
+            CommandMsg cmd = new()
+            {
+                pluginID = 0,
+                msgType = (ushort)IRISCommand.MSG_TYPE.MSG_TYPE_ADMIN_ACTION,
+                wparam = (uint)IRISCommand.CTRL_ID.ADMIN_ACTION_DYNAMIC_RESOLUTION,
+                lparam = (uint)((w << 16) & 0xFFFF0000) + (uint)(h & 0x0000FFFF),
+            };
+            // Returns true only when the command was handed to the session controller with
+            // ERROR_SUCCESS. It returns false when there is no controller.
+            return _sessionCtrl?.SendCommandMessage(cmd) == ERROR_RESULT.ERROR_SUCCESS;
         }
 
         /// <summary>
@@ -501,6 +513,38 @@ namespace solmetix.Flows
         private void OnSwitchViewOnly(object o)
         {
             SwitchViewOnly();
+        }
+        /// <summary>
+        /// Only the first 80 characters are typed, with one control message per character and 50 ms
+        /// between messages. A full 80-character clip therefore takes at least about 4 seconds to
+        /// type.
+        /// </summary>
+        private async void TypeClipboardText()
+        {
+            var clipboardText = await ClipboardHelper.ClipboardUtil.TryGetClipboardTextAsync(10, 50);
+
+            if (!string.IsNullOrEmpty(clipboardText))
+            {
+                // Turns CRLF into LF so that each line break is sent as a single character rather
+                // than two.
+                clipboardText = clipboardText.Replace("\r\n", "\n");
+                clipboardText = clipboardText.Length > 80 ? clipboardText.Substring(0, 80) : clipboardText;
+                // Short pause before typing starts.
+                await Task.Delay(200);
+                var msg = new ControlMsg
+                {
+                    type = (uint)IRISCommand.CONTROL_TYPE.TAPPING_CLIPBOARD
+                };
+
+                foreach (char c in clipboardText.ToCharArray())
+                {
+                    msg.wparam = (uint)Iris.IRISCommand.STATUS.STATUS_NONE;
+                    msg.lparam = c;
+                    SendControlMsg(msg, 0xFFFFFFF0);
+
+                    await Task.Delay(50);
+                }
+            }
         }
         private void UpdateKeyboardInput2Menu(TabRemote tabVM)
         {

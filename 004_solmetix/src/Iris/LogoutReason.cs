@@ -12,6 +12,11 @@ namespace solmetix.Iris
         SwitchAccountTeam = 3,
         ForceLogout = 4,
         UpdateRefreshTokenFailed = 5,
+        /// <summary>
+        /// Not in the tree by number: the callers' names after UpdateRefreshTokenFailed.
+        /// </summary>
+        LogoutByUser,
+        Request,
 
     }
 }

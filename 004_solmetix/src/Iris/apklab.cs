@@ -169,6 +169,41 @@ namespace solmetix.Iris
 			CTRL_INJECT_KEYEVT,
 		}
 
+		/// <summary>
+		/// Message type of the admin-action command; the number is not in the tree (the caller's name).
+		/// </summary>
+		public enum MSG_TYPE : ushort
+		{
+			MSG_TYPE_ADMIN_ACTION,
+		}
+
+		/// <summary>
+		/// Admin actions (wparam of MSG_TYPE_ADMIN_ACTION); the numbers are not in the tree (the
+		/// callers' names in their order).
+		/// </summary>
+		public enum CTRL_ID : uint
+		{
+			ADMIN_ACTION_FORCE_UPGRADE_SRS,
+			ADMIN_ACTION_DYNAMIC_RESOLUTION,
+		}
+
+		/// <summary>
+		/// Control message types (ControlMsg.type); the number is not in the tree (the caller's name).
+		/// </summary>
+		public enum CONTROL_TYPE : uint
+		{
+			TAPPING_CLIPBOARD,
+		}
+
+		/// <summary>
+		/// Key status of a control message (ControlMsg.wparam); the number is not in the tree (the
+		/// caller's name).
+		/// </summary>
+		public enum STATUS : uint
+		{
+			STATUS_NONE,
+		}
+
 		public enum DEVICE_REDIRECTION_STATUS
 		{
 			INIT = 0

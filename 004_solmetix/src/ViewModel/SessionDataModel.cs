@@ -80,6 +80,18 @@ namespace solmetix.ViewModel
 
         public TabInfoCollection Tabs { get; set; }
 
+        /// <summary>
+        /// Shows a page (a UITemplate and what it is opened with) in place of the home tab of the
+        /// UI key; the home process sets ShowPage.
+        /// </summary>
+        public Action<string, KeyValuePair<int, string>> ShowPage { get; set; }
+
+        public void ShowSos(string uiKey, KeyValuePair<int, string> page)
+        {
+            CLogger.LOG_INFO(ModuleName, "show page {0} for tab {1}", page.Key, uiKey);
+            ShowPage?.Invoke(uiKey, page);
+        }
+
         public ClientBaseSetting BaseSetting { get; }
 
         public SessionPreference Preference { get; private set; }

@@ -122,6 +122,11 @@ namespace solmetix.ViewModel
             set => SetProperty(ref _uiKey, value);
         }
 
+        /// <summary>
+        /// What the page of the tab was opened with (the home page's is a string).
+        /// </summary>
+        public object Tag { get; set; }
+
         private IntPtr _hwndAttached = IntPtr.Zero;
         public IntPtr HWNDAttached
         {
