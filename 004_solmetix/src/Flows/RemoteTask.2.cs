@@ -464,7 +464,7 @@ namespace solmetix.Flows
                         }
                         // Applied once the first tab is ready, waiting up to 500, because the
                         // error can come before any tab exists.
-                        Tabs.ExecuteAfterFirstTabReady((tabVM) => { ShowModalMessageBox(Properties.Resources.IDS_COMMON_WARNING, errMessage, ModalMsgBoxType.Common, null, tabVM); }, 500);
+                        Tabs.ExecuteAfterFirstTabReady((tabVM) => { tabVM.Message = errMessage; }, 500);
                     }
                     break;
                 case SESSION_STATE.STATE_PROBE:
@@ -548,7 +548,7 @@ namespace solmetix.Flows
                         _sessionDataModel.Preference.SaveOSCredential();
                         _sessionDataModel.Preference.SaveSecurityCode();
 
-                        // (the other version's in-session file transfer bar stood here; this version moves files in the file-transfer process)
+                        Tabs.IterateTabAndDo<TabRemote>(tabVM => { tabVM.FileTransferTaskBar.InactivateCurrentOperation(StringSources.IDS_CLOSE_FILETRANSFER); });
                         // Determine Child menu once after session getting ready
                         DetermineFpsMenu();
                         DetermineQualitySettingMenu();
@@ -591,6 +591,10 @@ namespace solmetix.Flows
 
                         _reconnecting = false;
 
+                        Tabs.IterateTabAndDo<TabRemote>(tabVM =>
+                        {
+                            tabVM.FileTransferTaskBar.InactivateCurrentOperation(StringSources.IDS_CLOSE_FILETRANSFER);
+                        });
                         SetTabIconToAllTabs(TabIconId.SessionRemote, true);
 
                         UpdateCursor();

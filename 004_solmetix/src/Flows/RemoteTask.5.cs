@@ -134,7 +134,7 @@ namespace solmetix.Flows
                         // The four sends below must go out in this order: packet header, FTC
                         // header, JSON, then raw data; the receiver reads them back to back on the
                         // same stream.
-                        packetHeader.packetType = (int)solmetix.Sessions.TCP_PACKET_TYPE.TCP_PACKET_TYPE_DATA; // the V3 data packet (the other version's TPK_CP2_REQUEST has no number in the tree)
+                        packetHeader.packetType = (int)solmetix.Sessions.TCP_PACKET_TYPE.TPK_CP2_REQUEST;
                         // The buffer is sized from the marshalled struct, so the header's byte
                         // length follows its field layout.
                         byte[] headerBytes = new byte[Marshal.SizeOf(typeof(TcpPacketHeader))];

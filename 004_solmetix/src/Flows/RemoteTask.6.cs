@@ -379,10 +379,8 @@ namespace solmetix.Flows
                         {
                             CLogger.LOG_INFO(ModuleName, " lock srs kmt");
                             CommandMsg cmdToLockKMT = new CommandMsg();
-                            // the tree's client request for locking the streamer's input
-                            // (the other version: NET_MSG_KEYPRESS_RES / ParamIndex.AdboeAVLock)
-                            cmdToLockKMT.msgType = IRISCommand.CMD_DESKTOP_TYPE_CLIENT_REQUEST;
-                            cmdToLockKMT.wparam = (uint)IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_LOCK_INPUT;
+                            cmdToLockKMT.msgType = CommandMsg.NET_MSG_KEYPRESS_RES;
+                            cmdToLockKMT.wparam = (uint)lxmIrisMsg.ParamIndex.AdboeAVLock;
                             cmdToLockKMT.lparam = 1; // True
                             _sessionCtrl.SendCommandMessage(cmdToLockKMT);
                         }
@@ -844,11 +842,9 @@ namespace solmetix.Flows
             if (_sessionCtrl != null)
             {
                 CommandMsg cmdMsg = new CommandMsg();
-                // the tree's client request CLIENT_REQ_TYPE_SYNC_KEYBOARD_LOCK, the lock bits in lparam
-                // (the other version: NET_MSG_KEYPRESS_RES / ParamIndex.SyncKeyboardLock)
-                cmdMsg.pluginID = 0;
-                cmdMsg.msgType = IRISCommand.CMD_DESKTOP_TYPE_CLIENT_REQUEST;
-                cmdMsg.wparam = (uint)IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_SYNC_KEYBOARD_LOCK;
+                cmdMsg.pluginID = PluginMsg.INPUT_DISPATCHER_ID;
+                cmdMsg.msgType = CommandMsg.NET_MSG_KEYPRESS_RES;
+                cmdMsg.wparam = (uint)lxmIrisMsg.ParamIndex.SyncKeyboardLock;
                 cmdMsg.lparam = (uint)flags;
                 _sessionCtrl?.SendCommandMessage(cmdMsg);
             }

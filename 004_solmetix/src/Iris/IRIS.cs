@@ -333,6 +333,16 @@ namespace solmetix.Iris
                 ScrolllockOff = 16,
                 ScrolllockOn = 32
             }
+
+            /// <summary>
+            /// What a NET_MSG_KEYPRESS_RES carries (its wparam); the number is not in the tree (the
+            /// callers' names in their order).
+            /// </summary>
+            public enum ParamIndex
+            {
+                AdboeAVLock,
+                SyncKeyboardLock,
+            }
         }
 
         public class WParam

@@ -170,11 +170,12 @@ namespace solmetix.Iris
 		}
 
 		/// <summary>
-		/// Message type of the admin-action command; the number is not in the tree (the caller's name).
+		/// Message type of the admin-action command; the number is not in the tree: it takes a free
+		/// msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39) and CommandMsg.NET_MSG_KEYPRESS_RES (40).
 		/// </summary>
 		public enum MSG_TYPE : ushort
 		{
-			MSG_TYPE_ADMIN_ACTION,
+			MSG_TYPE_ADMIN_ACTION = 41,
 		}
 
 		/// <summary>
@@ -348,6 +349,11 @@ namespace solmetix.Iris
 	public class CommandMsg : System.IO.Stream
 	{
 		public const int SIZE = 64;
+		/// <summary>
+		/// msgType of a key-press answer, its ClientRequest.LParam.ParamIndex in wparam; the number is
+		/// not in the tree: the first free msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39).
+		/// </summary>
+		public const UInt16 NET_MSG_KEYPRESS_RES = 40;
 		/// <summary>
 		/// uint16
 		/// </summary>

@@ -467,6 +467,12 @@ namespace solmetix.Properties {
             }
         }
         
+        public static string IDS_CLOSE_FILETRANSFER {
+            get {
+                return ResourceManager.GetString("IDS_CLOSE_FILETRANSFER", resourceCulture);
+            }
+        }
+        
         public static string IDS_CMPT_STATUS_SYS_CLOSED {
             get {
                 return ResourceManager.GetString("IDS_CMPT_STATUS_SYS_CLOSED", resourceCulture);

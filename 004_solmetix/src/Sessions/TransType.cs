@@ -28,6 +28,10 @@ namespace solmetix.Sessions
         TCP_PACKET_TYPE_DEVICE = 3,
         TCP_PACKET_TYPE_PING = 4,
         TCP_PACKET_TYPE_DATA = 5,
-        TCP_PACKET_TYPE_V1_DATA = 6
+        TCP_PACKET_TYPE_V1_DATA = 6,
+        /// <summary>
+        /// Not in the tree by number: the caller's name after V1_DATA.
+        /// </summary>
+        TPK_CP2_REQUEST
     }
 }

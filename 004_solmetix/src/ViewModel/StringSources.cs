@@ -29,6 +29,7 @@ namespace solmetix.ViewModel
         public static string IDS_PASSWORD_REQUIRED = Properties.Resources.IDS_PASSWORD_REQUIRED_ST2;
         public static string IDS_SESSION_CODE_NOT_EXIST = Properties.Resources.IDS_SOS_SESSION_NOT_EXIST;
         public static string IDS_AUTH_WRONG_PASSWORD = Properties.Resources.IDS_AUTH_WRONG_PASSWORD_DEF;
+        public static string IDS_CLOSE_FILETRANSFER = Properties.Resources.IDS_CLOSE_FILETRANSFER;
         public static string IDS_ISC_DESCRIPTION = Properties.Resources.IDS_ISC_DESCRIPTION_DEF;
         public static string IDS_MAKE_SURE_STREAMER_RUNNING = Properties.Resources.IDS_MAKE_SURE_STREAMER_RUNNING_DEF;
         public static string IDS_TOOLBAR_MSG_UPGRADE_SRS_FMT = Properties.Resources.IDS_TOOLBAR_MSG_UPGRADE_SRS_FMT_DEF;

@@ -122,6 +122,16 @@ namespace solmetix.ViewModel
             set => SetProperty(ref _uiKey, value);
         }
 
+        private string _message = string.Empty;
+        /// <summary>
+        /// A message the page shows, such as why a connection failed.
+        /// </summary>
+        public string Message
+        {
+            get => _message;
+            set => SetProperty(ref _message, value);
+        }
+
         /// <summary>
         /// What the page of the tab was opened with (the home page's is a string).
         /// </summary>

@@ -19,6 +19,7 @@ namespace solmetix.ViewModel
         string TabTipsExtraInfo1_2 { get; set; }
         string TabTipsExtraInfo1_3 { get; set; }
         string TabTipsExtraInfo2 { get; set; }
+        string Message { get; set; }
         IntPtr HWNDAttached { get; set; }
         IntPtr HWNDTabWin { get; set; }
         bool IsSelected { get; set; }

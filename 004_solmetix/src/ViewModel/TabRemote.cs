@@ -27,6 +27,7 @@ namespace solmetix.ViewModel
     public partial class TabRemote : TabWithToolbar, ITabContentTask, ViewModel.IStandAloneWndModel, IVideoPlay
     {
         public Utilities.KbdInputHandler InputHandler { get; set; } = new Utilities.KbdInputHandler();
+        public FileTransferTaskBarViewModel FileTransferTaskBar { get; } = new FileTransferTaskBarViewModel();
         public const string KeyScreenOption = "ScreenSetting";
         public const string KeyMenuNextMonitor = "NextMonitor";
         public const string KeyMenuMonitors = "Monitors";
