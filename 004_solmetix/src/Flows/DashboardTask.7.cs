@@ -308,10 +308,8 @@ namespace solmetix.Flows
             bool _isUnsupportedDiagnosticTool = false;
 
             // The capability check applies only when a computer-list tab exists. Without one, the
-            // tool is launched without checking for support. (The other version tested a capability
-            // bit SRS_SUPPORT_DT whose number is not in the tree; the computer's row shows the tool
-            // only where it is supported, so its ShowDiagnosticTool is the test here.)
-            if (Tabs.FindFirst<TabComputerList>(out var tabVM) && tabVM.VirtualStreamerCollection.GetStreamerInfo(srs_uuid, ViewModel.ClientData.TypeOfUniqueID.Device).FirstOrDefault()?.ShowDiagnosticTool != System.Windows.Visibility.Visible)
+            // tool is launched without checking for support.
+            if (Tabs.FindFirst<TabComputerList>(out var tabVM) && !tabVM.VirtualStreamerCollection.GetStreamerInfo(srs_uuid, ViewModel.ClientData.TypeOfUniqueID.Device).First().CapabilityFlags.IsFlagOn((uint)APIDataComputerList.ComputerListData.SRServer.SrsCapabilityFlags.SRS_SUPPORT_DT))
             {
                 ShowModalMessageBox(Resources.IDS_MSG_FEATURE_UNSUPPORTED_TTL, StringSources.IDS_MSG_FEATURE_UNSUPPORTED_DESC, ModalMsgBoxType.Common, null, null);
                 _isUnsupportedDiagnosticTool = true;

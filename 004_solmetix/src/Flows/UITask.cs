@@ -1065,8 +1065,14 @@ namespace solmetix.Flows
                 {
                     hwndVideo = tb.VideoHWnd;
                 }
-                // (the other version's recording-playback tab, TabRecording, also played video here;
-                // it is not in the tree)
+                else
+                {
+                    TabRecording tr = tabBase as TabRecording;
+                    if (tr != null)
+                    {
+                        hwndVideo = tr.HWndVideo;
+                    }
+                }
             }
             // Only "videostart" carries a video window handle, and every other command sends 0.
             jsonNode["VideoWnd"] = (int)hwndVideo;
@@ -1287,10 +1293,10 @@ namespace solmetix.Flows
                         var vmm = firstWin.DataContext as ViewModelMain;
                         if (vmm != null)
                         {
-                            // the video window of the first window's first video tab
-                            if (vmm.ItemCollection.FirstOrDefault() is TabRemote ti)
+                            var ti = vmm.ItemCollection.FirstOrDefault() as TabRecording;
+                            if (ti != null)
                             {
-                                hWnd = ti.VideoHWnd;
+                                hWnd = ti.HWndVideo;
                             }
                         }
                     }, 0, DispatcherPriority.Normal);

@@ -150,6 +150,15 @@ namespace solmetix.Common.ToolSession
 
             public class SRServer : JsonInfoExt
             {
+                /// <summary>
+                /// Capability bits of a computer (StreamerDetails.CapabilityFlags); the number is not
+                /// in the tree (the caller's name).
+                /// </summary>
+                public enum SrsCapabilityFlags : uint
+                {
+                    SRS_SUPPORT_DT,
+                }
+
                 public SRServer(JsonNode node) : base(node) { }
                 public string Name => GetStringValue(_jsonNode?["name"], "");
                 public int? SrsType => _jsonNode?["srs_type"]?.GetValue<int>();
@@ -161,15 +170,6 @@ namespace solmetix.Common.ToolSession
                 public string PublicIP => GetStringValue(_jsonNode?["pub_ip"], "");
                 public string PrivateIP => GetStringValue(_jsonNode?["private_ip"], "");
                 public string CapabilityHex => GetStringValue(_jsonNode?["capability_hex"], "");
-                public BitFlags SrsCapabilityFlags
-                {
-                    get
-                    {
-                        var flags = new BitFlags(64);
-                        flags.FromHexString(CapabilityHex);
-                        return flags;
-                    }
-                }
                 public List<int> TagIds => ((_jsonNode?["tag_ids"] as JsonArray) ?? new JsonArray()).Select(n => (int)(n?.GetValue<long>() ?? 0)).ToList();
                 /// <summary>The group (tag) the list shows the computer in: the first of its tags.</summary>
                 public int? TagId => TagIds.Count > 0 ? TagIds[0] : (int?)null;
