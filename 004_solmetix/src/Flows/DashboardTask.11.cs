@@ -1,6 +1,7 @@
 using System.Threading;
 using System.Threading.Tasks;
 using solmetix.Common.ToolSession;
+using solmetix.Utilities;
 using solmetix.ViewModel;
 
 namespace solmetix.Flows
@@ -63,6 +64,8 @@ namespace solmetix.Flows
         private void CloseTask()
         {
             CurrentApp.IsMainWindowClosed = true;
+            if (LockScreenHandler.AppWindows.TryRemove(LockScreenHandler.KEY_TASK_TRAY, out var taskTray))
+                AsyncHelper.RunInUIThread(() => taskTray.Close());
         }
 
         /// <summary>

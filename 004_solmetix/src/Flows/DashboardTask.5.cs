@@ -456,6 +456,49 @@ namespace solmetix.Flows
             }
         }
 
+        /// <summary>
+        /// The home process's main window (the computer list's) as a new home window follows it:
+        /// its state, read on the UI thread; Normal when there is none.
+        /// </summary>
+        private sealed class MainWindowControl
+        {
+            public WindowState WindowState =>
+                Application.Current.Dispatcher.Invoke(() => Application.Current.MainWindow?.WindowState ?? WindowState.Normal);
+        }
+
+        private readonly MainWindowControl _windowControl = new MainWindowControl();
+
+        /// <summary>
+        /// A window of its own for the SOS page, made the home tab, as ShowSosAsHome makes it when
+        /// there is no computer list; returns the UI key of its tab, empty when the hub gave it
+        /// none in time.
+        /// </summary>
+        private string CreateSosWindow(bool standAlone, bool sosConnected, bool restorePreference)
+        {
+            CLogger.LOG_INFO(ModuleName, "create sos window, standalone:{0}, connected:{1}, restore:{2}", standAlone, sosConnected, restorePreference);
+            IntPtr hwnd = IntPtr.Zero;
+            Application.Current.Dispatcher.Invoke(() =>
+            {
+                var window = new SessionWnd(UITemplate.Sos, this, standAlone, "", true, false, false);
+                SetExpectedPlacement(window, 2);
+                window.Show();
+                hwnd = ((HwndSource)PresentationSource.FromVisual(window)).Handle;
+            });
+            AsyncHelper.RunSync(() => WaitAndSetAsHomeTab(hwnd, TIMESPAN_IDLE_CHECK));
+            return Tabs.FindByAttatchedWin(hwnd, out var tabFound) ? tabFound.ViewModel.UIKey : string.Empty;
+        }
+
+        /// <summary>
+        /// Connects the home process to the SOS server again. The SOS server is not in the tree:
+        /// the connection stays down (IsSosConnected false).
+        /// </summary>
+        private Task<bool> ConnectSosServer()
+        {
+            CLogger.LOG_INFO(ModuleName, "connect sos server: no sos server in this build");
+            _sessionDataModel.IsSosConnected = false;
+            return Task.FromResult(false);
+        }
+
         private async Task ShowSosAsHome(bool closeComputerListIfItExists = false)
         {
             SessionWnd window = null;

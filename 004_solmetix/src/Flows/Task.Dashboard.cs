@@ -24,6 +24,8 @@ using solmetix.Cloud.APIs;
 using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Web.WebView2.Wpf;
 using static solmetix.Flows.DashboardTask;
+using static solmetix.Flows.LockScreenHandler;
+using _systemLogger = solmetix.Log.CLogger;
 
 namespace solmetix.Flows
 {
@@ -77,7 +79,7 @@ namespace solmetix.Flows
                     {
                         // HandleSosInviteCustomizeTemplate catches no exceptions, and this task is
                         // discarded, so any fault is not observed.
-                        _ = HandleSosInviteCustomizeTemplate(param, sosiVM);
+                        _ = HandleSosInviteCustomizeTemplate(param, sosiVM).ConfigureAwaitFalse();
                     }
                     ShowModalMessageBox(
                         Properties.Resources.IDS_INVITE_USER_UNSAVED_CHANGES,
@@ -526,7 +528,7 @@ namespace solmetix.Flows
             {
                 ShowEntirePageLoading(false, tabHome);
                 // User may close the App while waiting
-                if (!CurrentApp.IsMainWindowClosed)
+                if (AppWindows.ContainsKey(KEY_TASK_TRAY))
                 {
                     await ProceedAfterLoggedOn(false);
                 }
@@ -588,6 +590,9 @@ namespace solmetix.Flows
                 return !bWaitBeforeCreatingHomePage;
             }, async () =>
             {
+                // Create a non-modal task tray - the main GUI of sosclient:
+                LockScreenHandler.CreateTaskTrayWindow();
+
                 /* Activator创建Sos/CL:
                  * 1. Load TabSos
                  * 2. Load TabComputerList
@@ -597,21 +602,57 @@ namespace solmetix.Flows
                     case HomePageType.ComputerList:
                         // For ComputerList, the page is created on the UI thread without awaiting.
                         // The Sos branch below creates its window directly instead.
-                        _ = AsyncHelper.RunInUIThread(async () => await CreateComputerListPage(), 0, System.Windows.Threading.DispatcherPriority.Input);
+                        _ = AsyncHelper.RunInUIThread(async () => await CreateComputerListPage(), 0, System.Windows.Threading.DispatcherPriority.Input).ConfigureAwaitFalse();
                         break;
                     case HomePageType.Sos:
                     case HomePageType.SosPlusComputerList:
                         // An existing Sos tab is reused, so a second Sos window is never created.
                         if (!Tabs.HasSosTab())
                         {
-                            await ShowSosAsHome();
+                            string winKey = CreateSosWindow(CurrentApp.IsStandAloneWindow,
+                                firstLogin && _sessionDataModel.IsSosConnected,
+                                firstLogin && _sessionDataModel.Preference.SosBoardPreferences.RestorePreference);
+                            // The new Sos window follows the main window's state: it stays
+                            // minimized if the main window is minimized, otherwise it is restored
+                            // to its saved position.
+                            if (_windowControl.WindowState == WindowState.Minimized)
+                            {
+                                RequestSetWindowState(winKey, Communication.WinState.Minimize);
+                            }
+                            else
+                            {
+                                RequestSetWindowState(winKey, Communication.WinState.RestoreToNormal);
+                                // Restore pos of main window:
+                                RestoreWindowPos(winKey);
+                            }
                         }
                         break;
                     default:
                         break;
                 }
+                //Medivh-Activation
+                try
+                {
+                    var hookMedivh = MedivhBridge.Instance;
+                    // Activation is requested only while the bridge is not yet active. A failure
+                    // is logged as a warning and does not stop the login flow.
+                    if (hookMedivh != null && !hookMedivh.Activated)
+                    {
+                        _ = hookMedivh.SendReqMedivhActiveSync(_sessionDataModel.SosSessionId, _sessionDataModel.AccountId);
+                    }
+                }
+                catch (Exception ex)
+                {
+                    _systemLogger.LOG_WARN(ModuleName, $"[medivh] fails to activate on login!Ex:{ex.Message}");
+                }
             }, () =>
             {
+                // When PC connected and firstLogin equals true then connect offline would not happen.
+                // In the below case, we call ConnectSosServer() to reconnect the connection,
+                // because the disconnected event would be triggered.
+                if (!firstLogin)
+                    _ = ConnectSosServer();
+
                 return Task.CompletedTask;
             });
         }

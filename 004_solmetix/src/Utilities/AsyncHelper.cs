@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows;
@@ -79,6 +80,14 @@ namespace solmetix.Utilities
                 action?.Invoke();
             }), priority, null);
         }
+
+        /// <summary>
+        /// The awaiter of a task, or of a call queued to the UI thread, that does not come back to
+        /// the caller's context.
+        /// </summary>
+        public static ConfiguredTaskAwaitable ConfigureAwaitFalse(this Task task) => task.ConfigureAwait(false);
+
+        public static ConfiguredTaskAwaitable ConfigureAwaitFalse(this DispatcherOperation operation) => operation.Task.ConfigureAwait(false);
 
         private static CancellationTokenSource _ctsSingleClickHandler = null;
 

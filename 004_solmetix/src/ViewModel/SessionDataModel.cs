@@ -86,6 +86,14 @@ namespace solmetix.ViewModel
         /// </summary>
         public Action<string, KeyValuePair<int, string>> ShowPage { get; set; }
 
+        /// <summary>
+        /// The home process's connection to the SOS server: whether it is up, and the SOS session
+        /// and account it was made for.
+        /// </summary>
+        public bool IsSosConnected { get; set; } = false;
+        public string SosSessionId { get; set; } = string.Empty;
+        public string AccountId { get; set; } = string.Empty;
+
         public void ShowSos(string uiKey, KeyValuePair<int, string> page)
         {
             CLogger.LOG_INFO(ModuleName, "show page {0} for tab {1}", page.Key, uiKey);
