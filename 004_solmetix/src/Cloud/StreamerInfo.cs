@@ -254,8 +254,8 @@ namespace solmetix.Cloud
                 "StreamerInfo",
                 " isSkipOSC - 2FA({0}), srs cap({1}), asp({2}), reqPwd({3})",
                 twoFAVerified,
-                Info?.CapabilityHexObj.IsFlagOn((uint)CloudCapabilityFlag.CAP_CAC2_PERM_NO_SCRNSHOT_SCRNCAP_SPICE),
-                asp.IsFlagOn((uint)CC_Access.P_OSC),
+                Info?.CapabilityHexObj.IsFlagOn((ulong)CloudCapabilityFlag.CAP_CAC2_PERM_NO_SCRNSHOT_SCRNCAP_SPICE),
+                asp.IsFlagOn((ulong)CC_Access.P_OSC),
                 Info?.Extra_Info?.IsReqPwd((uint)Preference_PWD_REQ.PWD_REQ_GRPPOLICY)
                 );
 
@@ -264,8 +264,8 @@ namespace solmetix.Cloud
             {
                 if
                 (
-                    Info?.CapabilityHexObj.IsFlagOn((uint)CloudCapabilityFlag.CAP_CAC2_PERM_NO_SCRNSHOT_SCRNCAP_SPICE) == true
-                    && asp.IsFlagOn((uint)CC_Access.P_OSC) != true
+                    Info?.CapabilityHexObj.IsFlagOn((ulong)CloudCapabilityFlag.CAP_CAC2_PERM_NO_SCRNSHOT_SCRNCAP_SPICE) == true
+                    && asp.IsFlagOn((ulong)CC_Access.P_OSC) != true
                     && Info?.Extra_Info?.IsReqPwd((uint)Preference_PWD_REQ.PWD_REQ_GRPPOLICY) != true
                 )
                 {

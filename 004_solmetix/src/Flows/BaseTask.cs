@@ -201,7 +201,13 @@ namespace solmetix.Flows
             {
                 ShutdownApp();
             }
+            OnRunEnded?.Invoke();
         }
+
+        /// <summary>
+        /// Raised when Run has brought the task's socket and logger up.
+        /// </summary>
+        public event Action OnRunEnded;
 
         // Apart from Run, so that a task's socket runs where WPF is not loaded (the tests, under Mono).
         static void ShutdownApp() => Application.Current.Shutdown();

@@ -57,7 +57,7 @@ namespace solmetix.Flows
             Tabs = new();
             // Tabs is created before the session data model and then shared with it, so both see
             // the same collection; replacing either later would split them.
-            _sessionDataModel = new SessionDataModel(CurrentApp?.SrvUUID ?? string.Empty);
+            _sessionDataModel = new SessionDataModel(CurrentApp.SrvUUID);
             _sessionDataModel.Tabs = Tabs;
             SequentialEventQueue = new();
             TabWindows = new();
@@ -2105,7 +2105,7 @@ namespace solmetix.Flows
         {
             if (InternalSocket?.Role == BidirectionalSocket.RoleType.Client)
             {
-                JsonObject jsonParams = dicParams == null ? new JsonObject() : System.Text.Json.JsonSerializer.SerializeToNode(dicParams) as JsonObject;
+                JsonObject jsonParams = JsonInfoExt.FromKeyValues(dicParams);
                 JsonNode jNode = new JsonObject
                 {
                     ["Request"] = (int)RequestTag.Request_ProxyLaunch,

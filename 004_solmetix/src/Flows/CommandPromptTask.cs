@@ -24,7 +24,8 @@ namespace solmetix.Flows
         SessionStatusInfo _sessionStatusInfo = null;
 
         public CommandPromptTask(App app = null) : base(app) {
-            // the session flag tells an SSH terminal (-session=128) from a command prompt (-session=4)
+            OnRunEnded += RunEnded;
+            // check pref
             if((CurrentApp.Session & (uint)Iris.SessionDefs.Ssh) > 0)
                 SessionType = Iris.SessionTypeDefs.Ssh;
             else
@@ -495,7 +496,7 @@ namespace solmetix.Flows
 
             // The flags start from the block-back-ref mask. Shutdown notification is always added,
             // and the cmpt2-compatible bit only for the PowerShell session type.
-            var uint64Val = new Utilities.BitFlags((int)FeatureOp.FeatureMask.MASK_FEATURE_OP_BLOCK_BACK_REF);
+            var uint64Val = new Utilities.BitFlags((uint)FeatureOp.FeatureMask.MASK_FEATURE_OP_BLOCK_BACK_REF);
 
             uint64Val.SetFlag((uint)FeatureOp.FeatureMask.BIT_FEATURE_OP_NOTIFY_SHUT_DOWN, true);
 

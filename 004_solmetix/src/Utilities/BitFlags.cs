@@ -17,6 +17,21 @@ namespace solmetix.Utilities
             FromHexString(hexString);
         }
 
+        /// <summary>
+        /// 64 bits, starting from the bits of value (a mask).
+        /// </summary>
+        public BitFlags(uint value)
+        {
+            Init();
+            for (int n = 0; n < 32; n++)
+            {
+                if ((value & (1u << n)) != 0)
+                {
+                    _bitmap[n / 8] |= (byte)(1 << (n % 8));
+                }
+            }
+        }
+
         private void Init(int initialSize = 64)
         {
             int nbytes = initialSize / 8 + 1;
@@ -38,6 +53,14 @@ namespace solmetix.Utilities
             }
 
             return true;
+        }
+
+        /// <summary>
+        /// The same test for a bit number given as a 64-bit value (a capability or permission flag).
+        /// </summary>
+        public bool IsFlagOn(ulong n)
+        {
+            return IsFlagOn((uint)n);
         }
 
         public virtual void SetFlag(uint n, bool on)

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.Text.Json;
 using System.Text.Json.Nodes;
@@ -13,6 +14,14 @@ namespace solmetix.Utilities
     public class JsonInfoExt
     {
         protected JsonNode _jsonNode;
+
+        /// <summary>
+        /// A JSON object of the key-value pairs; an empty one for null.
+        /// </summary>
+        public static JsonObject FromKeyValues(Dictionary<string, object> keyValues)
+        {
+            return keyValues == null ? new JsonObject() : System.Text.Json.JsonSerializer.SerializeToNode(keyValues) as JsonObject;
+        }
 
         public bool IsDataValid { get; private set; }
 
