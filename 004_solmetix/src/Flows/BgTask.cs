@@ -1477,9 +1477,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
                         var rt = await nbVM.ShowOSCAsync(credential, reqReboot, isSPIDEntered);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
                         return rt;
                     }
                 }
@@ -1511,9 +1511,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
                         var r = await nbVM.ShowSCAsync(os, srsName, allowSaveSecurityCode, error);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
                         return r;
                     }
                 }
@@ -1867,7 +1867,7 @@ namespace solmetix.Flows
             // true whenever the pausing flag is off.
             var stateClosed = (_sessionDataModel.SessionState == SESSION_STATE.STATE_CLOSE);
 
-            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.Pausing))
+            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatusFlag.Pausing))
             {
                 inLoading = true;   // display default message
             }

@@ -458,12 +458,6 @@ namespace solmetix.Flows
         TERMINAL_SESSION_DISCONNECTED,
         TERMINAL_SESSION_REPLACE_REQUEST,
         VIEW_ONLY_ENABLED,
-        InAnOsDialog,
-        IS_READY,
-        UAC_EXIST,
-        Pausing,
-        DragFileJsonInfoSynced,
-        MIC_IN_USE,
     }
 }
 
@@ -473,6 +467,8 @@ namespace solmetix.Flows
     {
         public static bool IsFlagOn(this Utilities.BitFlags flags, InSessionStatus status) => flags.IsFlagOn((uint)status);
         public static void SetFlag(this Utilities.BitFlags flags, InSessionStatus status, bool on) => flags.SetFlag((uint)status, on);
+        public static bool IsFlagOn(this Utilities.BitFlags flags, Iris.InSessionStatusFlag status) => flags.IsFlagOn((uint)status);
+        public static void SetFlag(this Utilities.BitFlags flags, Iris.InSessionStatusFlag status, bool on) => flags.SetFlag((uint)status, on);
     }
 }
 

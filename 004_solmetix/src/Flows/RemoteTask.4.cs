@@ -609,7 +609,7 @@ namespace solmetix.Flows
             // The synced flag is set before the payload is checked, so it is on even when the info
             // turns out empty or unreadable.
             _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(
-                (uint)InSessionStatus.DragFileJsonInfoSynced, true);
+                (uint)InSessionStatusFlag.DragFileJsonInfoSynced, true);
 
             CLogger.LOG_DEBUG(ModuleName, "{0} file drag info [len({1})]", _sessionDataModel.DumpLogPrefix, data.Length);
             if (string.IsNullOrEmpty(data))

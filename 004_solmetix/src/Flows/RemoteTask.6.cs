@@ -339,7 +339,7 @@ namespace solmetix.Flows
                         UpdateTabTitle(tab.ViewModel);
                         // Auto-redirected USB devices are enabled silently only on the first
                         // ready, before IS_READY is set further down.
-                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.IS_READY))
+                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.IS_READY))
                         {
                             if (tab.ViewModel is TabRemote tr && _sessionDataModel.Preference.AutoRedirectDevices.Count > 0)
                             {
@@ -352,17 +352,17 @@ namespace solmetix.Flows
                     {
                         // For SOS sessions the loading view stays while a UAC prompt exists; other
                         // sessions clear the UAC flag and always hide it.
-                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.UAC_EXIST))
+                        if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.UAC_EXIST))
                         {
                             HideLoadingViewAndSelfMask();
                         }
                     }
                     else
                     {
-                        if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.UAC_EXIST))
+                        if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.UAC_EXIST))
                         {
                             CLogger.LOG_INFO(ModuleName, "UAC is existing(srs)");
-                            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.UAC_EXIST, false);
+                            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(InSessionStatusFlag.UAC_EXIST, false);
                         }
                         HideLoadingViewAndSelfMask();
                         if (Tabs.FindFirst(out TabRemote tabRemote))
@@ -388,9 +388,9 @@ namespace solmetix.Flows
 
                     // IS_READY is set last, so the first-ready checks above see the earlier state
                     // during the first READY request.
-                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.IS_READY))
+                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn(InSessionStatusFlag.IS_READY))
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.IS_READY, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(InSessionStatusFlag.IS_READY, true);
                     }
 
                     uint activeDispId = 0;

@@ -164,7 +164,7 @@ namespace solmetix.Flows
                 _remoteMicMgr.Dispose();
                 _remoteMicMgr = null;
             }
-            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.MIC_IN_USE, false);
+            _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE, false);
             UpdateRemoteMicUI();
             UpdateRemoteCameraUI();
         }
@@ -198,9 +198,9 @@ namespace solmetix.Flows
                     _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.INIT;
                     // The flag is set only when it is off, so a repeated start leaves it
                     // unchanged.
-                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.MIC_IN_USE))
+                    if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE))
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.MIC_IN_USE, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)IRISCommand.CLIENT_RUNTIME_STATUS_FLAGS.MIC_IN_USE, true);
                     }
                 }
             }

@@ -24,5 +24,13 @@ namespace solmetix.Iris
 
         DisableRemtoeCameraUntilEndOfSession = 14, // SRSから受けた、コーデックSettingを「0」と一緒に6.2以降のSRSに、安全確認中だけ60が保存され、
 
+        /// <summary>
+        /// Not in the tree by number: the callers' names after DisableRemtoeCameraUntilEndOfSession.
+        /// </summary>
+        IS_READY,
+        UAC_EXIST,
+        InAnOsDialog,
+        Pausing,
+        DragFileJsonInfoSynced,
     };
 }

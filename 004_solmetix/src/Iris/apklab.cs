@@ -170,6 +170,15 @@ namespace solmetix.Iris
 		}
 
 		/// <summary>
+		/// Client states kept in ClientFlags.InSessionStatusFlagObj; the number is not in the tree:
+		/// a bit clear of InSessionStatusFlag (from 0) and Flows.InSessionStatus (from 32).
+		/// </summary>
+		public enum CLIENT_RUNTIME_STATUS_FLAGS : uint
+		{
+			MIC_IN_USE = 64,
+		}
+
+		/// <summary>
 		/// Message type of the admin-action command; the number is not in the tree: it takes a free
 		/// msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39) and CommandMsg.NET_MSG_KEYPRESS_RES (40).
 		/// </summary>
