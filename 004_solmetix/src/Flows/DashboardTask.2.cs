@@ -13,6 +13,7 @@ using solmetix.Communication;
 using solmetix.definitions;
 using solmetix.Iris;
 using solmetix.Log;
+using solmetix.Main;
 using solmetix.Utilities;
 using solmetix.ViewModel;
 using Task = System.Threading.Tasks.Task;
@@ -186,8 +187,39 @@ namespace solmetix.Flows
                     }
                 }
 
-                // (A debug log of the other version, about the email box of a service desk / feedback
-                // tab's view having no binding yet, stood here; those views' controls are not in the tree.)
+                // This runs later on the UI thread and only logs when an email field of a service
+                // desk, feedback or create service desk tab has no binding yet. It does not change
+                // the permission or the closing steps that follow.
+                AsyncHelper.RunInUIThread(() =>
+                {
+                    {
+                        var tab = tabVM as TabBase;
+                        if (tab != null)
+                        {
+                            WaterMarkTextBox waterMarkTxt = null;
+                            if (Tabs.FindTab(tabVM.UIKey, false, out tab))
+                            {
+                                if (tab is TabServiceDesk sd)
+                                {
+                                    waterMarkTxt = sd.txtEmail;
+                                }
+                                else if (tab is TabFeedback fd)
+                                {
+                                    waterMarkTxt = fd.txtEmail;
+                                }
+                                else if (tab is TabCreateServiceDesk csd)
+                                {
+                                    waterMarkTxt = csd.txtEmail;
+                                }
+
+                                if (waterMarkTxt?.BindingExpression == null)
+                                {
+                                    CLogger.LOG_DEBUG(ModuleName, "tab email field has no binding yet!");
+                                }
+                            }
+                        }
+                    }
+                }, 0, DispatcherPriority.Normal);
 
                 // From here on this is the last home page, or no home page is left at all.
                 if (HomePageLeft <= 1)

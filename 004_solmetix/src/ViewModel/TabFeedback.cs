@@ -18,6 +18,7 @@ namespace solmetix.ViewModel
         public const double WIN_WIDTH = 640.0;
         public const double WIN_HEIGHT = 325.0;
         public string Account { get; set; }
+        public solmetix.Main.WaterMarkTextBox txtEmail { get; set; }
         public TabFeedback() : base()
         {
             ModelName = "TabFeedback";

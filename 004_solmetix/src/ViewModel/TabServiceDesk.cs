@@ -12,6 +12,7 @@ namespace solmetix.ViewModel
     /// </summary>
     public class TabServiceDesk : TabWithToolbar, ITabContentTask, IStandAloneWndModel
     {
+        public solmetix.Main.WaterMarkTextBox txtEmail { get; set; }
         public const string KeyLaunchRemoteSession = "LaunchRemoteSession";
 
         public Action OnShowToolbar;
