@@ -194,10 +194,10 @@ namespace solmetix.Flows
 
                 case SESSION_EVENT.EVENT_FORCE_DISCONNECT:
                     CLogger.LOG_INFO(ModuleName, $"Session forced disconnected. reason:{extInfo}");
-                    Tabs.ExecuteAfterFirstTabReady((tabVM) =>
+                    Tabs.IterateTabAndDo<ITabBase>((tabVM) =>
                     {
-                        ShowModalMessageBox(Properties.Resources.IDS_MSGBOX_DISCONNECT_TTL, Properties.Resources.IDS_MESSAGE_ACION_DISCONNECTED, ModalMsgBoxType.DisconnectOK, null, tabVM);
-                    }, 500);
+                        tabVM.OnTabDisconnect((DISCONNECT_REASON)extInfo);
+                    });
                     break;
 
                 case SESSION_EVENT.EVENT_REQ_AUTOLOGIN:

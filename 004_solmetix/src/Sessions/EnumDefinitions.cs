@@ -39,6 +39,14 @@ namespace solmetix.Sessions
     };
 
     /// <summary>
+    /// Why a session was disconnected by force (the extInfo of EVENT_FORCE_DISCONNECT); the
+    /// numbers are not in the tree, and no name of them is used.
+    /// </summary>
+    public enum DISCONNECT_REASON
+    {
+    }
+
+    /// <summary>
     /// The values are sparse and fixed, so there are gaps, such as 2 to 4. Do not renumber them or
     /// fill the gaps with implicit members.
     /// </summary>

@@ -133,6 +133,15 @@ namespace solmetix.ViewModel
         }
 
         /// <summary>
+        /// The session of the tab was disconnected by force: the page shows it.
+        /// </summary>
+        public virtual void OnTabDisconnect(solmetix.Sessions.DISCONNECT_REASON reason)
+        {
+            CLogger.LOG_INFO(ModuleName, "disconnected, reason:{0}", (int)reason);
+            Message = Resources.IDS_MESSAGE_ACION_DISCONNECTED;
+        }
+
+        /// <summary>
         /// What the page of the tab was opened with (the home page's is a string).
         /// </summary>
         public object Tag { get; set; }

@@ -38,6 +38,7 @@ namespace solmetix.ViewModel
         bool SetPropValue(string name, string value);
         bool SetPropValue(string name, object value);
         bool BgCommandAction(string Action);
+        void OnTabDisconnect(solmetix.Sessions.DISCONNECT_REASON reason);
     }
 
     /// <summary>
