@@ -471,24 +471,3 @@ namespace solmetix.Flows
         public static void SetFlag(this Utilities.BitFlags flags, Iris.InSessionStatusFlag status, bool on) => flags.SetFlag((uint)status, on);
     }
 }
-
-namespace solmetix.Flows
-{
-    /// <summary>
-    /// The state of one option in the performance report (PerformanceReport's o* fields); the
-    /// other version had it as PerformanceReport.OPTION_SUBLEVEL, numbers not in the tree (this
-    /// build's: not set -1, off 0, on 1).
-    /// </summary>
-    public enum PerformanceOptionLevel
-    {
-        NOT_SET = -1,
-        OFF = 0,
-        ON = 1,
-    }
-
-    /// <summary>The report's result code (cer); 0 is success.</summary>
-    public enum PerformanceErrorCode
-    {
-        SUCCESS = 0,
-    }
-}

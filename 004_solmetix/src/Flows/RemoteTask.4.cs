@@ -26,6 +26,7 @@ using static solmetix.ViewModel.SessionPreference;
 using AlbeNix;
 using WinForms = System.Windows.Forms;
 using System.Text.Json.Nodes;
+using TcpPacketType = solmetix.Sessions.TCP_PACKET_TYPE;
 
 namespace solmetix.Flows
 {
@@ -256,7 +257,7 @@ namespace solmetix.Flows
             byte[] sendBytes = Encoding.UTF8.GetBytes(clipboardData.ToJsonString());
 
             TcpPacketHeader tcpHeader = new TcpPacketHeader();
-            tcpHeader.packetType = (byte)solmetix.Sessions.TCP_PACKET_TYPE.TCP_PACKET_TYPE_DATA;
+            tcpHeader.packetType = (byte)TcpPacketType.PACKET_TYPE_CB2;
             // The header buffer is sized from the marshalled struct, so it follows any change to
             // the TcpPacketHeader layout.
             byte[] header = new byte[Marshal.SizeOf(typeof(TcpPacketHeader))];
@@ -490,45 +491,45 @@ namespace solmetix.Flows
         public bool OnRequestKibanaPerformanceInfo(ref PerformanceReport.Settings settings,
                                                    ref PerformanceReport.Video video)
         {
-            settings.OptionEnableHardwareOption = (int)PerformanceOptionLevel.ON;
-            settings.OptionEnableIndicator = (int)PerformanceOptionLevel.ON;
+            settings.OptionEnableHardwareOption = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
+            settings.OptionEnableIndicator = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
 
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportH265(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnableH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.IsVideoCodecH265Enabled != false ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
+                settings.OptionEnableH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.IsVideoCodecH265Enabled != false ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
             }
             else
             {
-                settings.OptionEnableH265 = (int)PerformanceOptionLevel.NOT_SET;
+                settings.OptionEnableH265 = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsShowUltraHighFps(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnableUltraHFps = (int)PerformanceOptionLevel.ON;
+                settings.OptionEnableUltraHFps = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
             }
             else
             {
-                settings.OptionEnableUltraHFps = (int)PerformanceOptionLevel.NOT_SET;
+                settings.OptionEnableUltraHFps = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
             }
 
             // Bit 1 (value 2) of the team video profile mask marks profile support.
             if ((_sessionDataModel.TeamFeaturesInfo.GetVideoProfile(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos) & 2u) == 2u)
             {
-                settings.OptionEnableProfile = (int)PerformanceOptionLevel.ON;
+                settings.OptionEnableProfile = (int)PerformanceReport.OPTION_SUBLEVEL.ON;
             }
             else
             {
-                settings.OptionEnableProfile = (int)PerformanceOptionLevel.NOT_SET;
+                settings.OptionEnableProfile = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportPremiumRelay(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
             {
-                settings.OptionEnablePremiumRelay = _sessionDataModel.Preference.EnablePremiumRelay != false ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
+                settings.OptionEnablePremiumRelay = _sessionDataModel.Preference.EnablePremiumRelay != false ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
             }
             else
             {
-                settings.OptionEnablePremiumRelay = (int)PerformanceOptionLevel.NOT_SET;
+                settings.OptionEnablePremiumRelay = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
             }
 
             if (_sessionDataModel.TeamFeaturesInfo.IsSupportQUIC(TeamTypeCode.Max, _sessionDataModel.BaseSetting.IsSos))
@@ -537,16 +538,16 @@ namespace solmetix.Flows
                 {
                     // SOS sessions have their own QUIC preference. Any value of 1 or more counts
                     // as enabled.
-                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableSosQuic >= 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
+                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableSosQuic >= 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
                 }
                 else
                 {
-                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableQuic >= 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
+                    settings.OptionEnableQUIC = _sessionDataModel.Preference.EnableQuic >= 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
                 }
             }
             else
             {
-                settings.OptionEnableQUIC = (int)PerformanceOptionLevel.NOT_SET;
+                settings.OptionEnableQUIC = (int)PerformanceReport.OPTION_SUBLEVEL.NOT_SET;
             }
 
             settings.ProfileType = _sessionDataModel.GetVideoProfile(TeamTypeCode.Max);
@@ -570,8 +571,8 @@ namespace solmetix.Flows
             video.SrcDecoderType = TabPerformanceStatus.DecoderType2String(dt);
             VIDEO_RENDERER_TYPE rt = _mediaManager == null ? _videoRendererType : _mediaManager.GetVideoRenderingOption(activeMonitor);
             video.SrcRenderType = TabPerformanceStatus.RenderingOpt2String(rt);
-            video.SrcSupportH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.SupportHwH265Yuv420 == 1 ? (int)PerformanceOptionLevel.ON : (int)PerformanceOptionLevel.OFF;
-            video.SrcResultCode = (int)PerformanceErrorCode.SUCCESS;
+            video.SrcSupportH265 = _sessionDataModel.BaseSetting.ClientFlagsObj.SupportHwH265Yuv420 == 1 ? (int)PerformanceReport.OPTION_SUBLEVEL.ON : (int)PerformanceReport.OPTION_SUBLEVEL.OFF;
+            video.SrcResultCode = (int)PerformanceReport.PERFORMANCE_ERROR_CODE.SUCCESS;
             return true;
         }
 

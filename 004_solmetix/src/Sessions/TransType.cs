@@ -30,8 +30,9 @@ namespace solmetix.Sessions
         TCP_PACKET_TYPE_DATA = 5,
         TCP_PACKET_TYPE_V1_DATA = 6,
         /// <summary>
-        /// Not in the tree by number: the caller's name after V1_DATA.
+        /// Not in the tree by number: the callers' names after V1_DATA.
         /// </summary>
-        TPK_CP2_REQUEST
+        TPK_CP2_REQUEST,
+        PACKET_TYPE_CB2
     }
 }

@@ -10,6 +10,23 @@ namespace solmetix.Sessions.Kibana
     public class PerformanceReport : IKibanaReport
     {
         /// <summary>
+        /// The state of one option in the report (the o* fields); the numbers are not in the tree
+        /// (this build's: not set -1, off 0, on 1).
+        /// </summary>
+        public enum OPTION_SUBLEVEL
+        {
+            NOT_SET = -1,
+            OFF = 0,
+            ON = 1,
+        }
+
+        /// <summary>The report's result code (cer); 0 is success.</summary>
+        public enum PERFORMANCE_ERROR_CODE
+        {
+            SUCCESS = 0,
+        }
+
+        /// <summary>
         /// Part for the session and remote host. It carries TeamId and TeamType, but neither is
         /// written by PackReport.
         /// </summary>
