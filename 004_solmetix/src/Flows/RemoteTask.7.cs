@@ -646,11 +646,12 @@ namespace solmetix.Flows
                                 CLogger.LOG_DEBUG(ModuleName, $"Create tab for did[{i}]:{didTMMList[i]},");
                                 delayCloseObj.Push(() =>
                                 {
-                                    // one more remote window; it asks the hub for its tab like the
-                                    // first (App.Startup, BaseAttachableWnd)
-                                    var w = new SessionWnd(UITemplate.Remote | UITemplate.Container, this, false, "", true);
-                                    w.Title = _sessionDataModel.BaseSetting.ServerName;
-                                    w.Show();
+                                    RequestUICreate(TabType.tabRemote, null, new TabRemoteInitParam()
+                                    {
+                                        WindowTitle = _sessionDataModel.TabRemoteInitInfo.WindowTitle,
+                                        ConnectionType = _sessionDataModel.BaseSetting.ConnMode,
+                                        TabIndex = tempUIIdx
+                                    });
                                 });
                             }
                         }
@@ -857,5 +858,18 @@ namespace solmetix.Flows
             });
         }
         #endregion Monitor
+
+        /// <summary>
+        /// One more window for a tab of the type (tabRemote: a remote window); it asks the hub for
+        /// its tab like the first (App.Startup, BaseAttachableWnd), beside the parent tab when one
+        /// is given.
+        /// </summary>
+        private void RequestUICreate(TabType type, ITabBase parentTab, TabRemoteInitParam param)
+        {
+            CLogger.LOG_INFO(ModuleName, "create {0}, index:{1}, conn:{2}", type, param.TabIndex, param.ConnectionType);
+            var w = new SessionWnd(UITemplate.Remote | UITemplate.Container, this, false, parentTab?.UIKey ?? "", true);
+            w.Title = param.WindowTitle;
+            w.Show();
+        }
     }
 }

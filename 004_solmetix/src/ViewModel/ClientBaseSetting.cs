@@ -293,6 +293,7 @@ namespace solmetix.ViewModel
         public string SrsUUID { get; set; } = string.Empty;
         public string RdsUUID { get; set; } = string.Empty;
         public string ServerName { get; set; } = string.Empty;
+        public solmetix.Sessions.SESSION_OPTION ConnMode { get; set; } = solmetix.Sessions.SESSION_OPTION.UNKNOWN;
         public uint FeatureVer { get; set; }
         public int SessionCategory { get; set; } = -1;
 

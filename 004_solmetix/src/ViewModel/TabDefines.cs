@@ -283,3 +283,25 @@ namespace solmetix.ViewModel
     {
     }
 }
+
+namespace solmetix.ViewModel
+{
+    /// <summary>
+    /// The kind of tab a task asks to be made (RequestUICreate).
+    /// </summary>
+    public enum TabType
+    {
+        tabRemote,
+    }
+
+    /// <summary>
+    /// What a remote tab is made with: its window's title, the session's connection and the
+    /// index of its monitor.
+    /// </summary>
+    public class TabRemoteInitParam
+    {
+        public string WindowTitle { get; set; } = string.Empty;
+        public solmetix.Sessions.SESSION_OPTION ConnectionType { get; set; } = solmetix.Sessions.SESSION_OPTION.UNKNOWN;
+        public uint TabIndex { get; set; } = 0;
+    }
+}
