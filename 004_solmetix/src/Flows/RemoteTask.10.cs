@@ -13,6 +13,7 @@ using AlbeNix;
 using common;
 using solmetix.Common;
 using common.IPC;
+using common.Utilities;
 using solmetix.definitions;
 using solmetix.Iris;
 using solmetix.Flows;
@@ -128,7 +129,7 @@ namespace solmetix.Flows
                     break;
 
                 case Consts.MB_PARAM_QI_RUN_DIAGNOSTIC_TOOL:
-                    RequestRunDiagnostic();
+                    RunDiagnosticTool(SessionDataModel.BaseSetting.SrsUUID);
                     break;
 
                 case Consts.MB_PARAM_ENTER_OSC_BY_CLIENT:
@@ -297,8 +298,7 @@ namespace solmetix.Flows
                                 CurrentApp.Dispatcher.Invoke(() =>
                                 {
                                     ModalMessageBoxClear();
-                                    // The team's trial features come with its next feature list.
-                                    CLogger.LOG_INFO(ModuleName, "[TrialNow] trial started");
+                                    SessionDataModel.TeamFeaturesInfo.Privilage = TeamPrivilege.TRIAL;
                                 });
                             }
                             else
@@ -307,9 +307,9 @@ namespace solmetix.Flows
                                 {
                                     ModalMessageBoxClear();
                                     mmbVM.InnerErrorMsgVisibility = System.Windows.Visibility.Visible;
-                                    // The backend's reason is not kept, so the generic trial message
-                                    // is shown.
-                                    mmbVM.InnerErrorMsg = "";
+                                    // Uses the last logged network line as the error text, and
+                                    // falls back to the generic trial message when that is empty.
+                                    mmbVM.InnerErrorMsg = CLogger.GetLastLoggedLineInCategory(nameof(CLogger.CATEGORY.NET));
 
                                     if (mmbVM.InnerErrorMsg == "")
                                     {
@@ -333,7 +333,7 @@ namespace solmetix.Flows
                             }
                             else
                             {
-                                tabVM.ParentWindow?.Dispatcher.BeginInvoke(new Action(() => tabVM.ParentWindow?.Close()));
+                                tabVM.ParentWindow.StandAloneCloseRequest();
                             }
                         }
                     });
@@ -797,5 +797,14 @@ namespace solmetix.Flows
         }
 
         #endregion SosReboot/SwitchUser/ReconnectAsAdmin
+
+        /// <summary>
+        /// Runs the diagnostic tool for the computer of the key: the hub starts it.
+        /// </summary>
+        private void RunDiagnosticTool(string serverKey)
+        {
+            _sessionDataModel.BaseSetting.SrsUUID = serverKey;
+            RequestRunDiagnostic();
+        }
     }
 }

@@ -32,7 +32,7 @@ namespace solmetix.Flows
             {
                 CommandMsg msg = new CommandMsg();
                 msg.pluginID = 0;
-                msg.msgType = IRISCommand.CMD_DESKTOP_TYPE_SET_ACTIVE_DISPLAY;
+                msg.msgType = (ushort)IRISCommand.IRIS_COMMAND_TYPE.IRIS_MODULE_REMOTE;
                 msg.wparam = displayId;
                 _sessionCtrl?.SendCommandMessage(msg);
             }
@@ -369,14 +369,12 @@ namespace solmetix.Flows
                     var reason = (IRISCommand.VOICE_CHAT_REASON)(int)lparam;
                     switch (reason)
                     {
-                        // (the other version's reason names; the tree's reasons that are errors)
-                        case IRISCommand.VOICE_CHAT_REASON.NOT_AVAILABLE:
-                        case IRISCommand.VOICE_CHAT_REASON.ANOTHER_CALL:
-                        case IRISCommand.VOICE_CHAT_REASON.NO_PERMISSION:
-                        case IRISCommand.VOICE_CHAT_REASON.REMOTE_MIC:
-                        case IRISCommand.VOICE_CHAT_REASON.PRELOGIN:
-                        case IRISCommand.VOICE_CHAT_REASON.LOCK_SCREEN:
-                        case IRISCommand.VOICE_CHAT_REASON.RDP_SESSION:
+                        case IRISCommand.VOICE_CHAT_REASON.OP_CANCEL:
+                        case IRISCommand.VOICE_CHAT_REASON.DEVICE_OFFLINE:
+                        case IRISCommand.VOICE_CHAT_REASON.DEVICE_BUSY:
+                        case IRISCommand.VOICE_CHAT_REASON.OP_FAILED:
+                        case IRISCommand.VOICE_CHAT_REASON.SRC_PERMISSION_DENIED:
+                        case IRISCommand.VOICE_CHAT_REASON.OP_PERMISSION_DENIED:
                                 // Only the listed reasons show an error dialog. Every reject or
                                 // hang-up still ends the call below, whatever its reason.
                                 ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_VOICECALL_MESSAGE_CAPTION, String.Format(Properties.Resources.IDS_VOICECALL_GERNERAL_ERROR, lparam) + " ", Properties.Resources.IDS_COMMON_LEARN_MORE, Consts.URL_SELRONO_VOICECALL_LEARN_MORE, "", "", "", "", ModalMsgBoxType.Common, null, null);

@@ -12,6 +12,12 @@ namespace solmetix.Iris
     /// </summary>
     public class ClientDataFeatures : JsonInfoExt
     {
+        /// <summary>
+        /// The team's privilege as this client knows it (a trial started from a session); null
+        /// until one is known.
+        /// </summary>
+        public TeamPrivilege? Privilage { get; set; }
+
         public ClientDataFeatures(JsonNode jNode):base(jNode)
         {
             CreateNodes();

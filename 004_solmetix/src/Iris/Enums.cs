@@ -117,4 +117,13 @@ namespace solmetix.Iris
         Pen = 1,
         LaserPointer = 2,
     }
+
+    /// <summary>
+    /// A team's privilege (ClientDataFeatures.Privilage); the number is not in the tree (the
+    /// caller's name).
+    /// </summary>
+    public enum TeamPrivilege
+    {
+        TRIAL,
+    }
 }

@@ -188,6 +188,15 @@ namespace solmetix.Iris
 		}
 
 		/// <summary>
+		/// Command types by module; the number is not in the tree: the next free msgType after
+		/// MSG_TYPE_ADMIN_ACTION (41).
+		/// </summary>
+		public enum IRIS_COMMAND_TYPE : ushort
+		{
+			IRIS_MODULE_REMOTE = 42,
+		}
+
+		/// <summary>
 		/// Admin actions (wparam of MSG_TYPE_ADMIN_ACTION); the numbers are not in the tree (the
 		/// callers' names in their order).
 		/// </summary>
@@ -346,7 +355,16 @@ namespace solmetix.Iris
 			REMOTE_MIC = 5,
 			PRELOGIN = 6,
 			LOCK_SCREEN = 7,
-			RDP_SESSION = 8
+			RDP_SESSION = 8,
+			/// <summary>
+			/// Not in the tree by number: the callers' names after RDP_SESSION.
+			/// </summary>
+			OP_CANCEL,
+			DEVICE_OFFLINE,
+			DEVICE_BUSY,
+			OP_FAILED,
+			SRC_PERMISSION_DENIED,
+			OP_PERMISSION_DENIED,
 		}
 	}
 

@@ -60,6 +60,27 @@ namespace solmetix.Log
         private static bool DebugLog = false;  // Debug flag to logging flag will reduce the performance.
         private static bool DebugKDB = false;  // Debug flag to logging KBD. KDB flag will reduce the performance.
 
+        /// <summary>
+        /// The last line logged under each module name.
+        /// </summary>
+        private static ConcurrentDictionary<string, string> _lastLoggedLines = new ConcurrentDictionary<string, string>();
+
+        /// <summary>
+        /// Module names a caller can read the last line of (GetLastLoggedLineInCategory).
+        /// </summary>
+        public enum CATEGORY
+        {
+            NET,
+        }
+
+        /// <summary>
+        /// The last line logged under the module name; empty when there is none.
+        /// </summary>
+        public static string GetLastLoggedLineInCategory(string category)
+        {
+            return _lastLoggedLines.TryGetValue(category, out string line) ? line : "";
+        }
+
         // debug modules. If module is not here, use default log level 
         public const string MODULE_KIBANA_HELPER = "KibanaHelper";
         public const string MODULE_REMOTE_MIC_MANAGER = "RemoteMicMgr";
@@ -365,6 +386,7 @@ namespace solmetix.Log
                 // if moduleName is found and gloablSwitch found, enable the debug log
                 tolocal = true;
             }
+            _lastLoggedLines[module] = msg;
             LOG_ASIS(log, tolocal);
         }
     }

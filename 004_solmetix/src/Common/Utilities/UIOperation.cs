@@ -348,5 +348,13 @@ namespace common.Utilities
 
 			return firstFocusable;
 		}
+
+		/// <summary>
+		/// Asks a stand-alone window to close, on its own thread.
+		/// </summary>
+		public static void StandAloneCloseRequest(this Window window)
+		{
+			window.Dispatcher.BeginInvoke(new Action(() => window.Close()));
+		}
 	}
 }
