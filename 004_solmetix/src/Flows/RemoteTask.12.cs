@@ -378,7 +378,7 @@ namespace solmetix.Flows
             bool firstSet = false;
             // INVALID means no status has been received yet. Only this first status triggers a
             // list query, so later status changes from the host do not re-query.
-            if (_sessionDataModel.BaseSetting.ClientFlagsObj.DeviceRedirectionStatus == DEVICE_REDIRECTION.DEVICE_REDIRECTION_UNKNOWN)
+            if (_sessionDataModel.BaseSetting.ClientFlagsObj.DeviceRedirectionStatus == DEVICE_REDIRECTION.INVALID)
             {
                 // if invalid, means first time set. maybe other value(diable/enable)
                 // if from disabled->enable, do the query

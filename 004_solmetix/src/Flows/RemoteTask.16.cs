@@ -960,15 +960,8 @@ namespace solmetix.Flows
 					CLogger.LOG_INFO(ModuleName, "{0} [Action] Android light up screen...{1}", new object[]
 					{
 						this._sessionDataModel.DumpLogPrefix,
-						1
+						(this._sessionCtrl.SendMobileCtrlMsg((uint)this._sessionDataModel.BaseSetting.SrsDevType, 6U) == ERROR_RESULT.ERROR_SUCCESS) ? 1 : 0
 					});
-					// the Android screen-on button (AndroidCtrlButtons.ScreenOn = 6), sent like RSBack / RSHome
-					this.SendControlMsg(new ControlMsg
-					{
-						type = 66U,
-						wparam = (uint)this._sessionDataModel.BaseSetting.SrsDevType,
-						lparam = 6U
-					}, 4294967280U);
 					break;
 				case "URILaunchRemoteSession":
 					// Only the first remote tab is brought to the front.

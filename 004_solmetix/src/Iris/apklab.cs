@@ -130,6 +130,10 @@ namespace solmetix.Iris
 			/// No state heard yet; -1 sets none of the bits above.
 			/// </summary>
 			DEVICE_REDIRECTION_UNKNOWN = -1,
+			/// <summary>
+			/// Not in the tree by number: the caller's name for no status heard yet, as UNKNOWN.
+			/// </summary>
+			INVALID = DEVICE_REDIRECTION_UNKNOWN,
 		}
 		/// <summary>
 		/// Command types under the names SessionCtrl sends them with; each is the CMD_DESKTOP_TYPE_*

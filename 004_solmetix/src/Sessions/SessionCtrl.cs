@@ -398,6 +398,16 @@ namespace solmetix.Sessions
             return SendControlMessage(control);
         }
 
+        /// <summary>
+        /// A button of a mobile device (AndroidCtrlButtons): the control message of type 66 with
+        /// the device type in wparam and the button in lparam, as the toolbar's back and home
+        /// buttons send it.
+        /// </summary>
+        public ERROR_RESULT SendMobileCtrlMsg(uint devType, uint button)
+        {
+            return SendControlMessage(66U, devType, button);
+        }
+
         public ERROR_RESULT SendControlMessage(Iris.ControlMsg msg)
         {
             if (_socket == null)
