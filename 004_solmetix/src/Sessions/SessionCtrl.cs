@@ -159,7 +159,7 @@ namespace solmetix.Sessions
         private uint timesOfKeepAlive;
 
         private System.Timers.Timer timerOfKeepAlive;
-        public uint Clipboard2MaxDataSize = ReadClipboard2MaxDataSize();
+        public uint Clipboard2MaxDataSize;
 
         //DeviceRedirection
         Iris.IRISCommand.DEVICE_REDIRECTION _deviceRedirectSupport = Iris.IRISCommand.DEVICE_REDIRECTION.DEVICE_REDIRECTION_UNKNOWN;
@@ -173,6 +173,7 @@ namespace solmetix.Sessions
             UniqueId = key;
             _envData = envData;
             _listener = listener;
+            Clipboard2MaxDataSize = ReadClipboard2MaxDataSize();
         }
 
         private AutoResetEvent _evtSessionThreadStopped = new AutoResetEvent(false);
