@@ -18,5 +18,9 @@ namespace solmetix.Iris
         Online,
         Offline,
         Closed,
+        /// <summary>
+        /// Not in the tree by number: the caller's name after Closed.
+        /// </summary>
+        Reject,
     }
 }

@@ -372,9 +372,9 @@ namespace solmetix.ViewModel
             {
                 var sessions = CurrentSessions.TryFindPairs(o => {
                     bool result = false;
-                    // Closed sessions stay in CurrentSessions but never count as existing (the
-                    // tree's SessionStatus has no Reject state).
-                    if (o.ServerKey == uuid && o.Status != SessionStatus.Closed)
+                    // Rejected and closed sessions stay in CurrentSessions but never count as
+                    // existing.
+                    if (o.ServerKey == uuid && o.Status != SessionStatus.Reject && o.Status != SessionStatus.Closed)
                     {
                         if (skipSessionType)
                         {

@@ -91,13 +91,13 @@ namespace solmetix.ViewModel
         /// and account it was made for.
         /// </summary>
         public bool IsSosConnected { get; set; } = false;
+        public string SosSessionId { get; set; } = string.Empty;
+        public string AccountId { get; set; } = string.Empty;
 
         /// <summary>
         /// What the session's remote tab is made with: the computer's name is its title.
         /// </summary>
         public TabRemoteInitParam TabRemoteInitInfo => new TabRemoteInitParam { WindowTitle = BaseSetting.ServerName, ConnectionType = BaseSetting.ConnMode };
-        public string SosSessionId { get; set; } = string.Empty;
-        public string AccountId { get; set; } = string.Empty;
 
         public void ShowSos(string uiKey, KeyValuePair<int, string> page)
         {

@@ -26,7 +26,7 @@ namespace solmetix.ViewModel
     /// </summary>
     public partial class TabRemote : TabWithToolbar, ITabContentTask, ViewModel.IStandAloneWndModel, IVideoPlay
     {
-        public Utilities.KbdInputHandler InputHandler { get; set; } = new Utilities.KbdInputHandler();
+        public Utilities.KbdInputHandler InputHandler { get; set; }
         public FileTransferTaskBarViewModel FileTransferTaskBar { get; } = new FileTransferTaskBarViewModel();
         public const string KeyScreenOption = "ScreenSetting";
         public const string KeyMenuNextMonitor = "NextMonitor";
@@ -174,6 +174,7 @@ namespace solmetix.ViewModel
             : base()
         {
             ModelName = "TabRemote";
+            InputHandler = new Utilities.KbdInputHandler();
         }
 
         public override string ModuleName
