@@ -149,6 +149,14 @@ namespace solmetix.Cloud
             Update,
             Delete,
 
+            /// <summary>
+            /// The callers' other names: List is the list (Get), Modify the update of a stored
+            /// template (Update). Write saves a customized template; SosInvitationTemplate sends it
+            /// as Create when the template is not stored yet and as Update when it is.
+            /// </summary>
+            List = Get,
+            Modify = Update,
+            Write,
         }
     }
 }

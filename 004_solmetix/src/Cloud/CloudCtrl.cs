@@ -1042,12 +1042,16 @@ public class CloudCtrl : ILogSource
 
     public async Task<(int, int, string)> SosInvitationTemplate(ApiSosInvitation.Function func, SosInviteTemplate? template)
     {
-        // Only Get (the list) may run without a template. The other functions return (0, 0, "")
-        // without sending anything.
-        if (template == null && func != ApiSosInvitation.Function.Get)
+        // Only List may run without a template. The other functions return (0, 0, "") without
+        // sending anything.
+        if (template == null && func != ApiSosInvitation.Function.List)
         {
             CLogger.LOG_ERR(ModuleName, "Arg error!!");
             return (0, 0, string.Empty);
+        }
+        if (func == ApiSosInvitation.Function.Write)
+        {
+            func = template.Id > 0 ? ApiSosInvitation.Function.Update : ApiSosInvitation.Function.Create;
         }
 
         string content = string.Empty;

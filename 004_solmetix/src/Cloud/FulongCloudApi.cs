@@ -100,6 +100,12 @@ namespace solmetix.Cloud
 
         public int? DeletedId { get; set; }
 
+        /// <summary>
+        /// The id of the template the backend saved (the template it answers with); 0 when it
+        /// gives none, -1 when the call failed.
+        /// </summary>
+        public int TemplateId => Result == 20200 ? (UpdatedOrNewTemplate?.ID ?? 0) : -1;
+
         public class ApiResultSosInvitationData : JsonInfoExt
         {
             public ApiResultSosInvitationData(JsonNode? jnode) : base(jnode)

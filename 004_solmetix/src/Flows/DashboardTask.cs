@@ -804,6 +804,16 @@ namespace solmetix.Flows
                     GoToOptionPage(TabOptionConfig.OptionPage.OptionAbout);
                     break;
 
+                case TabSos.CMD_UPDATE_SOS_INVITATION:
+                    // the template list comes again from the backend (a saved one included)
+                    if (Tabs.FindFirst(out TabSos tabSosInvite))
+                    {
+                        var list = await SosInvitationTemplatesOperation(Cloud.ApiSosInvitation.Function.Get, null);
+                        if (list?.Result == 20200)
+                            tabSosInvite.InvitationViewModel.Import(list);
+                    }
+                    break;
+
                 case "GetTeamList":
                     var teamList = await TeamList();
                     // The team list is fetched on the calling thread, and only the tab callback is

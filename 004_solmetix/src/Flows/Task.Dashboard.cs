@@ -144,7 +144,7 @@ namespace solmetix.Flows
                     {
                         void showAddDialog(object _)
                         {
-                            sosiVM.Reset(); // a new, empty template (Reset puts the editor in new-template mode)
+                            sosiVM.AddNewTemplate();
                             CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, added", sosiVM.TemplateName);
                         }
                         void cancelEvent(object _)
@@ -216,7 +216,7 @@ namespace solmetix.Flows
                         new KeyValuePair<string, Action<object>>[] {
                                     new KeyValuePair<string, Action<object>>("OK", (obj)=>{
                                         CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, delete<YES>", sosiVM.TemplateName);
-                                        Proceed_SosInviteDeleteTemplate(sosiVM, param);
+                                        sosiVM.RemoveCurrentTemplate();
                                     })
                         });
                     break;
@@ -231,13 +231,15 @@ namespace solmetix.Flows
                         if (r.Result > 0)
                         {
                             CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, saved!", sosiVM.TemplateName);
-                            sosiVM.Modified = SosInviteViewModel.ModifiedFlag.None;
-                            // the template list comes again from the backend (the saved one included)
-                            var list = AsyncHelper.RunSync(() => SosInvitationTemplatesOperation(Cloud.ApiSosInvitation.Function.Get, null));
-                            if (list?.Result == 20200)
-                                sosiVM.Import(list);
+                            sosiVM.SetModified(false);
+                            if (Tabs.FindFirst(out TabSos tabSos))
+                                tabSos.CommandAction.Execute(TabSos.CMD_UPDATE_SOS_INVITATION);
                         }
                     });
+                    break;
+
+                case SosInviteViewModel.CMD_REMOVE_CURRENT_TEMPLATE:
+                    Proceed_SosInviteDeleteTemplate(sosiVM, param);
                     break;
 
                 case "SosInviteSendByEmail":
@@ -292,17 +294,19 @@ namespace solmetix.Flows
             // backend must acquire valid template-id:
             //   default-template: modifying only
             //   custom-template: modifying or newly created(not be saved in backend)
-            Cloud.ApiResultSosInvitation rst = await SosInvitationTemplatesOperation(sosiVM.TemplateId <= 0 ?
-                Cloud.ApiSosInvitation.Function.Create :
-                Cloud.ApiSosInvitation.Function.Update,
+            Cloud.ApiResultSosInvitation rst = await SosInvitationTemplatesOperation(sosiVM.IsCustomTemplate ?
+                Cloud.ApiSosInvitation.Function.Write :
+                Cloud.ApiSosInvitation.Function.Modify,
                 new SosInviteTemplate
                 {
                     Id = sosiVM.TemplateId,
+                    BgColor = sosiVM.BgColor,
+                    IsCustom = sosiVM.IsCustomTemplate,
                     Name = sosiVM.TemplateName,
                     Subject = sosiVM.Subject,
                     Body = sosiVM.Body
                 });
-            idx = rst?.Result == 20200 ? (rst.UpdatedOrNewTemplate?.ID ?? sosiVM.TemplateId) : -1;
+            idx = rst.TemplateId;
             return idx;
         }
 

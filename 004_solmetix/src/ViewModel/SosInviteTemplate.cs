@@ -13,6 +13,12 @@ namespace solmetix.ViewModel
         public string Subject { get; set; } = string.Empty;
         public string Body { get; set; } = string.Empty;
         public DateTime UpdatedAt { get; set; } = DateTime.Now;
+        /// <summary>
+        /// The background colour of the invitation, and whether the template is a customized one
+        /// (not the built-in default); neither is sent to the backend.
+        /// </summary>
+        public string BgColor { get; set; } = string.Empty;
+        public bool IsCustom { get; set; }
 
         public SosInviteTemplate()
         {

@@ -25,6 +25,11 @@ namespace solmetix.ViewModel
         #region Const
         public const string GROUP_TEMPLATES = @"Templates";
         public const string MODELNAME_NEW_TEMPLATE = @"NewTemplate";
+        /// <summary>
+        /// What the dialog hands its handler (MessageBoxClick) to delete the current template at
+        /// the backend.
+        /// </summary>
+        public const string CMD_REMOVE_CURRENT_TEMPLATE = @"SosInviteTemplateRemoveCurrent";
 
         public const int MAX_LEN_TEMPLATE_NAME = 80;
         public const int MAX_LEN_SUBJECT = 255;
@@ -544,6 +549,31 @@ namespace solmetix.ViewModel
         }
 
         /// <summary>
+        /// A new template: the editor in new-template mode (Reset).
+        /// </summary>
+        public void AddNewTemplate()
+        {
+            Reset();
+        }
+
+        /// <summary>
+        /// Deletes the current template: the handler of the dialog deletes it at the backend and
+        /// imports the list that comes back.
+        /// </summary>
+        public void RemoveCurrentTemplate()
+        {
+            MessageBoxClick?.Invoke(CMD_REMOVE_CURRENT_TEMPLATE, this);
+        }
+
+        /// <summary>
+        /// Marks the editor as edited in every field, or as holding no edits (after a save).
+        /// </summary>
+        public void SetModified(bool modified)
+        {
+            Modified = modified ? (ModifiedFlag.TemplateName | ModifiedFlag.Subject | ModifiedFlag.Body) : ModifiedFlag.None;
+        }
+
+        /// <summary>
         /// Child 1 of the operation menu is the delete item that InitTopMenu added second.
         /// </summary>
         public void SetMenuMore(bool enableRoot, bool enableDelete = true)
@@ -845,6 +875,13 @@ namespace solmetix.ViewModel
                 return (isNewTemplate || _selectedTemplateIndex > 0);
             }
         }
+
+        public bool IsCustomTemplate => IsCustomizedTemplate;
+
+        /// <summary>
+        /// The background colour of the invitation being edited.
+        /// </summary>
+        public string BgColor { get; set; } = string.Empty;
 
         public bool IsSaveButtonVisible
         {

@@ -200,6 +200,10 @@ namespace solmetix.ViewModel
     public class TabSos : TabWithToolbar, ITabContentTask, IThemeAware
     {
         public const string KeyLaunchRemoteSession = "LaunchRemoteSession";
+        /// <summary>
+        /// Asks the home task for the SOS invitation templates again (after a save).
+        /// </summary>
+        public const string CMD_UPDATE_SOS_INVITATION = "UpdateSosInvitation";
         public const int NormalSosIdLength = 9;
         public Action OnShowToolbar;
         public Action OnRefreshExtraInfo;
