@@ -646,9 +646,9 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, duplicated-2", sosiVM.TemplateName);
     }
 
-    // (The other version's uncalled Proceed_SosInviteFullScreen / MiniSend / ResetTemplate /
-    // CloneTemplate1 stood here: they need server tasks — preview, send, reset, duplicate — that
-    // are not in the tree.)
+    // (Proceed_SosInviteFullScreen / MiniSend / ResetTemplate / CloneTemplate1 stood here, uncalled:
+    // they repeat MiniEditor, the dialog's SosInviteSendByEmail, ResetTemplate_Old and
+    // CloneTemplate2 above, each with a server task of another version that is not in the tree.)
 
     /// <summary>Deletes the editor's current template at the backend.</summary>
     private Task<Cloud.ApiResultSosInvitation> DeleteSosTemplateId(SosInviteViewModel sosiVM) =>

@@ -442,9 +442,9 @@ namespace solmetix.Flows
 
     /// <summary>
     /// In-session states the session tasks keep in ClientFlags.InSessionStatusFlagObj beside the
-    /// bits of Iris.InSessionStatusFlag (0-14). The tree names them (the other version had them on
-    /// ClientFlags and InSessionStatusFlag) but gives no numbers: these are this build's, from 32
-    /// on so no state shares a bit with InSessionStatusFlag (the flag set grows as needed).
+    /// bits of Iris.InSessionStatusFlag (0-19). The tree names them (on ClientFlags) but gives no
+    /// numbers: these are this build's, from 32 on so no state shares a bit with
+    /// InSessionStatusFlag (the flag set grows as needed).
     /// </summary>
     public enum InSessionStatus : uint
     {
