@@ -29,6 +29,7 @@ using static solmetix.Utilities.WinTheme;
 using System.Windows.Controls;
 using solmetix.Common;
 using common.Utilities;
+using BgTaskExecutionInfo = solmetix.Flows.TabInfo;
 
 namespace solmetix.Flows
 {
@@ -212,6 +213,14 @@ namespace solmetix.Flows
 
         public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Max; // no session type yet (Max is no type)
         protected bool DeferShowingMainWindow { get; set; } = false;
+
+        /// <summary>
+        /// A toolbar or menu command of a tab; a session task that has commands of its own
+        /// overrides it.
+        /// </summary>
+        public virtual void ExecuteCommandAction(BgTaskExecutionInfo info, string cmd)
+        {
+        }
 
         /// <summary>
         /// Dispatches a response for one tab by its "Response" tag. A missing tag becomes -1 and

@@ -30,17 +30,28 @@ using solmetix.ViewModel;
 using AlbeNix;
 using AudioQualityOption = solmetix.ViewModel.SessionPreference.AudioQuality.AudioQualityOption;
 using VOICE_CHAT_REASON = solmetix.Iris.IRISCommand.VOICE_CHAT_REASON;
+using BgTaskExecutionInfo = solmetix.Flows.TabInfo;
 
 namespace solmetix.Flows
 {
 	public partial class RemoteTask : BgTask, IPCListener, IRemoteControl, ISessionCtrlListener, IVideoSource, IRemotePrintListener, IVideoRecord, IRemoteMicMgr, IDataBindingNotification, IStreamWrapperListener, IVoiceChatMgr, IRemoteUsbSocketListener, ICameraSourceListener
 	{
 		/// <summary>
-		/// Dispatches one toolbar or menu command string for a session tab. The callers discard
-		/// the task, so they do not wait for awaited branches such as the session note, side
-		/// panel or chat popup.
+		/// A command from the tab's page or the hub: ExecuteCommandAction below runs it, and the
+		/// callers do not wait for it.
 		/// </summary>
-		protected async Task ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
+		protected Task ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
+		{
+			ExecuteCommandAction(info, cmd);
+			return Task.CompletedTask;
+		}
+
+		/// <summary>
+		/// Dispatches one toolbar or menu command string for a session tab. The method is async
+		/// void, so exceptions thrown after an await are not seen by the caller, and the caller
+		/// does not wait for awaited branches such as the session note, side panel or chat popup.
+		/// </summary>
+		public override async void ExecuteCommandAction(BgTaskExecutionInfo info, string cmd)
 		{
 			// A null or empty command is ignored. Nothing runs, not even the final focus restore.
 			if (cmd != null && cmd != string.Empty)
