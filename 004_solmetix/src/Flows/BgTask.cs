@@ -29,6 +29,7 @@ using static solmetix.Utilities.WinTheme;
 using System.Windows.Controls;
 using solmetix.Common;
 using common.Utilities;
+using BgTaskExecutionInfo = solmetix.Flows.TabInfo;
 
 namespace solmetix.Flows
 {
@@ -57,7 +58,7 @@ namespace solmetix.Flows
             Tabs = new();
             // Tabs is created before the session data model and then shared with it, so both see
             // the same collection; replacing either later would split them.
-            _sessionDataModel = new SessionDataModel(CurrentApp?.SrvUUID ?? string.Empty);
+            _sessionDataModel = new SessionDataModel(CurrentApp.SrvUUID);
             _sessionDataModel.Tabs = Tabs;
             SequentialEventQueue = new();
             TabWindows = new();
@@ -212,6 +213,14 @@ namespace solmetix.Flows
 
         public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Max; // no session type yet (Max is no type)
         protected bool DeferShowingMainWindow { get; set; } = false;
+
+        /// <summary>
+        /// A toolbar or menu command of a tab; a session task that has commands of its own
+        /// overrides it.
+        /// </summary>
+        public virtual void ExecuteCommandAction(BgTaskExecutionInfo info, string cmd)
+        {
+        }
 
         /// <summary>
         /// Dispatches a response for one tab by its "Response" tag. A missing tag becomes -1 and
@@ -1477,9 +1486,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
                         var rt = await nbVM.ShowOSCAsync(credential, reqReboot, isSPIDEntered);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
                         return rt;
                     }
                 }
@@ -1511,9 +1520,9 @@ namespace solmetix.Flows
                 {
                     if (swVM.ParentWindow is IBlockingViewNotification nbVM)
                     {
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, true);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, true);
                         var r = await nbVM.ShowSCAsync(os, srsName, allowSaveSecurityCode, error);
-                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatus.InAnOsDialog, false);
+                        _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag((uint)InSessionStatusFlag.InAnOsDialog, false);
                         return r;
                     }
                 }
@@ -1867,7 +1876,7 @@ namespace solmetix.Flows
             // true whenever the pausing flag is off.
             var stateClosed = (_sessionDataModel.SessionState == SESSION_STATE.STATE_CLOSE);
 
-            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatus.Pausing))
+            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)InSessionStatusFlag.Pausing))
             {
                 inLoading = true;   // display default message
             }
@@ -2105,7 +2114,7 @@ namespace solmetix.Flows
         {
             if (InternalSocket?.Role == BidirectionalSocket.RoleType.Client)
             {
-                JsonObject jsonParams = dicParams == null ? new JsonObject() : System.Text.Json.JsonSerializer.SerializeToNode(dicParams) as JsonObject;
+                JsonObject jsonParams = JsonInfoExt.FromKeyValues(dicParams);
                 JsonNode jNode = new JsonObject
                 {
                     ["Request"] = (int)RequestTag.Request_ProxyLaunch,

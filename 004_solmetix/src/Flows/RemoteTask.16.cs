@@ -30,17 +30,28 @@ using solmetix.ViewModel;
 using AlbeNix;
 using AudioQualityOption = solmetix.ViewModel.SessionPreference.AudioQuality.AudioQualityOption;
 using VOICE_CHAT_REASON = solmetix.Iris.IRISCommand.VOICE_CHAT_REASON;
+using BgTaskExecutionInfo = solmetix.Flows.TabInfo;
 
 namespace solmetix.Flows
 {
 	public partial class RemoteTask : BgTask, IPCListener, IRemoteControl, ISessionCtrlListener, IVideoSource, IRemotePrintListener, IVideoRecord, IRemoteMicMgr, IDataBindingNotification, IStreamWrapperListener, IVoiceChatMgr, IRemoteUsbSocketListener, ICameraSourceListener
 	{
 		/// <summary>
-		/// Dispatches one toolbar or menu command string for a session tab. The callers discard
-		/// the task, so they do not wait for awaited branches such as the session note, side
-		/// panel or chat popup.
+		/// A command from the tab's page or the hub: ExecuteCommandAction below runs it, and the
+		/// callers do not wait for it.
 		/// </summary>
-		protected async Task ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
+		protected Task ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
+		{
+			ExecuteCommandAction(info, cmd);
+			return Task.CompletedTask;
+		}
+
+		/// <summary>
+		/// Dispatches one toolbar or menu command string for a session tab. The method is async
+		/// void, so exceptions thrown after an await are not seen by the caller, and the caller
+		/// does not wait for awaited branches such as the session note, side panel or chat popup.
+		/// </summary>
+		public override async void ExecuteCommandAction(BgTaskExecutionInfo info, string cmd)
 		{
 			// A null or empty command is ignored. Nothing runs, not even the final focus restore.
 			if (cmd != null && cmd != string.Empty)
@@ -960,15 +971,8 @@ namespace solmetix.Flows
 					CLogger.LOG_INFO(ModuleName, "{0} [Action] Android light up screen...{1}", new object[]
 					{
 						this._sessionDataModel.DumpLogPrefix,
-						1
+						(this._sessionCtrl.SendMobileCtrlMsg((uint)this._sessionDataModel.BaseSetting.SrsDevType, 6U) == ERROR_RESULT.ERROR_SUCCESS) ? 1 : 0
 					});
-					// the Android screen-on button (AndroidCtrlButtons.ScreenOn = 6), sent like RSBack / RSHome
-					this.SendControlMsg(new ControlMsg
-					{
-						type = 66U,
-						wparam = (uint)this._sessionDataModel.BaseSetting.SrsDevType,
-						lparam = 6U
-					}, 4294967280U);
 					break;
 				case "URILaunchRemoteSession":
 					// Only the first remote tab is brought to the front.

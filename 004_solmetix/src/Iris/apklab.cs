@@ -130,6 +130,10 @@ namespace solmetix.Iris
 			/// No state heard yet; -1 sets none of the bits above.
 			/// </summary>
 			DEVICE_REDIRECTION_UNKNOWN = -1,
+			/// <summary>
+			/// Not in the tree by number: the caller's name for no status heard yet, as UNKNOWN.
+			/// </summary>
+			INVALID = DEVICE_REDIRECTION_UNKNOWN,
 		}
 		/// <summary>
 		/// Command types under the names SessionCtrl sends them with; each is the CMD_DESKTOP_TYPE_*
@@ -167,6 +171,60 @@ namespace solmetix.Iris
 		public enum ControlCmdType : uint
 		{
 			CTRL_INJECT_KEYEVT,
+		}
+
+		/// <summary>
+		/// Client states kept in ClientFlags.InSessionStatusFlagObj; the number is not in the tree:
+		/// a bit clear of InSessionStatusFlag (from 0) and Flows.InSessionStatus (from 32).
+		/// </summary>
+		public enum CLIENT_RUNTIME_STATUS_FLAGS : uint
+		{
+			MIC_IN_USE = 64,
+		}
+
+		/// <summary>
+		/// Message type of the admin-action command; the number is not in the tree: it takes a free
+		/// msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39) and CommandMsg.NET_MSG_KEYPRESS_RES (40).
+		/// </summary>
+		public enum MSG_TYPE : ushort
+		{
+			MSG_TYPE_ADMIN_ACTION = 41,
+		}
+
+		/// <summary>
+		/// Command types by module; the number is not in the tree: the next free msgType after
+		/// MSG_TYPE_ADMIN_ACTION (41).
+		/// </summary>
+		public enum IRIS_COMMAND_TYPE : ushort
+		{
+			IRIS_MODULE_REMOTE = 42,
+		}
+
+		/// <summary>
+		/// Admin actions (wparam of MSG_TYPE_ADMIN_ACTION); the numbers are not in the tree (the
+		/// callers' names in their order).
+		/// </summary>
+		public enum CTRL_ID : uint
+		{
+			ADMIN_ACTION_FORCE_UPGRADE_SRS,
+			ADMIN_ACTION_DYNAMIC_RESOLUTION,
+		}
+
+		/// <summary>
+		/// Control message types (ControlMsg.type); the number is not in the tree (the caller's name).
+		/// </summary>
+		public enum CONTROL_TYPE : uint
+		{
+			TAPPING_CLIPBOARD,
+		}
+
+		/// <summary>
+		/// Key status of a control message (ControlMsg.wparam); the number is not in the tree (the
+		/// caller's name).
+		/// </summary>
+		public enum STATUS : uint
+		{
+			STATUS_NONE,
 		}
 
 		public enum DEVICE_REDIRECTION_STATUS
@@ -301,7 +359,16 @@ namespace solmetix.Iris
 			REMOTE_MIC = 5,
 			PRELOGIN = 6,
 			LOCK_SCREEN = 7,
-			RDP_SESSION = 8
+			RDP_SESSION = 8,
+			/// <summary>
+			/// Not in the tree by number: the callers' names after RDP_SESSION.
+			/// </summary>
+			OP_CANCEL,
+			DEVICE_OFFLINE,
+			DEVICE_BUSY,
+			OP_FAILED,
+			SRC_PERMISSION_DENIED,
+			OP_PERMISSION_DENIED,
 		}
 	}
 
@@ -313,6 +380,11 @@ namespace solmetix.Iris
 	public class CommandMsg : System.IO.Stream
 	{
 		public const int SIZE = 64;
+		/// <summary>
+		/// msgType of a key-press answer, its ClientRequest.LParam.ParamIndex in wparam; the number is
+		/// not in the tree: the first free msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39).
+		/// </summary>
+		public const UInt16 NET_MSG_KEYPRESS_RES = 40;
 		/// <summary>
 		/// uint16
 		/// </summary>

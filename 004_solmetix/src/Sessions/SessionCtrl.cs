@@ -159,7 +159,7 @@ namespace solmetix.Sessions
         private uint timesOfKeepAlive;
 
         private System.Timers.Timer timerOfKeepAlive;
-        public uint Clipboard2MaxDataSize = ReadClipboard2MaxDataSize();
+        public uint Clipboard2MaxDataSize;
 
         //DeviceRedirection
         Iris.IRISCommand.DEVICE_REDIRECTION _deviceRedirectSupport = Iris.IRISCommand.DEVICE_REDIRECTION.DEVICE_REDIRECTION_UNKNOWN;
@@ -173,6 +173,7 @@ namespace solmetix.Sessions
             UniqueId = key;
             _envData = envData;
             _listener = listener;
+            Clipboard2MaxDataSize = ReadClipboard2MaxDataSize();
         }
 
         private AutoResetEvent _evtSessionThreadStopped = new AutoResetEvent(false);
@@ -396,6 +397,16 @@ namespace solmetix.Sessions
             control.wparam = wparam;
             control.lparam = lparam;
             return SendControlMessage(control);
+        }
+
+        /// <summary>
+        /// A button of a mobile device (AndroidCtrlButtons): the control message of type 66 with
+        /// the device type in wparam and the button in lparam, as the toolbar's back and home
+        /// buttons send it.
+        /// </summary>
+        public ERROR_RESULT SendMobileCtrlMsg(uint devType, uint button)
+        {
+            return SendControlMessage(66U, devType, button);
         }
 
         public ERROR_RESULT SendControlMessage(Iris.ControlMsg msg)

@@ -80,6 +80,31 @@ namespace solmetix.ViewModel
 
         public TabInfoCollection Tabs { get; set; }
 
+        /// <summary>
+        /// Shows a page (a UITemplate and what it is opened with) in place of the home tab of the
+        /// UI key; the home process sets ShowPage.
+        /// </summary>
+        public Action<string, KeyValuePair<int, string>> ShowPage { get; set; }
+
+        /// <summary>
+        /// The home process's connection to the SOS server: whether it is up, and the SOS session
+        /// and account it was made for.
+        /// </summary>
+        public bool IsSosConnected { get; set; } = false;
+        public string SosSessionId { get; set; } = string.Empty;
+        public string AccountId { get; set; } = string.Empty;
+
+        /// <summary>
+        /// What the session's remote tab is made with: the computer's name is its title.
+        /// </summary>
+        public TabRemoteInitParam TabRemoteInitInfo => new TabRemoteInitParam { WindowTitle = BaseSetting.ServerName, ConnectionType = BaseSetting.ConnMode };
+
+        public void ShowSos(string uiKey, KeyValuePair<int, string> page)
+        {
+            CLogger.LOG_INFO(ModuleName, "show page {0} for tab {1}", page.Key, uiKey);
+            ShowPage?.Invoke(uiKey, page);
+        }
+
         public ClientBaseSetting BaseSetting { get; }
 
         public SessionPreference Preference { get; private set; }

@@ -122,6 +122,30 @@ namespace solmetix.ViewModel
             set => SetProperty(ref _uiKey, value);
         }
 
+        private string _message = string.Empty;
+        /// <summary>
+        /// A message the page shows, such as why a connection failed.
+        /// </summary>
+        public string Message
+        {
+            get => _message;
+            set => SetProperty(ref _message, value);
+        }
+
+        /// <summary>
+        /// The session of the tab was disconnected by force: the page shows it.
+        /// </summary>
+        public virtual void OnTabDisconnect(solmetix.Sessions.DISCONNECT_REASON reason)
+        {
+            CLogger.LOG_INFO(ModuleName, "disconnected, reason:{0}", (int)reason);
+            Message = Resources.IDS_MESSAGE_ACION_DISCONNECTED;
+        }
+
+        /// <summary>
+        /// What the page of the tab was opened with (the home page's is a string).
+        /// </summary>
+        public object Tag { get; set; }
+
         private IntPtr _hwndAttached = IntPtr.Zero;
         public IntPtr HWNDAttached
         {

@@ -19,6 +19,7 @@ namespace solmetix.ViewModel
         string TabTipsExtraInfo1_2 { get; set; }
         string TabTipsExtraInfo1_3 { get; set; }
         string TabTipsExtraInfo2 { get; set; }
+        string Message { get; set; }
         IntPtr HWNDAttached { get; set; }
         IntPtr HWNDTabWin { get; set; }
         bool IsSelected { get; set; }
@@ -37,6 +38,7 @@ namespace solmetix.ViewModel
         bool SetPropValue(string name, string value);
         bool SetPropValue(string name, object value);
         bool BgCommandAction(string Action);
+        void OnTabDisconnect(solmetix.Sessions.DISCONNECT_REASON reason);
     }
 
     /// <summary>
@@ -279,5 +281,27 @@ namespace solmetix.ViewModel
 
     public interface IViewModelMain : IViewModelBase
     {
+    }
+}
+
+namespace solmetix.ViewModel
+{
+    /// <summary>
+    /// The kind of tab a task asks to be made (RequestUICreate).
+    /// </summary>
+    public enum TabType
+    {
+        tabRemote,
+    }
+
+    /// <summary>
+    /// What a remote tab is made with: its window's title, the session's connection and the
+    /// index of its monitor.
+    /// </summary>
+    public class TabRemoteInitParam
+    {
+        public string WindowTitle { get; set; } = string.Empty;
+        public solmetix.Sessions.SESSION_OPTION ConnectionType { get; set; } = solmetix.Sessions.SESSION_OPTION.UNKNOWN;
+        public uint TabIndex { get; set; } = 0;
     }
 }
