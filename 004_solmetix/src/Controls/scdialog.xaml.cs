@@ -18,6 +18,7 @@ namespace solmetix.Controls
             InitializeComponent();
             this.Loaded += OnLoaded;
             SecurityCodeTextBox.KeyDown += OnTextBoxKeyDown;
+            SecurityCodeTextBox.NativeTextBox.TextChanged += TextBox_TextChanged;
         }
         void OnLoaded(object sender, RoutedEventArgs args)
         {
