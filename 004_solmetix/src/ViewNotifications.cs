@@ -14,7 +14,7 @@ namespace solmetix
     /// </summary>
     public interface IBlockingViewNotification
     {
-        void ShowModalMessageBox(string title, string msg, string linkDisplayName = "", string url = "", string innerMsg = "", string innerLinkDisplayName = "", string innerLinkUrl = "", string checkboxMsg = "", string inputText = "", ModalMsgBoxType type = ModalMsgBoxType.Common, string uiKey = "", MessageBoxClickDelegate clickHandler = null, KeyValuePair<string, System.Action<object>>[] handlers = null);
+        void ShowModalMessageBox(string title, string msg, string linkDisplayName = "", string url = "", string innerMsg = "", string innerLinkDisplayName = "", string innerLinkUrl = "", string inputDisplayName = "", string intputText = "", ModalMsgBoxType type = ModalMsgBoxType.Common, string uiKey = "", MessageBoxClickDelegate clickHandler = null, KeyValuePair<string, System.Action<object>>[] handlers = null);
         void DismissModalMessageBox(object objReturn = null);
         Task<(bool isCanceled, OSCredential credential4Session)> ShowOSCAsync(OSCredential credential, bool reqReboot = false, bool isSPIDEntered = false);
         Task<(bool isCanceled, string secCode)> ShowPSCAsync(DEV_TYPE os, string srsName, int error);

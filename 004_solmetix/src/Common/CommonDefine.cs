@@ -124,6 +124,8 @@ namespace solmetix.Common
          */
 
         ERROR_SUCCESS = 0,
+        // The session code's name for a call that succeeded (RemoteTask's ErrorCode).
+        SESSION_CONNECTED_SUCCESS = ERROR_SUCCESS,
         /// <summary>
         /// ERROR_SUCCESS, ERROR_SESSION_SUCCESS, ERROR_FM_SUCCESS and ERROR_TS_SUCCESS all equal 0.
         /// A switch cannot list two of them as cases, and ToString or Enum.GetName gives only one

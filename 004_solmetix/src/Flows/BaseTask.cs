@@ -63,7 +63,13 @@ namespace solmetix.Flows
             SetupDynamicResolution,
             SaveNotification,
             PlaySound,
-            GetNotification
+            GetNotification,
+            // The other version's names for the remote USB timers above: each sets and kills, or
+            // its handler kills, the same timer.
+            RemoteUsb = RemoteUsbInitTimeout,
+            HotkeyUsbChange = RemoteUsbHandleHotkey,
+            RemoteUsbTimeout = RemoteUsbAttachTimeout,
+            RemoteUsbDeviceChange = RemoteusbDeviceChange
         }
         
         #endregion

@@ -211,7 +211,7 @@ namespace solmetix.Flows
         protected bool IsRunning { get; set; } = false;
         protected SessionDataModel _sessionDataModel { get; }
 
-        public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Max; // no session type yet (Max is no type)
+        public SessionTypeDefs SessionType { get; set; } = SessionTypeDefs.Invalid;
         protected bool DeferShowingMainWindow { get; set; } = false;
 
         /// <summary>
@@ -1247,7 +1247,7 @@ namespace solmetix.Flows
         /// </summary>
         protected uint GetSessionWindowId(ITabBase tabBase)
         {
-            if (SessionType == SessionTypeDefs.Remote)
+            if (SessionType == SessionTypeDefs.WindowsSession)
             {
                 if (tabBase is IVideoPlay vp)
                 {
@@ -1401,7 +1401,7 @@ namespace solmetix.Flows
 
         public void ShowModalMessageBoxWithHyperlinkInline(string title, string msg, 
             string urlDisplayName, string url, 
-            string innerMsg = "", string innerLinkDisplayName = "", string innerLinkUrl = "", 
+            string link2Target = "", string innerLinkDisplayName = "", string innerLinkUrl = "", 
             string inputText = "",
             ModalMsgBoxType type = ModalMsgBoxType.Common, 
             KeyValuePair<string, Action<Object>>[] handlers = null, ITabBase tabBase = null)
@@ -1422,9 +1422,9 @@ namespace solmetix.Flows
                     {
                         // it would notify MessageBoxClick upon click callback (if sepcified).
                         mainTabVM.ShowModalMessageBox(title, msg,
-                                urlDisplayName, url, innerMsg, innerLinkDisplayName, innerLinkUrl,
-                                checkboxMsg: "",
-                                inputText: inputText,
+                                urlDisplayName, url, link2Target, innerLinkDisplayName, innerLinkUrl,
+                                inputDisplayName: "",
+                                intputText: inputText,
                                 type, uiKey,
                                 new MessageBoxClickDelegate(MessageBoxClick), handlers);
                     }
@@ -1450,8 +1450,8 @@ namespace solmetix.Flows
                         // it would notify MessageBoxClick upon click callback (if sepcified).
                         mainTabVM.ShowModalMessageBox(title, msg,
                                 "", "", "", "", "",
-                                checkboxMsg: "",
-                                inputText: checkboxMsg,
+                                inputDisplayName: "",
+                                intputText: checkboxMsg,
                                 type, uiKey,
                                 new MessageBoxClickDelegate(MessageBoxClick), handlers);
                     }

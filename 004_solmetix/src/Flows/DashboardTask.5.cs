@@ -254,7 +254,7 @@ namespace solmetix.Flows
                     cmd += string.Format(" -newtab");
                 }
 
-                if (sessionType == SessionTypeDefs.Remote)
+                if (sessionType == SessionTypeDefs.Computer)
                 {
                     // For computer sessions -sc is added only for positive values. Zero or
                     // negative leaves it out.

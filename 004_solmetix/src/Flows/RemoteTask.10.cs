@@ -76,7 +76,7 @@ namespace solmetix.Flows
                                     {
                                         CLogger.LOG_INFO(ModuleName, "[QI] User launched diagnostic tool");
                                         
-                                        SRProcess.Launch(SRProcess.SR_DIAGNOSTIC_TOOL); // the diagnostic tool (the other version named it APP_WINNETDIAG)
+                                        SRProcess.Launch(SRProcess.APP_WINNETDIAG.PROC_ID);
                                     }),
                                 new KeyValuePair<string, Action<object>>(Consts.MB_PARAM_QI_OK, (o) =>
                                 {
@@ -282,9 +282,9 @@ namespace solmetix.Flows
 
                         Task.Run(() =>
                         {
-                            // The trial request (UpgradeTrial) blocks, so it runs off the UI thread.
-                            // Every later change to the view model goes through the Dispatcher.
-                            var ret = UpgradeTrial(SessionDataModel.TeamId.ToString()) == (int)ServerResponseCode.BE_SUCCESS;
+                            // startTrial blocks, so it runs off the UI thread. Every later change
+                            // to the view model goes through the Dispatcher.
+                            var ret = IrisAPI.startTrial(SessionDataModel.BaseSetting.LoginInformation);
 
                             Action ModalMessageBoxClear = () =>
                             {

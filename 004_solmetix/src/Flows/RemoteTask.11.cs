@@ -352,6 +352,17 @@ namespace solmetix.Flows
             return AsyncHelper.RunSync(async () => await _sessionCtrl.UpgradeTrial(teamID));
         }
 
+        /// <summary>
+        /// The trial request under the other version's name (IrisAPI.startTrial): UpgradeTrial for
+        /// the signed-in account's team; true when the backend grants it. It blocks.
+        /// </summary>
+        private RemoteTask IrisAPI => this;
+
+        private bool startTrial(ClientBaseSetting.LoginInfo loginInformation)
+        {
+            return UpgradeTrial(SessionDataModel.TeamId.ToString()) == (int)ServerResponseCode.BE_SUCCESS;
+        }
+
         private void SaveFeaturesSettingToKibanaReporter()
         {
             // 001.60.000 Sync Full Control and View Only flag
@@ -377,7 +388,7 @@ namespace solmetix.Flows
             if (foundItemToSyncStatus && _sessionDataModel.BaseSetting.ClientFlagsObj.SupportAudioQuality)
             {
                 // When AudioOutput is 2, DUMMY is reported instead of the user's quality option.
-                _sessionCtrl?.UpdateKibanaFeatureFlag(KIBANA_FEATURE_ID.AUDIO_QUALITY, (int)(_sessionDataModel.SRSSetting?.AudioOutput == 2 ? AudioQualityOption.DUMMY : _sessionDataModel.Preference.AudioQualitySettings.qualityOption));
+                _sessionCtrl?.UpdateKibanaFeatureFlag(KIBANA_FEATURE_ID.AUDIO_QUALITY_FULL, (int)(_sessionDataModel.SRSSetting?.AudioOutput == 2 ? AudioQualityOption.DUMMY : _sessionDataModel.Preference.AudioQualitySettings.qualityOption));
             }
 
             // 000.040.000 Report Ctrl+Cmd and Cmd+Ctrl is in Use by Host

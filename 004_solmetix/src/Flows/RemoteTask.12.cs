@@ -37,12 +37,12 @@ namespace solmetix.Flows
         /// </summary>
         protected override void OnSyncCleanClipboard()
         {
-            if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE))
+            if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_CLIPBOARD))
             {
                 CLogger.LOG_INFO(ModuleName, "[{0}] Clipboard l2r not support", _sessionDataModel.DumpLogPrefix);
                 return;
             }
-            else if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM))
+            else if (false == _sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_CLIPBOARD_L2R))
             {
                 CLogger.LOG_INFO(ModuleName, "[{0}] Clipboard l2r not support", _sessionDataModel.DumpLogPrefix);
                 return;
@@ -139,13 +139,13 @@ namespace solmetix.Flows
         {
             // Any incoming command cancels the init timeout, so the "not ready" state is not shown
             // once the socket answers.
-            KillTimer(TimerId.RemoteUsbInitTimeout);
+            KillTimer(TimerId.RemoteUsb);
             CLogger.LOG_DEBUG(ModuleName, "v4 recv remoteusb cmd: " + jNode.ToJsonString(), new object[0]{});
             switch ((int?)(jNode["cmd"]?.GetValue<int>()))
             {
                 case REMOTEUSB_CMD_NEW_RULE:
                     {
-                        KillTimer(TimerId.RemoteUsbInitTimeout);
+                        KillTimer(TimerId.RemoteUsb);
                         // The auto-redirect ids are passed in so devices already attached keep
                         // their auto icon after the rebuild.
                         UpdateRemoteUsbLocalList(jNode, _sessionDataModel.Preference.AutoRedirectDevices);
@@ -408,13 +408,13 @@ namespace solmetix.Flows
         /// </summary>
         public void SetRemoteUsbHotkeyTimer(int timespan = 500)
         {
-            KillTimer(TimerId.RemoteUsbHandleHotkey);
-            this.SetTimer(TimerId.RemoteUsbHandleHotkey, timespan, HandleRemoteUsbHotkey);
+            KillTimer(TimerId.HotkeyUsbChange);
+            this.SetTimer(TimerId.HotkeyUsbChange, timespan, HandleRemoteUsbHotkey);
         }
 
         private async void HandleRemoteUsbHotkey()
         {
-            KillTimer(TimerId.RemoteUsbHandleHotkey);
+            KillTimer(TimerId.HotkeyUsbChange);
             // Presses are dropped while an attach or detach is still pending.
             if (!_isRemoteUsbReady)
             {
@@ -468,7 +468,7 @@ namespace solmetix.Flows
         private void RemoteUsbInitTimeout()
         {
             CLogger.LOG_DEBUG(ModuleName, "TimerId.RemoteUsbInitTimeout is timeup");
-            KillTimer(TimerId.RemoteUsbInitTimeout);
+            KillTimer(TimerId.RemoteUsb);
             Application.Current.Dispatcher.Invoke(() =>
             {
                 Tabs.IterateTabAndDo<TabRemote>((vm) =>
@@ -482,12 +482,12 @@ namespace solmetix.Flows
         public void SetRemoteUsbAttachTimer(int timespan = TIMESPAN_REMOTEUSB_ATTACH_TIMEOUT)
         {
             ClearRemoteUsbAttachTimer();
-            this.SetTimer(TimerId.RemoteUsbAttachTimeout, timespan, RemoteUsbAttachTimeout);
+            this.SetTimer(TimerId.RemoteUsbTimeout, timespan, RemoteUsbAttachTimeout);
         }
 
         public void ClearRemoteUsbAttachTimer()
         {
-            KillTimer(TimerId.RemoteUsbAttachTimeout);
+            KillTimer(TimerId.RemoteUsbTimeout);
         }
 
         /// <summary>
@@ -504,8 +504,8 @@ namespace solmetix.Flows
 
         public void SetDeviceChangeTimer(int timespan = 1000)
         {
-            KillTimer(TimerId.RemoteusbDeviceChange);
-            this.SetTimer(TimerId.RemoteusbDeviceChange, timespan, RemoteUsbDeviceChange);
+            KillTimer(TimerId.RemoteUsbDeviceChange);
+            this.SetTimer(TimerId.RemoteUsbDeviceChange, timespan, RemoteUsbDeviceChange);
 
         }
 
@@ -516,7 +516,7 @@ namespace solmetix.Flows
         private void RemoteUsbDeviceChange()
         {
             Application.Current.Dispatcher.BeginInvoke(()=>{
-                KillTimer(TimerId.RemoteusbDeviceChange);
+                KillTimer(TimerId.RemoteUsbDeviceChange);
                 QueryRemoteUsbList();
             });
             

@@ -66,7 +66,7 @@ namespace solmetix.Flows
                 CLogger.LOG_INFO(ModuleName, "show unsupport due to srs feat unsupport");
                 ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_USB_REDIRECTOR_TTL,
                             Properties.Resources.IDS_COMMON_FEATURE_UNAVAILABLE, Properties.Resources.IDS_COMMON_LEARN_MORE,
-                            Consts.URL_SETUP_REMOTE_USB, "", "", "", "", ModalMsgBoxType.UpdateNow,
+                            Consts.URL_SETUP_REMOTE_USB, link2Target: "", "", "", "", ModalMsgBoxType.UpdateNow,
                     new KeyValuePair<string, Action<object?>>[]
                     {
                             new KeyValuePair<string, Action<object?>>("OK", new Action<object?>((o) =>
@@ -98,7 +98,7 @@ namespace solmetix.Flows
             {
                 CLogger.LOG_INFO(ModuleName, "show un support due to usb service not running");
                 ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_USB_REDIRECTOR_TTL, Properties.Resources.IDS_MSG_USB_STUB_REQUIRE_DESC_SERVICE, Properties.Resources.IDS_COMMON_LEARN_MORE,
-                    Consts.URL_SETUP_REMOTE_USB, "", "", "", "", ModalMsgBoxType.Common, null, null);
+                    Consts.URL_SETUP_REMOTE_USB, link2Target: "", "", "", "", ModalMsgBoxType.Common, null, null);
             }
             else if (_sessionDataModel.BaseSetting.InRdpSession)
             {
@@ -230,7 +230,7 @@ namespace solmetix.Flows
                         errMessage += "\n{0}";
                         ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_CANNOT_CONNECT_HEADER, errMessage,
                             Properties.Resources.IDS_DIAGNOSTIC_RUN_TOOL, string.Format("{0}?sessiontype=diag&uuid={1}", Consts.URI_V3, _sessionDataModel.BaseSetting.SrsUUID)
-                            , "", "", "", "", ModalMsgBoxType.Common,
+                            , link2Target: "", "", "", "", ModalMsgBoxType.Common,
                             new KeyValuePair<string, Action<object?>>[]
                             {
                                 new("OK",new Action<object?>(o=>
@@ -275,7 +275,7 @@ namespace solmetix.Flows
                         break;
                     case ERROR_RESULT.ERROR_BEAPI_SOS_AR_NOT_GRANTED:
                         ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_SOS_AR_BETA_INVITATION_TITLE, errMessage,
-                            Properties.Resources.IDS_SOS_AR_BETA_INVITATION_TITLE, "", "", "", "", "", ModalMsgBoxType.Common,
+                            Properties.Resources.IDS_SOS_AR_BETA_INVITATION_TITLE, "", link2Target: "", "", "", "", ModalMsgBoxType.Common,
                             new KeyValuePair<string, Action<object?>>[]
                             {
                             new("OK",new Action<object?>(o =>
@@ -307,7 +307,7 @@ namespace solmetix.Flows
 
                 ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_CANNOT_CONNECT_HEADER, Properties.Resources.IDS_CANNOT_CONNECT_HEADER + $"({extCode})" + "\n{{0}}",
                     Properties.Resources.IDS_DIAGNOSTIC_RUN_TOOL, string.Format("{0}?sessiontype=diag&uuid={1}", Consts.URI_V3, _sessionDataModel.BaseSetting.SrsUUID)
-                    , "", "", "", "", ModalMsgBoxType.Common,
+                    , link2Target: "", "", "", "", ModalMsgBoxType.Common,
                     new KeyValuePair<string, Action<object?>>[]
                     {
                         new("OK",new Action<object?>(o=>

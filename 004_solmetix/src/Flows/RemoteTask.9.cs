@@ -17,6 +17,7 @@ using solmetix.Log;
 using solmetix.Sessions;
 using solmetix.ViewModel;
 using AsyncHelper = solmetix.Utilities.AsyncHelper;
+using ErrorCode = solmetix.Common.ERROR_RESULT;
 using RemoteCameraStateType = AlbeNix.RemoteCameraStateType;
 
 namespace solmetix.Flows
@@ -74,8 +75,8 @@ namespace solmetix.Flows
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Not support clipboard2 request");
                     return;
                 }
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_DOWNSTREAM) ||
-                    !_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.FILE_TRANSFER_DOWNSTREAM))
+                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL) ||
+                    !_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL_FILE))
                 {
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Clipboard l2r not support");
                     return;
@@ -188,8 +189,8 @@ namespace solmetix.Flows
             // existing manager, starting only unmutes it.
             if (_remoteMicMgr == null)
             {
-                ERROR_RESULT ret = _sessionCtrl.EnableRemoteMic();
-                if (ret != ERROR_RESULT.ERROR_SUCCESS)
+                ErrorCode ret = _sessionCtrl.EnableRemoteMic();
+                if (ret != ErrorCode.SESSION_CONNECTED_SUCCESS)
                 {
                     _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.INIT_FAIL;
                 }
@@ -308,11 +309,9 @@ namespace solmetix.Flows
             if ((_remoteCameraMgr != null && _remoteCameraMgr.IsInitialized) ||
                 StartRemoteCamera())
             {
-                // The USB remote operation must be ready, or is started, before the camera init
-                // is sent.
-                if (!IsRemoteOpReady(REMOTEOP_TYPE.USB_OP))
-                    _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP);
-                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP))
+                // The USB remote operation must be ready or must start successfully before the
+                // camera init is sent.
+                if (IsRemoteOpReady(REMOTEOP_TYPE.USB_OP) || _sessionCtrl.StartRemoteOP(REMOTEOP_TYPE.USB_OP) == ErrorCode.SESSION_CONNECTED_SUCCESS)
                 {
                     if (_sessionCtrl != null)
                     {
@@ -743,8 +742,8 @@ namespace solmetix.Flows
                 return;
             }
             Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
-                // The Off state hides the network quality indicator. Any other state shows it.
-                if (state == WarningBarState.Off)
+                // An Unknown state hides the network quality indicator. Any other state shows it.
+                if (state == WarningBarState.Unknown)
                 {
                     tabVM.SetNetworkQualityVisible(false);
                 }

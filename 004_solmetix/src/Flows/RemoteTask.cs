@@ -742,7 +742,7 @@ namespace solmetix.Flows
                         }
                         // When the link is already down, notes are sent silently and the session
                         // ends afterwards instead of the tab closing at once.
-                        if (ss >= SESSION_STATE.STATE_CLOSE)
+                        if (ss >= SESSION_STATE.STATE_DISCONNECTED)
                         {
                             TerminateAfterSessionNote = true;
                             tr.IsClosing = true;

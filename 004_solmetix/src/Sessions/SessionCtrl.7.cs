@@ -39,13 +39,16 @@ namespace solmetix.Sessions
 
         /// <summary>
         /// (Re)starts a remote operation socket with the file session it was first made for; nothing
-        /// before the streamer gave one.
+        /// before the streamer gave one. Success when the socket is up or its connect has started.
         /// </summary>
-        public void StartRemoteOP(REMOTEOP_TYPE type)
+        public ERROR_RESULT StartRemoteOP(REMOTEOP_TYPE type)
         {
-            if (IsRemoteOpAlive(type) || _remoteOpSessionId == null)
-                return;
+            if (IsRemoteOpAlive(type))
+                return ERROR_RESULT.ERROR_SUCCESS;
+            if (_remoteOpSessionId == null)
+                return ERROR_RESULT.ERROR_NULL_OBJECT;
             CreateRemoteOP(type, _remoteOpSessionId, _remoteOpSessionKey);
+            return ERROR_RESULT.ERROR_SUCCESS;
         }
 
         /// <summary>

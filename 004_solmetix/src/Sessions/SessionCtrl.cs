@@ -120,7 +120,7 @@ namespace solmetix.Sessions
         private readonly object _lockSessionIDs = new object();
         private List<ulong> _lstSessionIDs = new List<ulong>();
 
-        private SESSION_STATE _state = SESSION_STATE.STATE_UNKNOW;
+        private SESSION_STATE _state = SESSION_STATE.STATE_INIT;
 
         public string UniqueId { get; set; } = string.Empty;
 

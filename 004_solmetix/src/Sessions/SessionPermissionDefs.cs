@@ -43,6 +43,13 @@ namespace solmetix.Sessions
         REQUIRE_OSC_BG_ACTION = 36,
 
         MAX,
+
+        // The other version's names for the clipboard permissions; their indexes are not in the
+        // tree (callers' order), so they follow MAX.
+        COPY_CLIPBOARD,
+        COPY_CLIPBOARD_L2R,
+        CLIPBOARD_REMOTE_TO_LOCAL,
+        CLIPBOARD_REMOTE_TO_LOCAL_FILE,
     }
 
 

@@ -8,5 +8,9 @@ namespace solmetix.Sessions
         Off = 0,
         WeakWifi = 1,
         BadPing = 2,
+        /// <summary>
+        /// The callers' name for a state not measured; its number is not in the tree.
+        /// </summary>
+        Unknown,
     }
 }

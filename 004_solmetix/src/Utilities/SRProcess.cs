@@ -16,6 +16,14 @@ namespace solmetix.Utilities
         public const uint SR_WEBVIEW = 4;
 
         /// <summary>
+        /// The other version's name for the diagnostic tool.
+        /// </summary>
+        public static class APP_WINNETDIAG
+        {
+            public const uint PROC_ID = SR_DIAGNOSTIC_TOOL;
+        }
+
+        /// <summary>
         /// Built from the running process name, so the UI and remote modes relaunch this same
         /// executable.
         /// </summary>

@@ -68,7 +68,11 @@ namespace solmetix.Sessions.Kibana
         THEME,
         WEB_CONSOLE_BUTTON,
         FILE_TRANSFER,
-        V34_TRANSITION
+        V34_TRANSITION,
+        /// <summary>
+        /// The callers' name; its code is not in the tree (the next after V34_TRANSITION).
+        /// </summary>
+        AUDIO_QUALITY_FULL
     }
 
     public enum KIBANA_QUALITY_INDICATOR_WARNINGBAR_CLOSE_REASON
