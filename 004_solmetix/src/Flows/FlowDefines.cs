@@ -469,5 +469,6 @@ namespace solmetix.Flows
         public static void SetFlag(this Utilities.BitFlags flags, InSessionStatus status, bool on) => flags.SetFlag((uint)status, on);
         public static bool IsFlagOn(this Utilities.BitFlags flags, Iris.InSessionStatusFlag status) => flags.IsFlagOn((uint)status);
         public static void SetFlag(this Utilities.BitFlags flags, Iris.InSessionStatusFlag status, bool on) => flags.SetFlag((uint)status, on);
+        public static bool IsFlagOn(this Utilities.BitFlags flags, Iris.USR_PERM perm) => flags.IsFlagOn((uint)perm);
     }
 }

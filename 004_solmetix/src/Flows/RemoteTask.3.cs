@@ -501,8 +501,8 @@ namespace solmetix.Flows
                         break;
                     }
 
-                    if ((!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.REMOTE_CONTROL)) ||
-                        (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM)))
+                    if ((!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn(Iris.USR_PERM.PERM_REMOTE_CONTROL)) ||
+                        (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn(Iris.USR_PERM.PERM_CLIPBOARD_UPSTREAM)))
                     {
                         CLogger.LOG_INFO(ModuleName, "[{0}] Not support copy/paste r2l request",
                             _sessionDataModel.DumpLogPrefix);

@@ -126,4 +126,15 @@ namespace solmetix.Iris
     {
         TRIAL,
     }
+
+    /// <summary>
+    /// A user's permission among the aggregate session permission bits (AggregatePermissionObj);
+    /// the indexes are not in the tree (the callers' names), so they follow the aggregate
+    /// permission's own.
+    /// </summary>
+    public enum USR_PERM
+    {
+        PERM_REMOTE_CONTROL = (int)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL_FILE + 1,
+        PERM_CLIPBOARD_UPSTREAM,
+    }
 }

@@ -68,6 +68,20 @@ namespace solmetix.ViewModel
             CreatedBy,
         }
 
+        /// <summary>
+        /// The session and sub-session numbers of a script task's launch: the home process opens
+        /// it as the web view's premium function RunScriptTask (DashboardTask.10).
+        /// </summary>
+        public enum SessionType
+        {
+            TASKEXEC = SessionTypeDefs.WebView,
+        }
+
+        public enum SubSessionTypes
+        {
+            TASKEXEC = ApiPremiumSession.Function.RunScriptTask,
+        }
+
         public List<ScriptTaskInSession> ScriptsInSession { get; set; } = new List<ScriptTaskInSession>();
 
         public RunTaskCollectionViewModel() : base()
@@ -325,7 +339,7 @@ namespace solmetix.ViewModel
                                     }
                                     // Fields are joined with "``": LaunchSession, computer UUID,
                                     // session type and sub-session type as integers.
-                                    var navPara = string.Format("{1}{0}{2}{0}{3}{0}{4}", "``", "LaunchSession", TargetStreamer.UUID, (int)SessionTypeDefs.WebView, (int)ApiPremiumSession.Function.RunScriptTask);
+                                    var navPara = string.Format("{1}{0}{2}{0}{3}{0}{4}", "``", "LaunchSession", TargetStreamer.UUID, (int)SessionType.TASKEXEC, (int)SubSessionTypes.TASKEXEC);
                                     ParentTab?.CommandAction.Execute(navPara);
                                 }
                                 else

@@ -561,7 +561,7 @@ namespace solmetix.ViewModel
                 // The breadcrumb rebuild waits 300 ms on the dispatcher before reading the list
                 // again.
                 await System.Threading.Tasks.Task.Delay(300);
-                FInfoType gfiType = (infoType == FInfoType.Drive) ? FInfoType.Drive : FInfoType.Dir;
+                FInfoType gfiType = (infoType == FInfoType.Drive) ? FInfoType.Drive : FInfoType.Folder;
                 nSize = flistBase.GetSize(gfiType, ref fstate, ref infoType);
                 FileListFileInfo fi = new FileListFileInfo(false);
                 vm.ClickablePaths.Clear();

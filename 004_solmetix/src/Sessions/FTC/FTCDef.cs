@@ -79,6 +79,10 @@ namespace solmetix.Sessions.FTC
         DOWNLOAD_FILECP = 3,
         UPLOAD_FILEDRAG = 4,
         DOWNLOAD_FILEDRAG = 5,
+        // The other version's names for the plain download and upload.
+        FTC_TASK_DOWNLOAD = DOWNLOAD,
+        FTC_TASK_UPLOAD = UPLOAD,
+        DOWNLOAD_FILEBASIC = DOWNLOAD,
     }
 
     /// <summary>
@@ -145,5 +149,8 @@ namespace solmetix.Sessions.FTC
         DOWNLOAD_FILECP_FINAL,
         DOWNLOAD_FILECP_ERROR,
         DOWNLOAD_FILECP_READYTOREMOVE,
+
+        // The callers' name for a task not started; its number is not in the tree.
+        PREPARE,
     }
 }

@@ -36,7 +36,11 @@ namespace solmetix.Sessions.FTC
         FAILED_BLOCK,
         ERROR,
         ABORTED,
-
+        // The other version's names for a block done: each comes with the running block count,
+        // as TRASNFERING does.
+        TRANSFERRING = TRASNFERING,
+        SUCCESS = TRASNFERING,
+        PROGRESSING = TRASNFERING,
     }
 
 }

@@ -116,7 +116,7 @@ namespace solmetix.Sessions.FTC
             // logged either.
             if (_processStep == newStep) return;
 
-            if(_processStep != TASK_STEP.UNKNOWN)
+            if(_processStep != TASK_STEP.PREPARE)
             {
                 CLogger.LOG_INFO(ModuleName, string.Format("[{0}] step [{1}] change to [{2}]", this.FileName, this._processStep,newStep));
             }

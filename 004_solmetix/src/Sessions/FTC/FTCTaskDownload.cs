@@ -1002,7 +1002,7 @@ namespace solmetix.Sessions.FTC
 											_fileBlocksInfo[blockID].BlockSize = dataLen;
 
 											// update listener's progress
-											UpdateStatusToListener(FTC_TASK_STATUS.TRASNFERING, ++_fileBlockTransferred);
+											UpdateStatusToListener(FTC_TASK_STATUS.TRANSFERRING, ++_fileBlockTransferred);
 										}
 										else
 										{

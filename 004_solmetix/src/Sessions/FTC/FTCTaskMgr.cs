@@ -288,8 +288,8 @@ namespace solmetix.Sessions.FTC
         public string AddTask(FTC_TASK_TYPE type, string fileName, string fromFolder, string toFolder, IFTCTaskProgressListener pProgressListener)
         {
             FTCTaskBase task;
-            // Every type other than DOWNLOAD creates an upload task.
-            if (type != FTC_TASK_TYPE.DOWNLOAD)
+            // Every type other than DOWNLOAD_FILEBASIC creates an upload task.
+            if (type != FTC_TASK_TYPE.DOWNLOAD_FILEBASIC)
                 task = new FTCTaskUpload(this, pProgressListener);
             else
                 task = new FTCTaskDownload(this, pProgressListener);

@@ -583,7 +583,7 @@ namespace solmetix.Sessions.FTC
                                 _fileBlocksInfo[blockID].Status = FTCBlockInfo.BLOCK_STATUS.VALID;
                                 // The pre-increment makes the listener receive the running count
                                 // of verified blocks, starting at 1.
-                                UpdateStatusToListener(FTC_TASK_STATUS.TRASNFERING, ++_fileBlockTransferred);
+                                UpdateStatusToListener(FTC_TASK_STATUS.SUCCESS, ++_fileBlockTransferred);
                             }
                         }
                         // The slot is freed for any reply that passes the field checks, even for a

@@ -868,7 +868,7 @@ namespace solmetix.Sessions.FTC
                         _fileBlocksInfo[blockID].Status = FTCBlockInfo.BLOCK_STATUS.VALID;
                         // The transferred count is raised under the block lock, so replies from
                         // parallel sessions cannot lose an increment.
-                        UpdateStatusToListener(FTC_TASK_STATUS.TRASNFERING, ++_fileBlockTransferred);
+                        UpdateStatusToListener(FTC_TASK_STATUS.PROGRESSING, ++_fileBlockTransferred);
                     }
                 }
 

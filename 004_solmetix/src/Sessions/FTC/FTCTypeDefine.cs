@@ -53,6 +53,8 @@ namespace solmetix.Sessions.FTC
         None = 0,
         Loading,
         Finished,
+        // The other version's name for a list request in progress.
+        Running = Loading,
     }
 
     public enum FileOpError
@@ -78,6 +80,7 @@ namespace solmetix.Sessions.FTC
         Drive = 0x01,
         File = 0x02,
         Dir = 0x04,
+        Folder = Dir,
 
         Search = 0x08,
 

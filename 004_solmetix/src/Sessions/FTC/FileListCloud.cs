@@ -155,7 +155,7 @@ namespace solmetix.Sessions.FTC
                     }
                     _cloudFM.RequestList(_currentRoot, _currentFolder);
                     FileListCloud fileListCloud = this;
-                    FlStatus flStatus2 = FlStatus.Loading;
+                    FlStatus flStatus2 = FlStatus.Running;
                     FlStatus flStatus3 = flStatus2;
                     fileListCloud._flStatus = flStatus2;
                     flStatus = flStatus3;

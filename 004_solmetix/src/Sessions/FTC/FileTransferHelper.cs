@@ -502,7 +502,7 @@ namespace solmetix.Sessions.FTC
                     UpdateUIInfo(_inProcessStep, (int)tranStatus, _currentSrcPath);
 
                     _tickCount = Environment.TickCount;
-                    FTC_TASK_TYPE type = _isDownload? FTC_TASK_TYPE.DOWNLOAD: FTC_TASK_TYPE.UPLOAD;
+                    FTC_TASK_TYPE type = _isDownload? FTC_TASK_TYPE.FTC_TASK_DOWNLOAD: FTC_TASK_TYPE.FTC_TASK_UPLOAD;
 
                     // Any task still listed for the previous file is stopped before the next one
                     // is added. Only one FTC task is active at a time.
