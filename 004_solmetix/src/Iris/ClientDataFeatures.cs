@@ -124,6 +124,13 @@ namespace solmetix.Iris
         /// permitted. The flags alone decide, so a feature flag left on an expired or seatless team
         /// still counts. Max means either team; any other code returns false.
         /// </summary>
+        // The streamer list's checks ask for any team's support, for a computer that is not an
+        // SOS session's.
+        public bool IsSupportCommandPrompt() => IsSupportCommandPrompt(TeamTypeCode.Max, false);
+        public bool IsSupportSSH() => IsSupportSSH(TeamTypeCode.Max, false);
+        public bool IsSupportOne2Many() => IsSupportOne2Many(TeamTypeCode.Max, false);
+        public bool IsSupportOffSessionFileTransfer() => IsSupportOffSessionFileTransfer(TeamTypeCode.Max, false);
+
         private bool IsSupportedByTeam(TeamTypeCode tcode, bool bizValue, bool sosValue)
         {
             switch (tcode)

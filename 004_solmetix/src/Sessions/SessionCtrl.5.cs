@@ -691,7 +691,7 @@ namespace solmetix.Sessions
             // checks.
             _kibanaHelper = new KibanaReportHelper(_envData.AppVersion, KIBANA_ENDPOINT_TYPE.STB, _envData.DeviceUUID,
                 _envData.OEM, _envData._TeamInfo.Id, _envData._TeamInfo.Type,
-                (_envData._Settings.IsV3BackgroundMode) ? ComputerListVersion.V3 : ComputerListVersion.V4);
+                (_envData._Settings.IsV3BackgroundMode) ? ComputerListVersion.V_3_Z : ComputerListVersion.V_3_X);
             _kibanaHelper.UpdateFeatureFlag(KIBANA_FEATURE_ID.BLANK_SCREEN, (int)ScreenBlackType.DISABLE);
             _kibanaHelper.UpdateFeatureFlag(KIBANA_FEATURE_ID.LOCK_KB_MOUSE, (int)LockInputType.DISABLE);
             return true;

@@ -693,7 +693,7 @@ namespace solmetix.ViewModel
             {
                 // Same checks as ShowCmpt2Menu, split by OS: OS 3 gets the submenu and every other
                 // OS gets the single button. CapabilityFlags is read without a null check here.
-                if (TeamFeaturesInfo?.IsSupportCommandPrompt(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS) == true)
+                if (TeamFeaturesInfo?.IsSupportCommandPrompt() == true)
                 {
                     if (AccessPermissionFlags?.IsFlagOn(3) == true && CapabilityFlags.IsFlagOn(150))
                     {
@@ -711,7 +711,7 @@ namespace solmetix.ViewModel
         {
             get
             {
-                if (TeamFeaturesInfo?.IsSupportCommandPrompt(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS) == true)
+                if (TeamFeaturesInfo?.IsSupportCommandPrompt() == true)
                 {
                     if (AccessPermissionFlags?.IsFlagOn(3) == true && CapabilityFlags.IsFlagOn(150))
                     {
@@ -780,7 +780,7 @@ namespace solmetix.ViewModel
                 // Throws if TeamFeaturesInfo is null, unlike the "?." checks elsewhere. Each OS
                 // reads its own capability bit. An unlisted OS leaves the capability false, so the
                 // task is hidden.
-                bool isSupport = TeamFeaturesInfo.IsSupportOne2Many(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS);
+                bool isSupport = TeamFeaturesInfo.IsSupportOne2Many();
                 bool accessPermissionTask = AccessPermissionFlags?.IsFlagOn(15) == true;
                 bool capbilityRunTask = false;
                 switch (OS)
@@ -1629,22 +1629,22 @@ namespace solmetix.ViewModel
                         break;
                     case SessionTypeDefs.File:
                         accessIndex = 1;
-                        isTeamSupport = TeamFeaturesInfo.IsSupportOffSessionFileTransfer(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS);
+                        isTeamSupport = TeamFeaturesInfo.IsSupportOffSessionFileTransfer();
                         capabilityIndex = 22;
                         break;
                     case SessionTypeDefs.Cmpt:
                         accessIndex = 3;
-                        isTeamSupport = TeamFeaturesInfo.IsSupportCommandPrompt(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS);
+                        isTeamSupport = TeamFeaturesInfo.IsSupportCommandPrompt();
                         capabilityIndex = 27;
                         break;
                     case SessionTypeDefs.CmptV2PowerShellX64:
                         accessIndex = 3;
-                        isTeamSupport = TeamFeaturesInfo.IsSupportCommandPrompt(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS);
+                        isTeamSupport = TeamFeaturesInfo.IsSupportCommandPrompt();
                         capabilityIndex = 150;
                         break;
                     case SessionTypeDefs.Ssh:
                         accessIndex = 14;
-                        isTeamSupport = TeamFeaturesInfo.IsSupportSSH(TeamTypeCode.Max, SrsType == (int)BackendSrsType.SOS);
+                        isTeamSupport = TeamFeaturesInfo.IsSupportSSH();
                         capabilityIndex = 118;
                         break;
                     default:
