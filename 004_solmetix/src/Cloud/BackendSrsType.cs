@@ -17,5 +17,18 @@ namespace solmetix.Common
         CloudGateway = 8,
         CloudGatewayX64 = 9,
         Intermediate = 10,
+        // The callers' name for an SOS session on a Mac; its number is not in the tree.
+        MacSOS,
+    }
+
+    /// <summary>
+    /// The other version's names for the backend's server types.
+    /// </summary>
+    public static class CommonDefinitions
+    {
+        public static class SrsType
+        {
+            public const int MacSOS = (int)BackendSrsType.MacSOS;
+        }
     }
 }

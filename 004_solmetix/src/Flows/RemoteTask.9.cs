@@ -144,7 +144,7 @@ namespace solmetix.Flows
             // The team features decide the mic status. With no features info the status is
             // NO_SUBSCRIPT. When a remote mic is supported for the Max team type it is
             // NOT_SUPPORT, and in every other case NO_SUBSCRIPT.
-            bool isMacSos = _sessionDataModel.BaseSetting.IsSos && _sessionDataModel.BaseSetting.SrsDevType == DEV_TYPE.DEV_TYPE_MAC;
+            bool isMacSos = _sessionDataModel.BaseSetting.SrsType == CommonDefinitions.SrsType.MacSOS;
             if (_sessionDataModel.TeamFeaturesInfo == null)
             {
                 _remoteMicStatus = IRISCommand.MICROPHONE_STATUS.NO_SUBSCRIPT;
