@@ -478,9 +478,9 @@ namespace solmetix.Flows
                             // Replace the requested id by the id stored at its UI index so the
                             // rest of the switch works on the id the monitor list actually holds.
                             MultiMonitorInfo.MonitorInfo monitorInfo = _sessionDataModel.MultiMonitorInformation?.Monitors[idxOfMM];
-                            if (monitorInfo != null)
+                            if (monitorInfo != null && monitorInfo.ID != null)
                             {
-                                monID = monitorInfo.ID;
+                                monID = monitorInfo.ID.Value;
                             }
                             // Already showing this monitor: rebuild the menu so its check mark is
                             // correct, and return -7 unless the caller forces the switch.

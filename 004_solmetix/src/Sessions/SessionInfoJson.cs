@@ -55,7 +55,10 @@ namespace solmetix.Sessions.Info
 
         public class MonitorInfo
         {
-            public uint ID { get; set; }
+            /// <summary>
+            /// Null when the streamer's entry gives no id.
+            /// </summary>
+            public uint? ID { get; set; }
             public string Name { get; set; }
             public bool Active { get; set; }
         }
@@ -66,7 +69,7 @@ namespace solmetix.Sessions.Info
             {
                 Monitors.Add(new MonitorInfo
                 {
-                    ID = node?["id"]?.GetValue<uint>() ?? (uint)Reserved.NONE_DID,
+                    ID = node?["id"]?.GetValue<uint>(),
                     Name = node?["name"]?.GetValue<string>() ?? "",
                     Active = node?["active"]?.GetValue<bool>() ?? false,
                 });
