@@ -128,13 +128,12 @@ namespace solmetix.Iris
     }
 
     /// <summary>
-    /// A user's permission among the aggregate session permission bits (AggregatePermissionObj);
-    /// the indexes are not in the tree (the callers' names), so they follow the aggregate
-    /// permission's own.
+    /// A user's permission among the aggregate session permission bits (AggregatePermissionObj),
+    /// under the other version's names.
     /// </summary>
     public enum USR_PERM
     {
-        PERM_REMOTE_CONTROL = (int)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL_FILE + 1,
-        PERM_CLIPBOARD_UPSTREAM,
+        PERM_REMOTE_CONTROL = Sessions.SRC_AGGREGATE_SESSION_PERMISSION.REMOTE_CONTROL,
+        PERM_CLIPBOARD_UPSTREAM = Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM,
     }
 }

@@ -31,13 +31,12 @@ namespace solmetix.Iris
         DeviceManager, //man4
         Dashboard, //dsh
         WebView, //web
-        // The other version's names for a session of a computer; their numbers are not in the
-        // tree (the callers' names).
-        WindowsSession,
-        Computer,
 
         Max,
         // No session type yet; not counted by Max.
         Invalid,
+        // The other version's names for the remote session of a computer.
+        WindowsSession = Remote,
+        Computer = Remote,
     }
 }

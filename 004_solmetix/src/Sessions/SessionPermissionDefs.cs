@@ -44,12 +44,11 @@ namespace solmetix.Sessions
 
         MAX,
 
-        // The other version's names for the clipboard permissions; their indexes are not in the
-        // tree (callers' order), so they follow MAX.
-        COPY_CLIPBOARD,
-        COPY_CLIPBOARD_L2R,
-        CLIPBOARD_REMOTE_TO_LOCAL,
-        CLIPBOARD_REMOTE_TO_LOCAL_FILE,
+        // The other version's names for the clipboard permissions: the same bits as above.
+        COPY_CLIPBOARD = COPY_PASTE,
+        COPY_CLIPBOARD_L2R = COPY_PASTE_UPSTREAM,
+        CLIPBOARD_REMOTE_TO_LOCAL = COPY_PASTE_DOWNSTREAM,
+        CLIPBOARD_REMOTE_TO_LOCAL_FILE = FILE_TRANSFER_DOWNSTREAM,
     }
 
 
