@@ -799,11 +799,11 @@ namespace solmetix.Flows
         #endregion SosReboot/SwitchUser/ReconnectAsAdmin
 
         /// <summary>
-        /// Runs the diagnostic tool for the computer of the key: the hub starts it.
+        /// Runs the diagnostic tool for the computer of the key, this session's (SrsUUID, which
+        /// RequestRunDiagnostic sends): the hub starts it.
         /// </summary>
         private void RunDiagnosticTool(string serverKey)
         {
-            _sessionDataModel.BaseSetting.SrsUUID = serverKey;
             RequestRunDiagnostic();
         }
     }

@@ -61,9 +61,9 @@ namespace solmetix.Log
         private static bool DebugKDB = false;  // Debug flag to logging KBD. KDB flag will reduce the performance.
 
         /// <summary>
-        /// The last line logged under each module name.
+        /// The last line logged under the NET module name (CATEGORY.NET).
         /// </summary>
-        private static ConcurrentDictionary<string, string> _lastLoggedLines = new ConcurrentDictionary<string, string>();
+        private static string _lastNetLine = "";
 
         /// <summary>
         /// Module names a caller can read the last line of (GetLastLoggedLineInCategory).
@@ -78,7 +78,7 @@ namespace solmetix.Log
         /// </summary>
         public static string GetLastLoggedLineInCategory(string category)
         {
-            return _lastLoggedLines.TryGetValue(category, out string line) ? line : "";
+            return category == nameof(CATEGORY.NET) ? _lastNetLine : "";
         }
 
         // debug modules. If module is not here, use default log level 
@@ -386,7 +386,8 @@ namespace solmetix.Log
                 // if moduleName is found and gloablSwitch found, enable the debug log
                 tolocal = true;
             }
-            _lastLoggedLines[module] = msg;
+            if (module == nameof(CATEGORY.NET))
+                _lastNetLine = msg;
             LOG_ASIS(log, tolocal);
         }
     }
