@@ -43,6 +43,9 @@ namespace solmetix.Communication
 
         LocationChanged,
         MinimizeAndInvisible,
+
+        // The other version's name for Minimize.
+        Minimized = Minimize,
     };
 
     public enum UIClosingType

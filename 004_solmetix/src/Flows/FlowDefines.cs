@@ -275,7 +275,7 @@ namespace solmetix.Flows
 
     public static class PluginMsg
     {
-        public const ushort INPUT_DISPATCHER_ID = 1;
+        public const ushort INPUT_DISPATCHER_ID = 0;    // the id every command of the tree carries (SessionCtrl's SendCommandMessage)
     }
 
     public enum SRC_IPC_REQUEST : uint

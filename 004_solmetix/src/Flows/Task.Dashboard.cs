@@ -621,7 +621,7 @@ namespace solmetix.Flows
                             // to its saved position.
                             if (_windowControl.WindowState == WindowState.Minimized)
                             {
-                                RequestSetWindowState(winKey, Communication.WinState.Minimize);
+                                RequestSetWindowState(winKey, Communication.WinState.Minimized);
                             }
                             else
                             {

@@ -335,13 +335,13 @@ namespace solmetix.Iris
             }
 
             /// <summary>
-            /// What a NET_MSG_KEYPRESS_RES carries (its wparam); the number is not in the tree (the
-            /// callers' names in their order).
+            /// What a NET_MSG_KEYPRESS_RES carries (its wparam): the other version's names for the
+            /// client requests of the same job.
             /// </summary>
-            public enum ParamIndex
+            public enum ParamIndex : uint
             {
-                AdboeAVLock,
-                SyncKeyboardLock,
+                AdboeAVLock = IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_LOCK_INPUT,
+                SyncKeyboardLock = IRISCommand.REQUEST_TYPE.CLIENT_REQ_TYPE_SYNC_KEYBOARD_LOCK,
             }
         }
 

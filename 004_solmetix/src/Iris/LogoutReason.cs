@@ -13,10 +13,11 @@ namespace solmetix.Iris
         ForceLogout = 4,
         UpdateRefreshTokenFailed = 5,
         /// <summary>
-        /// Not in the tree by number: the callers' names after UpdateRefreshTokenFailed.
+        /// The other version's names for the user's own logout, the reason above that clears the
+        /// password: aliases, no new values.
         /// </summary>
-        LogoutByUser,
-        Request,
+        LogoutByUser = EndSession,
+        Request = EndSession,
 
     }
 }

@@ -183,8 +183,8 @@ namespace solmetix.Iris
 		}
 
 		/// <summary>
-		/// Message type of the admin-action command; the number is not in the tree: it takes a free
-		/// msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39) and CommandMsg.NET_MSG_KEYPRESS_RES (40).
+		/// Message type of the admin-action command; the number is not in the tree: it takes a
+		/// msgType the tree leaves free, after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39).
 		/// </summary>
 		public enum MSG_TYPE : ushort
 		{
@@ -192,12 +192,12 @@ namespace solmetix.Iris
 		}
 
 		/// <summary>
-		/// Command types by module; the number is not in the tree: the next free msgType after
-		/// MSG_TYPE_ADMIN_ACTION (41).
+		/// Command types by module, under the other version's names: the remote module's command
+		/// (the display to take input on, in wparam) is the tree's CMD_DESKTOP_TYPE_SET_ACTIVE_DISPLAY.
 		/// </summary>
 		public enum IRIS_COMMAND_TYPE : ushort
 		{
-			IRIS_MODULE_REMOTE = 42,
+			IRIS_MODULE_REMOTE = CMD_DESKTOP_TYPE_SET_ACTIVE_DISPLAY,
 		}
 
 		/// <summary>
@@ -364,11 +364,14 @@ namespace solmetix.Iris
 			/// Not in the tree by number: the callers' names after RDP_SESSION.
 			/// </summary>
 			OP_CANCEL,
-			DEVICE_OFFLINE,
-			DEVICE_BUSY,
 			OP_FAILED,
-			SRC_PERMISSION_DENIED,
 			OP_PERMISSION_DENIED,
+			/// <summary>
+			/// The other version's names for the reasons above of the same meaning.
+			/// </summary>
+			DEVICE_OFFLINE = NOT_AVAILABLE,
+			DEVICE_BUSY = ANOTHER_CALL,
+			SRC_PERMISSION_DENIED = NO_PERMISSION,
 		}
 	}
 
@@ -381,10 +384,10 @@ namespace solmetix.Iris
 	{
 		public const int SIZE = 64;
 		/// <summary>
-		/// msgType of a key-press answer, its ClientRequest.LParam.ParamIndex in wparam; the number is
-		/// not in the tree: the first free msgType after CMD_DESKTOP_TYPE_RCAMERA_CONTROL (39).
+		/// msgType of a key-press answer, its ClientRequest.LParam.ParamIndex in wparam: the other
+		/// version's name for the client request, CMD_DESKTOP_TYPE_CLIENT_REQUEST.
 		/// </summary>
-		public const UInt16 NET_MSG_KEYPRESS_RES = 40;
+		public const UInt16 NET_MSG_KEYPRESS_RES = IRISCommand.CMD_DESKTOP_TYPE_CLIENT_REQUEST;
 		/// <summary>
 		/// uint16
 		/// </summary>

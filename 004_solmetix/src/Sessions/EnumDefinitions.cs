@@ -69,9 +69,6 @@ namespace solmetix.Sessions
     {
         STATE_ERROR = -1,
         STATE_UNKNOW = 0,
-        // STATE_INIT and STATE_DISCONNECTED are the callers' names; their numbers are not in the
-        // tree, so each stands where its step comes (a new session; the link down before the close).
-        STATE_INIT,
         STATE_GATHER_INFO,
         STATE_PROBE,
         STATE_PRECONNECT,
@@ -81,8 +78,10 @@ namespace solmetix.Sessions
         STATE_CONNECT,
         STATE_IN_SESSION,
         STATE_RECONNECTING,
-        STATE_DISCONNECTED,
         STATE_CLOSE,
+        // The other version's names: a new session's state, and the link down at the close.
+        STATE_INIT = STATE_UNKNOW,
+        STATE_DISCONNECTED = STATE_CLOSE,
     };
     
     public enum SESSION_EXT_CODE

@@ -30,9 +30,9 @@ namespace solmetix.Sessions
         TCP_PACKET_TYPE_DATA = 5,
         TCP_PACKET_TYPE_V1_DATA = 6,
         /// <summary>
-        /// Not in the tree by number: the callers' names after V1_DATA.
+        /// The other version's names for the clipboard's data packet.
         /// </summary>
-        TPK_CP2_REQUEST,
-        PACKET_TYPE_CB2
+        TPK_CP2_REQUEST = TCP_PACKET_TYPE_DATA,
+        PACKET_TYPE_CB2 = TCP_PACKET_TYPE_DATA
     }
 }

@@ -9,8 +9,8 @@ namespace solmetix.Sessions
         WeakWifi = 1,
         BadPing = 2,
         /// <summary>
-        /// The callers' name for a state not measured; its number is not in the tree.
+        /// The other version's name for Off, the state that hides the indicator.
         /// </summary>
-        Unknown,
+        Unknown = Off,
     }
 }

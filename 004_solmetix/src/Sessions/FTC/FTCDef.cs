@@ -150,7 +150,7 @@ namespace solmetix.Sessions.FTC
         DOWNLOAD_FILECP_ERROR,
         DOWNLOAD_FILECP_READYTOREMOVE,
 
-        // The callers' name for a task not started; its number is not in the tree.
-        PREPARE,
+        // The other version's name for a task not started.
+        PREPARE = UNKNOWN,
     }
 }

@@ -8,9 +8,9 @@ namespace solmetix.Sessions.Kibana
         Undefined = 0,
         V3 = 3,
         V4 = 4,
-        // The other version's list layouts (3.z in background mode, 3.x otherwise); their numbers
-        // are not in the tree (the callers' names).
-        V_3_Z,
-        V_3_X,
+        // The other version's names for the list layouts (3.z in background mode, 3.x otherwise):
+        // this version's V3 and V4.
+        V_3_Z = V3,
+        V_3_X = V4,
     }
 }

@@ -70,9 +70,9 @@ namespace solmetix.Sessions.Kibana
         FILE_TRANSFER,
         V34_TRANSITION,
         /// <summary>
-        /// The callers' name; its code is not in the tree (the next after V34_TRANSITION).
+        /// The other version's name for AUDIO_QUALITY.
         /// </summary>
-        AUDIO_QUALITY_FULL
+        AUDIO_QUALITY_FULL = AUDIO_QUALITY
     }
 
     public enum KIBANA_QUALITY_INDICATOR_WARNINGBAR_CLOSE_REASON
