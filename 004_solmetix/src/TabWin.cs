@@ -23,6 +23,10 @@ namespace solmetix
             {
                 if (DataContext is ViewModelBase vm)
                     vm.TabWinHwnd = new WindowInteropHelper(this).Handle;
+                // UITask enables the menus after the data context is set, without a change notice:
+                // they read the values again as the window shows.
+                HomeMenu.GetBindingExpression(IsEnabledProperty)?.UpdateTarget();
+                AccountMenu.GetBindingExpression(IsEnabledProperty)?.UpdateTarget();
             };
             Activated += (sender, args) => { if (DataContext is ViewModelBase vm) vm.Activate = true; };
             Deactivated += (sender, args) => { if (DataContext is ViewModelBase vm) vm.Activate = false; };
