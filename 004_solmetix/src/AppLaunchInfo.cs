@@ -136,7 +136,7 @@ namespace solmetix
             Session = (uint)SessionDefs.BgActions;
             if (info.GetParam(UriDefs.URI_PARAM_UUID, out object uuid))
                 SrvUUID = uuid.ToString();
-            foreach (string key in new[] { UriDefs.URI_PARAM_ACCOUNT, UriDefs.URI_PARAM_SOS, UriDefs.URI_PARAM_SOS_ADMIN, UriDefs.URI_PARAM_INIT_RETRY })
+            foreach (string key in new[] { UriDefs.URI_PARAM_ACCOUNT, UriDefs.URI_PARAM_SOS, UriDefs.URI_PARAM_INIT_RETRY })
             {
                 if (info.GetParam(key, out object value))
                     ActionCommandParameters[key] = value;
@@ -146,6 +146,9 @@ namespace solmetix
             {
                 ActionCommandParameters[UriDefs.URI_PARAM_CATEGORY] = (ServiceCategoryDefines)category;
             }
+            // the home process reads sos_admin as a number (DashboardTask.HandleExecCommand)
+            if (info.GetParam(UriDefs.URI_PARAM_SOS_ADMIN, out object sosAdmin) && int.TryParse(sosAdmin.ToString(), out int asAdmin))
+                ActionCommandParameters[UriDefs.URI_PARAM_SOS_ADMIN] = asAdmin;
 
             ShortcutToken = info.GetShortcutToken();
             ShortcutSessionType = info.GetSessionType();

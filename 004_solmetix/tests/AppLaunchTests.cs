@@ -53,7 +53,7 @@ namespace solmetix.Tests
         public void Uri_WithComputer_IsADirectLaunch()
         {
             var info = new AppLaunchInfo();
-            Assert.True(info.ParseCommandLine(new[] { "st-business-v4:uuid=abc&sessiontype=file&account=a%40b.example&category=33&foo=1" }));
+            Assert.True(info.ParseCommandLine(new[] { "st-business-v4:uuid=abc&sessiontype=file&account=a%40b.example&category=33&sos_admin=1&foo=1" }));
 
             Assert.Equal((uint)SessionDefs.BgActions, info.Session);
             Assert.Equal(BgActionCmd.ExecDirect, info.ActionCommand);
@@ -61,6 +61,7 @@ namespace solmetix.Tests
             Assert.Equal(SessionTypeDefs.File, info.ShortcutSessionType);
             Assert.Equal("a@b.example", info.ActionCommandParameters["account"]);
             Assert.Equal((ServiceCategoryDefines)33, info.ActionCommandParameters["category"]);
+            Assert.Equal(1, info.ActionCommandParameters["sos_admin"]);   // a number, as the home process reads it
             Assert.False(info.ActionCommandParameters.ContainsKey("foo"));
         }
 
