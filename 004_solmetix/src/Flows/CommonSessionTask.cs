@@ -24,8 +24,6 @@ namespace solmetix.Flows
         {
         }
 
-        public SessionTypeDefs SessionType { get; protected set; } = SessionTypeDefs.Remote;
-
         public SessionCtrl SessionControl { get; protected set; } = null;
 
         protected string GetMultiSessionType(SessionTypeDefs type)

@@ -80,6 +80,24 @@ namespace solmetix.Sessions
             if (err != ERROR_RESULT.ERROR_SUCCESS || _threadStop != 0)
                 return err;
 
+            // The streamer's relay from the cloud's answer, and its QUIC server where the answer
+            // gives one (with the relay key, as RequestNewSessionInfo does).
+            ConnectInfo info = _envData._ConnectInfo;
+            info.ConnectionType = SRS_CONNECT_TYPE.WAN_RELAY;
+            info.Host = _envData.apiSrsInfo.RelayHost;
+            info.Port = _envData.apiSrsInfo.RelayPort;
+            info.RelayKey = _envData.apiSrsInfo.Info._RelayInterface.RelayKeySrc ?? "";
+            info.EnableWebSocket |= _envData.apiSrsInfo.EnableWebSocket;
+            info.WebSocketPath = _envData.apiSrsInfo.WebSocketPath;
+            info.QuicVersion = QUIC.VERSION.DISABLE;
+            if (!string.IsNullOrEmpty(_envData.apiSrsInfo.Info.QuicInfo.FQDN) && _envData.apiSrsInfo.Info.QuicInfo.Port != 0)
+            {
+                info.QuicVersion = QUIC.CURRENT_VERSION;
+                info.QuicServerHost = _envData.apiSrsInfo.Info.QuicInfo.FQDN;
+                info.QuicServerPort = _envData.apiSrsInfo.Info.QuicInfo.Port;
+                info.QuicKey = info.RelayKey;
+            }
+
             _state = SESSION_STATE.STATE_PRECONNECT;
             _listener?.OnUpdateSessionState(_state);
             if ((err = CreateSocketManager("remote")) != ERROR_RESULT.ERROR_SUCCESS || _threadStop != 0)

@@ -70,6 +70,8 @@ namespace solmetix.ViewModel
             _sessionReg = new Utilities.CRegistry(RegistryHive.CurrentUser, Consts.REG_KEY_PATH);
             BaseSetting = new ClientBaseSetting();
             BaseSetting.Init();
+            // A session process's computer (-id): its connect request names it.
+            BaseSetting.SrsUUID = uuid ?? BaseSetting.SrsUUID;
             Preference = new SessionPreference(BaseSetting.LoginInformation.Account, uuid ?? BaseSetting.SrsUUID);
             Preference.LoadConfig();
         }
