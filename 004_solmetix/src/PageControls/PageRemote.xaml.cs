@@ -1,6 +1,8 @@
 using System;
+using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
+using solmetix.Controls;
 using solmetix.ViewModel;
 
 namespace solmetix.PageControls
@@ -29,6 +31,8 @@ namespace solmetix.PageControls
                 tabRemote.AutoLoginRequested = ShowAutoLogin;
                 tabRemote.SearchNextRequested = SearchNext;
                 tabRemote.OnRefreshSQI = () => ImageSqi.Visibility = tabRemote.SQIVisibility;
+                var plane = ContentGrid.Children.OfType<Grid>().SelectMany(g => g.Children.OfType<RenderingPlane>()).First();
+                tabRemote.OnRenderSizeRetrieval = () => Dispatcher.Invoke(() => new System.Drawing.Size((int)plane.ActualWidth, (int)plane.ActualHeight));
             }
         }
 
