@@ -23,6 +23,7 @@ namespace solmetix.Communication
         private readonly TCP_CONN_TYPE _connType;
         private readonly List<IRemoteUsbSocketListener> _listeners = new List<IRemoteUsbSocketListener>();
         private readonly object _lockSending = new object();
+        private bool _connected;
 
         public override string ModuleName { get { return "RemoteUsbSocket"; } }
 
@@ -32,13 +33,22 @@ namespace solmetix.Communication
             _connType = connType;
         }
 
+        /// <summary>
+        /// A listener added once the receive thread has started hears OnV3RemoteUsbConnected here.
+        /// </summary>
         public void AddListener(IRemoteUsbSocketListener listener)
         {
+            bool connected = false;
             lock (_listeners)
             {
                 if (listener != null && !_listeners.Contains(listener))
+                {
                     _listeners.Add(listener);
+                    connected = _connected;
+                }
             }
+            if (connected)
+                listener.OnV3RemoteUsbConnected();
         }
 
         public override int Start(OnReceiveDelegate onReceive = null, int port = ClipboardSocket.NET_CLIPBOARD_PORT)
@@ -108,7 +118,13 @@ namespace solmetix.Communication
             if (args == null || args.socket == null)
                 return;
 
-            foreach (var l in Listeners())
+            IRemoteUsbSocketListener[] listeners;
+            lock (_listeners)
+            {
+                _connected = true;
+                listeners = _listeners.ToArray();
+            }
+            foreach (var l in listeners)
                 l.OnV3RemoteUsbConnected();
 
             int headerSize = Marshal.SizeOf(typeof(TcpPacketHeader));
