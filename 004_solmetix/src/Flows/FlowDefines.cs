@@ -294,11 +294,11 @@ namespace solmetix.Flows
     }
 
     /// <summary>
-    /// Requests a web-view page sends its task.
+    /// Messages the home process sends a web-view task (RequestSystemToolSwitch).
     /// </summary>
     public enum WebViewReqMsgId
     {
-        SWITCH_SYSTEM_TOOL = 1,
+        SWITCH_SYSTEM_TOOL = 25,
     }
 
     public enum ErrorCodes

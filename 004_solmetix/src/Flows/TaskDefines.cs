@@ -61,7 +61,7 @@ namespace solmetix.Flows
     {
         Response_RequestCloseTab = RequestType.UIClose,
         Response_SetWindowState = RequestType.SetWindowState,
-        Response_TabControlMenuClicked = RequestType.MenuItemsForTab,
+        Response_TabControlMenuClicked = RequestType.CommnadAction,
         Response_SetDimension = RequestType.WindowDimension,
     }
 
@@ -73,7 +73,7 @@ namespace solmetix.Flows
         SessionTheme = RequestType.ChangeTheme,
         SessionClipboardNotification = RequestType.CleanClipboard,
         SessionVoice = RequestType.UpdateVoiceCallMenu,
-        UIAlertMessageBox = 20,
+        UIAlertMessageBox = 18,
         SessionClipboard = 27,
         SessionAccessToken = 28,
         SessionConnectInfo = UIRequestType.Connect_Info,
