@@ -1,8 +1,6 @@
 using System;
-using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
-using solmetix.Controls;
 using solmetix.ViewModel;
 
 namespace solmetix.PageControls
@@ -31,8 +29,7 @@ namespace solmetix.PageControls
                 tabRemote.AutoLoginRequested = ShowAutoLogin;
                 tabRemote.SearchNextRequested = SearchNext;
                 tabRemote.OnRefreshSQI = () => ImageSqi.Visibility = tabRemote.SQIVisibility;
-                var plane = ContentGrid.Children.OfType<Grid>().SelectMany(g => g.Children.OfType<RenderingPlane>()).First();
-                tabRemote.OnRenderSizeRetrieval = () => Dispatcher.Invoke(() => new System.Drawing.Size((int)plane.ActualWidth, (int)plane.ActualHeight));
+                tabRemote.OnRenderSizeRetrieval = () => Dispatcher.Invoke(() => new System.Drawing.Size((int)Plane.ActualWidth, (int)Plane.ActualHeight));
             }
         }
 
