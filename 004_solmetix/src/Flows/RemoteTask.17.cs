@@ -41,7 +41,6 @@ namespace solmetix.Flows
 
     public partial class RemoteTask
     {
-
         // Credential errors as OSCViewModel.GetErrorString reads them.
         const int OSCERR_NONE = 0;
         const int OSCERR_WRONG_PSWD = 12;

@@ -119,11 +119,6 @@ namespace solmetix.Iris
             return teamInfo.EnableSeat && teamInfo.Expiration != TeamFeatureExpiration.Expired;
         }
 
-        /// <summary>
-        /// Chooses between the business and support flags without checking whether either team is
-        /// permitted. The flags alone decide, so a feature flag left on an expired or seatless team
-        /// still counts. Max means either team; any other code returns false.
-        /// </summary>
         // The streamer list's checks ask for any team's support, for a computer that is not an
         // SOS session's.
         public bool IsSupportCommandPrompt() => IsSupportCommandPrompt(TeamTypeCode.Max, false);
@@ -131,6 +126,11 @@ namespace solmetix.Iris
         public bool IsSupportOne2Many() => IsSupportOne2Many(TeamTypeCode.Max, false);
         public bool IsSupportOffSessionFileTransfer() => IsSupportOffSessionFileTransfer(TeamTypeCode.Max, false);
 
+        /// <summary>
+        /// Chooses between the business and support flags without checking whether either team is
+        /// permitted. The flags alone decide, so a feature flag left on an expired or seatless team
+        /// still counts. Max means either team; any other code returns false.
+        /// </summary>
         private bool IsSupportedByTeam(TeamTypeCode tcode, bool bizValue, bool sosValue)
         {
             switch (tcode)
