@@ -60,6 +60,7 @@ namespace solmetix.Sessions
         {
             string id;
             Clipboard2DataFmt data;
+            int total;
             lock (_lock)
             {
                 if (!_pending)
@@ -67,11 +68,11 @@ namespace solmetix.Sessions
                 _pending = false;
                 id = _id;
                 data = _data;
-                _pos.Total = (data.Data.Length + SLICE_SIZE - 1) / SLICE_SIZE;
+                total = (data.Data.Length + SLICE_SIZE - 1) / SLICE_SIZE;
+                _pos.Total = total;
                 _pos.Index = -1;
             }
 
-            int total = (data.Data.Length + SLICE_SIZE - 1) / SLICE_SIZE;
             for (int i = 0; i < total; i++)
             {
                 int offset = i * SLICE_SIZE;
