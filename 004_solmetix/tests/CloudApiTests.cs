@@ -3,12 +3,15 @@ using System.Collections.Specialized;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
+using System.Runtime.Remoting.Messaging;
+using System.Runtime.Remoting.Proxies;
 using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using Microsoft.Win32;
 using solmetix.Cloud;
 using solmetix.definitions;
+using solmetix.Sessions;
 using solmetix.Utilities;
 using Xunit;
 
@@ -222,6 +225,57 @@ namespace solmetix.Tests
             Assert.Equal("GET", Last.Method);
             Assert.StartsWith("/api/v1/echo/", Last.Path);
             Assert.Null(Last.Headers["Authorization"]);
+        }
+
+        // The session's side of SessionCtrl: the session state that follows GATHER_INFO.
+        class SessionListener : RealProxy
+        {
+            public readonly TaskCompletionSource<SESSION_STATE> Next = new TaskCompletionSource<SESSION_STATE>();
+            public SessionListener() : base(typeof(ISessionCtrlListener)) { }
+            public override IMessage Invoke(IMessage msg)
+            {
+                var call = (IMethodCallMessage)msg;
+                if (call.MethodName == nameof(ISessionCtrlListener.OnUpdateSessionState) &&
+                    (SESSION_STATE)call.Args[0] != SESSION_STATE.STATE_GATHER_INFO)
+                    Next.TrySetResult((SESSION_STATE)call.Args[0]);
+                return new ReturnMessage(null, null, 0, call.LogicalCallContext, call);
+            }
+        }
+
+        // The cloud answers service_get as the cloud does. The session state after GATHER_INFO is
+        // PRECONNECT, set once the connect info is filled; the CreateSocketManager that reads it
+        // next stops here at the Win32 performance counter (QueryPerformanceCounter), before the
+        // transport library, which isn't here either.
+        [Fact]
+        public async Task CloudAnswer_GivesTheConnectInfoOfTheStreamersRelay()
+        {
+            Reply = "{\"result\":20200,\"data\":{\"service_token\":{" +
+                    "\"server\":{\"dev_uuid\":\"0123456789ab\",\"name\":\"Office PC\"," +
+                    "\"relay_interface\":{\"fqdn\":\"127.0.0.1\",\"port\":3641,\"relay_key_src\":\"rk-9\"}," +
+                    "\"quic\":{\"fqdn\":\"localhost\",\"port\":3642}}," +
+                    "\"session_control\":{},\"relay_control\":{},\"session_notification\":{}}}}";
+            var env = new SessionEnvData { ApiServerUrl = _url, UserAgent = "SRC/1.0 test", Account = "ann@b.com", Password = "pw", AccessToken = "tok-9" };
+            var listener = new SessionListener();
+            var sessionCtrl = new SessionCtrl("0123456789ab", env, (ISessionCtrlListener)listener.GetTransparentProxy());
+            try
+            {
+                sessionCtrl.ConnectServer();
+                Assert.Equal(SESSION_STATE.STATE_PRECONNECT, await listener.Next.Task.WithTimeout());
+
+                Assert.Equal("/api/obbero/v3/service/0123456789ab", Last.Path);
+                Assert.Equal(SRS_CONNECT_TYPE.WAN_RELAY, env._ConnectInfo.ConnectionType);
+                Assert.Equal("127.0.0.1", env._ConnectInfo.Host);
+                Assert.Equal(3641, env._ConnectInfo.Port);
+                Assert.Equal("rk-9", env._ConnectInfo.RelayKey);
+                Assert.Equal(JalbeLio.QUIC.CURRENT_VERSION, env._ConnectInfo.QuicVersion);
+                Assert.Equal("localhost", env._ConnectInfo.QuicServerHost);
+                Assert.Equal(3642, env._ConnectInfo.QuicServerPort);
+                Assert.Equal("rk-9", env._ConnectInfo.QuicKey);
+            }
+            finally
+            {
+                sessionCtrl.CloseServer();
+            }
         }
     }
 }
