@@ -925,6 +925,8 @@ namespace solmetix.Flows
             }
 
             RequestToSetMenusOnTabWin(tabHome.UIKey);
+            // The home page's first data: the preference, the computer list, the notifications.
+            InitializeHomePage();
         }
 
         public void OnPageDataBinding(ITabBase tabBase)

@@ -79,7 +79,9 @@ namespace solmetix.ViewModel
     /// Template ids of the tabs (TabViewModelFactory). The id is in the low byte (TemplateIdMask);
     /// Container is the top bit, added to the id of a window whose container has no main view model
     /// yet, and the hub makes a TabContainer for any id that carries it. OptionConfig 6 and Home 8
-    /// are the numbers UITask reads; the others are this build's own.
+    /// are the numbers UITask reads; the others are this build's own. The computer list is the
+    /// home page: its id is Home's, the one the hub echoes in its show reply and DashboardTask takes
+    /// as the home tab's first show.
     /// </summary>
     public enum UITemplate : int
     {
@@ -100,7 +102,7 @@ namespace solmetix.ViewModel
         TwoStepVerification = 14,
         Inbox = 15,
         Sample = 16,
-        ComputerList = 0x20,
+        ComputerList = Home,
         TemplateIdMask = 0xFF,
         Container = unchecked((int)0x80000000),
     }
