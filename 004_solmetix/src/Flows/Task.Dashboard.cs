@@ -634,6 +634,8 @@ namespace solmetix.Flows
                     default:
                         break;
                 }
+                // The home page is up: the login window goes (IsLoggedOn reads its visibility).
+                HideLogin();
                 //Medivh-Activation
                 try
                 {
