@@ -132,6 +132,20 @@ namespace solmetix.Flows
         {
             CLogger.LOG_INFO(ModuleName, "session state {0} ({1})", state, extCode);
             _sessionDataModel.SessionState = state;
+            // In session: the loading view goes, and once the first tab is up each page starts its
+            // session (as the SSH login does in FileTransferTask.HandleSSHNotify).
+            if (state == SESSION_STATE.STATE_IN_SESSION)
+            {
+                HideLoadingView();
+                Tabs.ExecuteAfterFirstTabReady((tabVM) =>
+                {
+                    Tabs.IterateTabAndDo<TabCommonSession>((tab) =>
+                    {
+                        tab.SessionStarted?.Invoke(this);
+                        UpdateTabTitle(tab);
+                    });
+                }, 500);
+            }
         }
 
         public virtual void OnSessionEvent(SESSION_EVENT evt, int extInfo = 0, string extJson = null)
