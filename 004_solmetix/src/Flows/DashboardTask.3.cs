@@ -341,7 +341,7 @@ namespace solmetix.Flows
                     //Apply selected ID
                     if (loginInfo.IsSSO)
                     {
-                        tabVM.AuthMethod = (int)UILoginMode.SSO;
+                        tabVM.AuthMethod = (int)CloudAuthMethod.SSO;
                         tabVM.SsoAccount = accountInput;
                         tabVM.UserAccount = string.Empty;
                         tabVM.Password = string.Empty;
