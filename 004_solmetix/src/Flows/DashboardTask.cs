@@ -823,6 +823,9 @@ namespace solmetix.Flows
                         TabHome tab;
                         Tabs.FindFirst(out tab);
                         tab?.OnTeamList?.Invoke(teamList);
+                        // this version's reader: the options' team combo (OptionAccount)
+                        if (teamList?.Result == 20200)
+                            UpdateOptionConfigTeamList(teamList);
                     });
 
                     break;
