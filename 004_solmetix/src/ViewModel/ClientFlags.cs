@@ -336,6 +336,8 @@ namespace solmetix.ViewModel
             EnableVideoCodecH265,
             PerformanceOptFPS,
             PerformanceProfile,
+            PerformanceOptionAASwMode,
+            PerformanceOptionAASwModeSos,
         }
 
         /// <summary>
@@ -372,6 +374,12 @@ namespace solmetix.ViewModel
                     break;
                 case OptionId.PerformanceProfile:
                     _reg.SetDWordValue("SetPerformanceProfile", PerformanceProfile);
+                    break;
+                case OptionId.PerformanceOptionAASwMode:
+                    _reg.SetBoolValue("PerformanceOptSwMode", PerformanceOptionAASwMode);
+                    break;
+                case OptionId.PerformanceOptionAASwModeSos:
+                    _reg.SetBoolValue("PerformanceOptSwModeSOS", PerformanceOptionAASwModeSos);
                     break;
                 default:
                     break;

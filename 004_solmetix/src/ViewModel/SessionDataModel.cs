@@ -74,6 +74,7 @@ namespace solmetix.ViewModel
             BaseSetting.SrsUUID = uuid ?? BaseSetting.SrsUUID;
             Preference = new SessionPreference(BaseSetting.LoginInformation.Account, uuid ?? BaseSetting.SrsUUID);
             Preference.LoadConfig();
+            Preference.ClientFlagsObj = BaseSetting.ClientFlagsObj;
         }
 
         #region ILogSource 

@@ -204,8 +204,32 @@ namespace solmetix.ViewModel
             return Persist(id.ToString());
         }
 
+        /// <summary>
+        /// The process's ClientFlags (SessionDataModel sets it). The options below are its members,
+        /// read by ClientFlags.Init under its own value names: SaveOption stores them through
+        /// ClientFlags.SaveOption, with the value the options' setters have given the member.
+        /// </summary>
+        public ClientFlags ClientFlagsObj { get; set; }
+
+        private static readonly Dictionary<PreferenceOptionId, ClientFlags.OptionId> ClientFlagsOptions = new Dictionary<PreferenceOptionId, ClientFlags.OptionId>
+        {
+            { PreferenceOptionId.EnableFIPS, ClientFlags.OptionId.EnableFIPS },
+            { PreferenceOptionId.ShowSolidColorBackground, ClientFlags.OptionId.ShowSolidColorBackground },
+            { PreferenceOptionId.AllowOptimize3G, ClientFlags.OptionId.AllowOptimize3G },
+            { PreferenceOptionId.EnableVideoCodecH265, ClientFlags.OptionId.EnableVideoCodecH265 },
+            { PreferenceOptionId.PerformanceOptFps, ClientFlags.OptionId.PerformanceOptFPS },
+            { PreferenceOptionId.PerformanceProfile, ClientFlags.OptionId.PerformanceProfile },
+            { PreferenceOptionId.PerformanceOptAASwMode, ClientFlags.OptionId.PerformanceOptionAASwMode },
+            { PreferenceOptionId.PerformanceOptAASwModeSos, ClientFlags.OptionId.PerformanceOptionAASwModeSos },
+        };
+
         public int SaveOption(PreferenceOptionId id, object value)
         {
+            if (ClientFlagsObj != null && ClientFlagsOptions.TryGetValue(id, out ClientFlags.OptionId flagId))
+            {
+                ClientFlagsObj.SaveOption(flagId);
+                return (int)Result.SUCCESS;
+            }
             Set(id.ToString(), value);
             return Persist(id.ToString());
         }
