@@ -9,13 +9,14 @@ namespace common.ClipboardHelper
 {
     /// <summary>
     /// Clipboard formats the home process hands to the sessions: text (CSTR), UTF-8 text, and a
-    /// file list (CPDH). The numbers the streamer uses are not in the tree: this build's own.
+    /// file list (CPDH). CSTR and CPDH are the types a session's RemoteTask.ClipboardSync takes,
+    /// 13 (text) and 15 (file list); UTF8 is only noted locally, its number this build's own.
     /// </summary>
     public enum eClipboardFormat : uint
     {
-        CSTR = 1,
+        CSTR = 13,
         UTF8 = 2,
-        CPDH = 3,
+        CPDH = 15,
     }
 
     /// <summary>
