@@ -175,6 +175,8 @@ namespace solmetix.Flows
                 {
                     if (_sessionCtrl.IsRemoteOpAlive(REMOTEOP_TYPE.CLIPBOARD2_OP))
                     {
+                        // the local clipboard has changed: clipboard2 sends it
+                        ClipboardChanged();
                         return;
                     }
                 }
