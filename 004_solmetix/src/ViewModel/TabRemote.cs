@@ -3084,6 +3084,9 @@ namespace solmetix.ViewModel
                     RemoteUsbAttachList.GroupDescriptions.Add(new PropertyGroupDescription("SrsName"));
                     RemoteUsbAttachList.SortDescriptions.Clear();
                     RemoteUsbAttachList.SortDescriptions.Add(new SortDescription("SrsName", ListSortDirection.Descending));
+                    // the USB panel's lists have read them before they were set
+                    OnPropertyChanged(nameof(RemoteUsbLocalList));
+                    OnPropertyChanged(nameof(RemoteUsbAttachList));
                 }
             }));
         }
