@@ -30,6 +30,13 @@ namespace solmetix.PageControls
                 tabRemote.SearchNextRequested = SearchNext;
                 tabRemote.OnRefreshSQI = () => ImageSqi.Visibility = tabRemote.SQIVisibility;
                 tabRemote.OnRenderSizeRetrieval = () => Dispatcher.Invoke(() => new System.Drawing.Size((int)Plane.ActualWidth, (int)Plane.ActualHeight));
+                // zoom in, out, to fit and to original, and a new remote resolution: the plane sizes
+                // the picture (scale 0 fits it)
+                tabRemote.ZoomOptionChanged = () => Dispatcher.Invoke(() =>
+                {
+                    Plane.SetVideoResolution(tabRemote.Resolution.Width, tabRemote.Resolution.Height);
+                    Plane.Scale(tabRemote.IsZoomToFitChecked() ? 0 : tabRemote.CurrentZoomPercentage / 100);
+                });
             }
         }
 
