@@ -346,6 +346,12 @@ namespace solmetix.PageControls {
 
         // popup vgroup menu
         private void ListViewItem_MouseRightButtonUp(object sender, MouseButtonEventArgs args) {
+            // A group row's other cells open the group's menu, as its name cell does: a group has no
+            // connect menu.
+            if (sender is Border groupCell && groupCell.DataContext is StreamerGroup) {
+                GroupItem_MouseRightButtonUp(sender, args);
+                return;
+            }
             if (sender is Border border) {
                 if (border.DataContext is StreamerDetails sd) {
                     // Clearing the last-left id before the menu is rebuilt means a right-click
