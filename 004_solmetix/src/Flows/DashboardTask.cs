@@ -823,6 +823,9 @@ namespace solmetix.Flows
                         TabHome tab;
                         Tabs.FindFirst(out tab);
                         tab?.OnTeamList?.Invoke(teamList);
+                        // this version's reader: the options' team combo (OptionAccount)
+                        if (teamList?.Result == 20200)
+                            UpdateOptionConfigTeamList(teamList);
                     });
 
                     break;
@@ -925,6 +928,8 @@ namespace solmetix.Flows
             }
 
             RequestToSetMenusOnTabWin(tabHome.UIKey);
+            // The home page's first data: the preference, the computer list, the notifications.
+            InitializeHomePage();
         }
 
         public void OnPageDataBinding(ITabBase tabBase)
