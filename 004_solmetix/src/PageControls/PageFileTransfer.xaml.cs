@@ -402,7 +402,7 @@ namespace solmetix.PageControls
         }
         private void MenuItem_MouseEnter(object sender, MouseEventArgs args)
         {
-            var ci = sender as ContentControl;
+            var ci = sender as Control;
             IconItem iconItem = ci.Template.FindName("iconItem", ci) as IconItem;
             // Clears the highlight left on the previously hovered icon when the pointer moves onto
             // another one.
@@ -414,7 +414,7 @@ namespace solmetix.PageControls
         }
         private void MenuItem_MouseLeave(object sender, MouseEventArgs args)
         {
-            var ci = sender as ContentControl;
+            var ci = sender as Control;
             IconItem iconItem = ci.Template.FindName("iconItem", ci) as IconItem;
             if (iconItem != null)
             {
