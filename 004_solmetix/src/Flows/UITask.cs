@@ -1259,6 +1259,25 @@ namespace solmetix.Flows
 
             var resp = jsonNode.ToJsonString();
             InternalSocket?.Send(resp, socketId);
+
+            // The window selected the new tab and sent its handle before the tab's process knew
+            // the key, which drops such events: send them again now that it knows it.
+            if (nResult != 0)
+                return;
+            await AsyncHelper.RunInUIThread(() =>
+            {
+                foreach (WindowBase win in WindowBase.OpenWindows)
+                {
+                    ViewModelMain vmm = win.DataContext as ViewModelMain;
+                    ITabBase tab = vmm?.ItemCollection.FirstOrDefault(t => t.UIKey == sUIKey);
+                    if (tab != null)
+                    {
+                        vmm.SendTabWinEvent(tab, WinState.TabHwndChanged);
+                        if (vmm.SelectedTab == tab)
+                            vmm.SendTabWinEvent(tab, WinState.Selected);
+                    }
+                }
+            });
         }
 
         private async Task HandlePlayVideo(JsonNode jNode, int socketId = 0)
