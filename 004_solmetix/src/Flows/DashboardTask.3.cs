@@ -398,7 +398,7 @@ namespace solmetix.Flows
             {
                 if (!IsInSessionFlagOn(InSessionStatusFlag.SessionHasBeenEstablishedSuccessfully))
                 {
-                    string account = tl.AuthMethod == (int)UILoginMode.SSO ? tl.SsoAccount : tl.UserAccount;
+                    string account = tl.AuthMethod == (int)CloudAuthMethod.SSO ? tl.SsoAccount : tl.UserAccount;
                     AsyncHelper.RunInUIThread(() =>
                     {
                         tl.OnFillInfo?.Invoke(account, tl.Password, (CloudAuthMethod)tl.AuthMethod);
