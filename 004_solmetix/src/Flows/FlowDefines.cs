@@ -244,11 +244,15 @@ namespace solmetix.Flows
         public const uint ALLOW_USER_TO_ENABLE_PROMO = 45;
     }
 
+    /// <summary>
+    /// The API handler's AuthMethod. An SSO login sets 2 and keeps it through its two-step
+    /// verification, which verifies with the SSO account and the X-Auth token.
+    /// </summary>
     public enum AuthMethodType
     {
         Password = 1,
         SSO = 2,
-        SSO_2FA = 3,
+        SSO_2FA = SSO,
     }
 
     public enum BE_Pre_Connect_Response
