@@ -607,6 +607,10 @@ namespace solmetix.Flows
                         // For ComputerList, the page is created on the UI thread without awaiting.
                         // The Sos branch below creates its window directly instead.
                         _ = AsyncHelper.RunInUIThread(async () => await CreateComputerListPage(), 0, System.Windows.Threading.DispatcherPriority.Input).ConfigureAwaitFalse();
+                        // A page kept from the last login only has its window restored, with no
+                        // first show: set it up as that does (the menus, the list).
+                        if (Tabs.HasComputerListTab())
+                            OnHomeTabReady();
                         break;
                     case HomePageType.Sos:
                     case HomePageType.SosPlusComputerList:
