@@ -1,4 +1,6 @@
+using System.Text.Json.Nodes;
 using solmetix.Iris;
+using solmetix.ViewModel;
 using Xunit;
 using static solmetix.Iris.PolicyUIControl;
 
@@ -37,6 +39,20 @@ namespace solmetix.Tests
             var copy = new PolicyUIControl(policy.ToJsonString());
             Assert.Equal(AccessSrsNotesDef.ReadWrite, copy.AccessComputerNotes);
             Assert.False(copy.ShowPremiumToolBubble);
+        }
+
+        // The account menu's items as DashboardTask.ConstructAccountMenuJson writes them, read as
+        // the hub reads the home process's request (UITask.HandleAccountMenuItems).
+        [Fact]
+        public void JsonMenuItem_OfTheAccountMenu_TicksTheLoggedInAccount()
+        {
+            var current = new JsonObject { ["description"] = "a@b.c", ["action"] = "SwitchAccount``a@b.c" };
+            current["checked"] = 1;
+            var other = new JsonObject { ["description"] = "d@e.f", ["action"] = "SwitchAccount``d@e.f" };
+            var items = JsonNode.Parse(new JsonArray(current, other).ToJsonString()).AsArray();
+
+            Assert.True(new JsonMenuItem(items[0]).Checked);
+            Assert.False(new JsonMenuItem(items[1]).Checked);
         }
     }
 }

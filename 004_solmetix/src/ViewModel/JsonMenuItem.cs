@@ -22,7 +22,8 @@ namespace solmetix.ViewModel
         public string Icon => _jsonNode?["icon"]?.GetValue<string>();
         /// <summary>An icon-only item (no text).</summary>
         public bool PureIcon => GetBooleanValue(_jsonNode?["pure_icon"], false);
-        public bool Checked => GetBooleanValue(_jsonNode?["checked"], false);
+        /// <summary>The background task marks a checked item with the number 1.</summary>
+        public bool Checked => GetInt64Value(_jsonNode?["checked"]) != 0;
         public List<JsonMenuItem> Submenus =>
             (_jsonNode?["submenu"] as JsonArray)?.Select(n => new JsonMenuItem(n)).ToList() ?? new List<JsonMenuItem>();
     }
