@@ -403,6 +403,8 @@ namespace solmetix.PageControls
         {
             var menuItem = (MenuItem)sender;
             var cb = (ComboBox)menuItem.Parent.GetValue(ContextMenu.PlacementTargetProperty);
+            // The chosen role is the combo's item of the same place, which SaveConnectAsAdmin stores.
+            cb.SelectedIndex = ((ContextMenu)menuItem.Parent).Items.IndexOf(menuItem);
             var content = (TextBlock)cb.Template.FindName("ConnTypeTextBlock", cb);
             if (content != null)
             {
