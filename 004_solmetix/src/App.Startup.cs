@@ -74,12 +74,16 @@ namespace solmetix
                     SessionTask, IsStandAloneWindow);
                 if (!string.IsNullOrEmpty(DisplayName))
                     MainWindow.Title = DisplayName;
+                MainWindow.Closed += (s, e) => IsMainWindowClosed = true;
             }
             await SessionTask.Run();
             // Then it asks the home process (through the hub) what to connect to.
             if (SessionTask is RemoteTask || SessionTask is CommonSessionTask)
             {
                 SessionTask.Request4ConnectInfo();
+                // It then runs its timers until its window closes, and the process ends.
+                await SessionTask.RunSessionLoop();
+                Shutdown();
             }
         }
 

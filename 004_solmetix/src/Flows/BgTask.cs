@@ -139,6 +139,21 @@ namespace solmetix.Flows
         }
 
         /// <summary>
+        /// A session process's loop, as the home process's (DashboardTask.oper): the task runs and
+        /// its timers tick once a second until its window is closed or its link to the hub is gone.
+        /// </summary>
+        public async Task RunSessionLoop()
+        {
+            IsRunning = true;
+            while (CurrentApp != null && !CurrentApp.IsMainWindowClosed && IsConnected)
+            {
+                await Task.Delay(1000);
+                HandleTimer();
+            }
+            IsRunning = false;
+        }
+
+        /// <summary>
         /// Only processed when this task is the client and the message carries a "Result" key;
         /// messages without "Result" are logged and dropped. SocketId is overwritten on every call,
         /// so later requests go back to the socket that spoke last.
