@@ -655,6 +655,9 @@ namespace solmetix.Flows
             env.NewWindowForSession = CurrentApp.NewWindowForSession;
 
             _sessionCtrl = new SessionCtrl(_sessionDataModel.BaseSetting.SrsUUID, env, this);
+            // The players of the session's video, its decoders and its recording.
+            _mediaManager = new MediaManager(this);
+            _mediaManager.AssignSessionCtrl(_sessionCtrl);
             _sessionCtrl.ConnectServer();
         }
 
