@@ -38,13 +38,15 @@ namespace solmetix.Sessions.Info
     public partial class MultiMonitorInfo : JsonInfoExt
     {
         /// <summary>
-        /// Display ids that stand for no monitor or for a layout of all of them.
+        /// Display ids that stand for no monitor or for a layout of all of them: a tab's DisplayId
+        /// starts at 0xFFFFFFF0 (no display yet), and all monitors are 0xFFFFFFFF in one window and
+        /// 0xFFFFFFFE in their own windows (iSrsConst's RDP modes).
         /// </summary>
         public enum Reserved : uint
         {
-            ALL_MONITOR_CONFINED_TO_ONE_WINDOW = 0xFFFFFFFD,
+            ALL_MONITOR_CONFINED_TO_ONE_WINDOW = 0xFFFFFFFF,
             ALL_MONITOR_WINDOWS = 0xFFFFFFFE,
-            NONE_DID = 0xFFFFFFFF,
+            NONE_DID = 0xFFFFFFF0,
         }
 
         /// <summary>
