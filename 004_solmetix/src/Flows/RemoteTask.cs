@@ -108,6 +108,7 @@ namespace solmetix.Flows
 
         public RemoteTask(App app = null) : base(app)
         {
+            SessionType = SessionTypeDefs.Remote;
             _ipcHandler = new IPCHandler(IPC_ROLE.SRC_SESSION, this);
             _srcV3Socket = new ClipboardSocket(BidirectionalSocket.RoleType.Client);
             _v3RemoteUsbSocket = new RemoteUsbSocket(TCP_CONN_TYPE.SRCV4_REMOTEUSB, BidirectionalSocket.RoleType.Client);
