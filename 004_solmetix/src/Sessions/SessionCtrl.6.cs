@@ -105,12 +105,64 @@ namespace solmetix.Sessions
 
             _state = SESSION_STATE.STATE_HANDSHAKE;
             _listener?.OnUpdateSessionState(_state);
-            if ((err = SendAuthCheck()) != ERROR_RESULT.ERROR_SUCCESS || _threadStop != 0)
+            if ((err = await SendAuthCheckWithRetry()) != ERROR_RESULT.ERROR_SUCCESS || _threadStop != 0)
                 return err;
 
             _state = SESSION_STATE.STATE_CONNECT;
             _listener?.OnUpdateSessionState(_state);
             return StartConnect();
+        }
+
+        /// <summary>
+        /// Sends the auth. While the streamer rejects it for a code or a logon that can be given
+        /// (IsAuthRetry), asks the session for what ParseAuthAck's reason names, puts the answer into
+        /// the credential the auth carries and sends the auth again; the first ask, before any was
+        /// sent, shows no error, so a saved code or logon can answer it. The user's cancel, or an
+        /// answer that gives nothing new (the streamer would reject it again), ends the connect;
+        /// the other reasons (waiting, 15 and 16) end it as before.
+        /// </summary>
+        private async Task<ERROR_RESULT> SendAuthCheckWithRetry()
+        {
+            ERROR_RESULT err;
+            while ((err = SendAuthCheck()) != ERROR_RESULT.ERROR_SUCCESS && _threadStop == 0 && IsAuthRetry(_envData.AuthAckRetryType))
+            {
+                byte reason = _envData.AuthAckRetryType;
+                _envData.AuthAckRetryType = 0;
+                SessionEnvData.Credential credential = _envData._Credential;
+                string sent;
+                bool cancelled;
+                switch (reason)
+                {
+                    case 1 when err == ERROR_RESULT.ERROR_REQPWD_WRONG_PWD: // REJECT: the security code
+                        sent = credential.SCode;
+                        (cancelled, credential.SCode, _) = await _listener.OnRequestSecurityCodeAsync(_envData.SrsDevType, _envData.apiSrsInfo?.Name, sent.Length > 0 ? reason : 0);
+                        cancelled |= credential.SCode == sent;
+                        break;
+                    case 13: // WRONG_PSC
+                        sent = credential.PersonalCode;
+                        (cancelled, credential.PersonalCode) = await _listener.OnRequestPersonalCodeAsync(_envData.SrsDevType, _envData.apiSrsInfo?.Name, sent.Length > 0 ? reason : 0);
+                        cancelled |= credential.PersonalCode == sent;
+                        break;
+                    case 12: // WRONG_OSC
+                    case 17: // WRONG_ELEVATION_OSC
+                    case 18: // WRONG_ELEVATION_OSC_DISPLAY_NAME
+                    case 20: // NULL_PWD
+                        OSCredential osc = credential.OSCredential;
+                        sent = osc.Account;
+                        string sentPassword = osc.Password;
+                        osc.OS = _envData.SrsDevType;
+                        osc.ComputerName = _envData.apiSrsInfo?.Name ?? "";
+                        osc.ErrorType = (sent.Length > 0 || sentPassword.Length > 0) ? reason : 0;
+                        (cancelled, credential.OSCredential) = await _listener.OnRequestOSCredentialAsync(osc);
+                        cancelled |= credential.OSCredential.Account == sent && credential.OSCredential.Password == sentPassword;
+                        break;
+                    default:
+                        return err;
+                }
+                if (cancelled)
+                    return ERROR_RESULT.ERROR_REQPWD_ABORT;
+            }
+            return err;
         }
 
         private void ReleaseSocket()
