@@ -1095,6 +1095,19 @@ namespace solmetix.Flows
 					}
 					break;
 				}
+				case "DeviceRedirectionAttach":
+				case "DeviceRedirectionDetach":
+				{
+					// The USB panel's picked device; the streamer's answer moves it to the other
+					// list (RemoteUsbRedirectChange).
+					bool detach = cmd == "DeviceRedirectionDetach";
+					DeviceItem deviceItem = tabRemote?.GetRemoteUsbSelectItem(detach ? this.RemoteDevices : this.LocalDevices);
+					if (deviceItem != null)
+					{
+						await this.SendRemoteUsbAttach(deviceItem.HardwareId, detach);
+					}
+					break;
+				}
 				case "ShowChatPopup":
 				{
 					if (tabRemote?.ChatMenu?.IsOpened ?? false)
