@@ -40,6 +40,18 @@ namespace solmetix.PageControls
             }
         }
 
+        /// <summary>
+        /// Zoom to fit scales the remote picture to the plane's size.
+        /// </summary>
+        private void Plane_SizeChanged(object sender, SizeChangedEventArgs args)
+        {
+            if (DataContext is TabRemote tabRemote)
+            {
+                tabRemote.VideoWndWidth = args.NewSize.Width;
+                tabRemote.VideoWndHeight = args.NewSize.Height;
+            }
+        }
+
         private void ButtonArText_Click(object sender, RoutedEventArgs args)
         {
             _dataContext?.CommandAction.Execute(CommandActions.SosArTextSend);
