@@ -482,6 +482,12 @@ namespace solmetix.Flows
                 return;
             }
 
+            // An SSH computer's files go over SFTP.
+            if (_sessionDataModel.BaseSetting.BeSrsType == BackendSrsType.SSH)
+            {
+                SessionType = Iris.SessionTypeDefs.SFTP;
+            }
+
             string multiSessionType = GetMultiSessionType(SessionType);
 
             // SFTP uses a dedicated SSH session control and always forces a relay connection.
