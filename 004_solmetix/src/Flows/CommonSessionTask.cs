@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text.Json.Nodes;
 using System.Threading.Tasks;
+using System.Windows;
 using solmetix.Communication;
 using solmetix.Iris;
 using solmetix.Log;
@@ -130,10 +131,11 @@ namespace solmetix.Flows
             }
         }
 
-        protected virtual Task<(bool, OSCredential)> RequestOSCredentialAsync(OSCredential credential)
+        protected virtual async Task<(bool, OSCredential)> RequestOSCredentialAsync(OSCredential credential)
         {
-            // No prompt here: the caller goes on with the credential it has.
-            return Task.FromResult((false, credential));
+            // The logon dialog of the session's window, on the UI thread (the auth retry asks from
+            // the connection's).
+            return await Application.Current.Dispatcher.Invoke(() => ShowOSCAsync(credential));
         }
 
         #region IDataBindingNotification
