@@ -116,7 +116,7 @@ namespace solmetix.Flows
         }
 
         /// <summary>
-        /// The commands every session page has: close the tab, or end the session.
+        /// The commands every session page has: close the tab, end the session, or show its alert.
         /// </summary>
         protected virtual void ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
         {
@@ -127,6 +127,14 @@ namespace solmetix.Flows
                     break;
                 case "CloseTab":
                     RequestUIClose(info.ViewModel.UIKey);
+                    break;
+                case "ShowMessage":
+                    // A page's alert (TabFileTransfer.ShowMessage), shown as RemoteTask shows it.
+                    if (info.ViewModel is IUIAlert alert)
+                    {
+                        ShowModalMessageBox(alert.AlertCaption, alert.AlertMessage, alert.AlertMsgBoxType, null, info.ViewModel);
+                        alert.AlertMessage = "";
+                    }
                     break;
             }
         }
