@@ -52,7 +52,8 @@ namespace solmetix.Sessions
             if (_sessionCtrl.ProtocolWrapper == null)
                 return;
 
-            if (_listener != null && _listener.RequestOSCredential(ErrorCode, ErrorMsg, out OSCredential osc) && osc != null)
+            // the listener answers true for a cancel, false with the logon the user gave
+            if (_listener != null && !_listener.RequestOSCredential(ErrorCode, ErrorMsg, out OSCredential osc) && osc != null)
             {
                 _sessionCtrl.ProtocolWrapper.OSC = osc;
                 _sessionCtrl.DoLoginRequest(_sessionCtrl.ProtocolWrapper.PackAuthJson(0, 0));
