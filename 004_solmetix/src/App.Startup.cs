@@ -83,6 +83,9 @@ namespace solmetix
                 SessionTask.Request4ConnectInfo();
                 // It then runs its timers until its window closes, and the process ends.
                 await SessionTask.RunSessionLoop();
+                // Its session ends with it: DisconnectServer tells the streamer, then closes.
+                (SessionTask as RemoteTask)?.SessionControl?.DisconnectServer();
+                (SessionTask as CommonSessionTask)?.SessionControl?.DisconnectServer();
                 Shutdown();
             }
         }
