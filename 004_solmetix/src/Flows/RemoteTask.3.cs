@@ -155,10 +155,11 @@ namespace solmetix.Flows
                                 DetermineMonitorMenu(0xFFFFFFF0);
 
                                 // This waits for Tabs.ReadyToPopup, checking every 100 ms for up
-                                // to 2000 ms. The action it then runs is empty, so only the wait
-                                // itself has any effect.
+                                // to 2000 ms, then arranges the tabs for the active display, which
+                                // resumes the video that SwitchMonitor stopped.
                                 AsyncHelper.DoItIf(2000, 100, () => Tabs.ReadyToPopup, () =>
                                 {
+                                    ArrangeTMMUI(activeDisplayId, true);
                                 });
                             }
                             break;
