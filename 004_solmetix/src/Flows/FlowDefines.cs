@@ -16,7 +16,7 @@ namespace solmetix.Flows
         UpdateAccessToken = 17,     // TimerId.UpdateAccessToken
         DoVerify = 18,              // TimerId.DoVerify
         APIHandlerHB = 30,
-        KVPLogger = 31,
+        KVPLogger = 6,              // TimerId.StartVideoPerformanceLog
     }
 
     public enum SessionTimerType
