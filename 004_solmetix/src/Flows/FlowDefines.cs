@@ -41,20 +41,21 @@ namespace solmetix.Flows
     }
 
     /// <summary>
-    /// Bits of the backend's aggregate session permission (ClientFlags.AggregatePermissionObj).
+    /// Bits of the backend's aggregate session permission (ClientFlags.AggregatePermissionObj), on
+    /// SRC_AGGREGATE_SESSION_PERMISSION's numbers.
     /// </summary>
     public static class AggregatePermission
     {
-        public const uint ClipboardSyncUp = 16;
-        public const uint ClipboardSyncDw = 17;
-        public const uint RelayRecording = 18;
+        public const uint ClipboardSyncUp = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM;
+        public const uint ClipboardSyncDw = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_DOWNSTREAM;
+        public const uint RelayRecording = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.RELAY_RECORDING;
     }
 
     public static class AggregatePermissionFlags
     {
-        public const uint CopyClipboardToRemote = 19;
-        public const uint CopyPasteRemoteToClient = 20;
-        public const uint ClipboardCustomer = 21;
+        public const uint CopyClipboardToRemote = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM;
+        public const uint CopyPasteRemoteToClient = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_DOWNSTREAM;
+        public const uint ClipboardCustomer = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE;
         public const uint FilePullClientDirectionDisable = 22;
         public const uint FileQueueTransferDisable = 23;
     }
