@@ -96,7 +96,8 @@ namespace solmetix.Flows
 
     /// <summary>
     /// Replies the home process reads: a template shown (the reply to Request_UITemplate), the
-    /// number of session clients; and the results of its own commands.
+    /// number of session clients; and the results of its own commands: the cloud's OK, or 0 where a
+    /// command had no answer of the cloud to give.
     /// </summary>
     public enum UIRespDefs
     {
@@ -104,8 +105,8 @@ namespace solmetix.Flows
         UI_RESP_CLIENT_COUNT_IN_ALL_SESSIONS = RequestType.ClientCount,
 
         UI_RESP_EXECUTE_CMD_FAILED = -1,
-        UI_RESP_EXECUTE_CMD_SUCCEEDED = 0,
-        UI_RESP_EXECUTE_CMD_NOBODYHOME = 1,
+        UI_RESP_EXECUTE_CMD_SUCCEEDED = ServerResponseCode.BE_SUCCESS,
+        UI_RESP_EXECUTE_CMD_NOBODYHOME = 0,
     }
 
     [Flags]
