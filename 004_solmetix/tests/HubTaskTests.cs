@@ -86,6 +86,9 @@ namespace solmetix.Tests
             }
         }
 
+        // The hub's window events of a tab (Selected, the tab window's handle) reach a session
+        // process this way; its handler, CommonSessionTask.OnReceiveRaw, is a BgTask's and doesn't
+        // load here, so the test of a file transfer or chat tab's selection stops at this dispatch.
         [Fact]
         public async Task AFrameThatIsNoJsonGoesToTheRawHandler()
         {
