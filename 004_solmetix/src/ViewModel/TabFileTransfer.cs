@@ -1339,13 +1339,13 @@ namespace solmetix.ViewModel
                     return (3, true);
                 }
                 var text = string.Format(Resources.IDS_FILEMGR_MSG_OVERWRITE, label);
-                // The Yes-to-All choices appear only when more selected items follow. For the last
-                // item a plain OK/Cancel is offered.
-                var flag = (remainingFileCount > 0) ? (ModalMsgBoxType.YesNoYesAllCancel) : (ModalMsgBoxType.OKCancel);
+                // The window's overwrite box: its apply-to-all checkbox appears only when more
+                // selected items follow. For the last item Overwrite/Skip alone is offered.
+                var flag = (remainingFileCount > 0) ? (ModalMsgBoxType.OverwriteRequest) : (ModalMsgBoxType.OverwriteRequestWithoutApplyAll);
                 var fileOverriteResult = await this.ShowFileExistingMessageAsync(text, Resources.IDS_FILEMGR_TITLE, flag);
                 hasAppliedAll2 = fileOverriteResult.Item2;
                 // Overwrite counts only when the dialog returns exactly "FileOverwritten". Any
-                // other answer, including No, declines this item.
+                // other answer, including Skip, declines this item.
                 if (fileOverriteResult.Item1 == "FileOverwritten")
                 {
                     result = 2;
