@@ -116,7 +116,8 @@ namespace solmetix.Flows
         }
 
         /// <summary>
-        /// The commands every session page has: close the tab, end the session, or show its alert.
+        /// The commands every session page has: close the tab, end the session, start it again from
+        /// the closed page's Reconnect, or show its alert.
         /// </summary>
         protected virtual void ExecuteCommandAction(string cmd, TabInfo info, JsonNode jNode)
         {
@@ -124,6 +125,10 @@ namespace solmetix.Flows
             {
                 case "ToolbarDisConn":
                     SessionControl?.DisconnectServer();
+                    break;
+                case "Reconnect":
+                    // The toolbar's disconnect item once the page closed (SwitchUIMode4OffSession).
+                    StartSession(false);
                     break;
                 case "CloseTab":
                     RequestUIClose(info.ViewModel.UIKey);
