@@ -56,8 +56,8 @@ namespace solmetix.Flows
         public const uint CopyClipboardToRemote = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_UPSTREAM;
         public const uint CopyPasteRemoteToClient = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE_DOWNSTREAM;
         public const uint ClipboardCustomer = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.COPY_PASTE;
-        public const uint FilePullClientDirectionDisable = 22;
-        public const uint FileQueueTransferDisable = 23;
+        public const uint FilePullClientDirectionDisable = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.FILE_TRANSFER_DOWNSTREAM;
+        public const uint FileQueueTransferDisable = (uint)Sessions.SRC_AGGREGATE_SESSION_PERMISSION.FILE_TRANSFER_UPSTREAM;
     }
 
     /// <summary>
