@@ -83,6 +83,8 @@ namespace solmetix
                 SessionTask.Request4ConnectInfo();
                 // It then runs its timers until its window closes, and the process ends.
                 await SessionTask.RunSessionLoop();
+                // A voice call is hung up first, as the toolbar does, so its duration thread ends.
+                (SessionTask as RemoteTask)?.ExecuteCommandAction(new TabInfo(), "VoiceCallStop");
                 // Its session ends with it: DisconnectServer tells the streamer, then closes.
                 (SessionTask as RemoteTask)?.SessionControl?.DisconnectServer();
                 (SessionTask as CommonSessionTask)?.SessionControl?.DisconnectServer();
