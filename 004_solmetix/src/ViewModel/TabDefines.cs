@@ -80,8 +80,8 @@ namespace solmetix.ViewModel
     /// Container is the top bit, added to the id of a window whose container has no main view model
     /// yet, and the hub makes a TabContainer for any id that carries it. OptionConfig 6 and Home 8
     /// are the numbers UITask reads; the others are this build's own. The computer list is the
-    /// home page: its id is Home's, the one the hub echoes in its show reply and DashboardTask takes
-    /// as the home tab's first show.
+    /// home page: its id is Home's, and the SOS page's, the home page in SOS mode, is HomeOrg's: the
+    /// ids the hub echoes in its show reply and DashboardTask takes as the home tab's first show.
     /// </summary>
     public enum UITemplate : int
     {
@@ -94,7 +94,7 @@ namespace solmetix.ViewModel
         OptionConfig = 6,
         PerformanceStatus = 7,
         Home = 8,
-        HomeOrg = 9,
+        HomeOrg = Sos,
         Sos = 10,
         ServiceDesk = 11,
         WebView = 12,
