@@ -1292,7 +1292,8 @@ namespace solmetix.ViewModel
         /// Returns (code, appliedAll). Code 1 means the item is absent, the label is empty, or the
         /// destination is a remote folder that is not the one being viewed, so nothing is checked.
         /// Code 2 means overwrite was confirmed, 0 means declined, and 3 means it exists and the
-        /// overwrite box's apply-to-all was already ticked. The second value is the checkbox state from the prompt.
+        /// overwrite box's apply-to-all was already ticked. The second value is the checkbox state
+        /// from the prompt.
         /// </summary>
         private async Task<(int, bool)> VerifyDestFileExists(FMViewType type, string label, string destFolder, bool hasAppliedAll, int remainingFileCount = 0)
         {
