@@ -634,6 +634,9 @@ namespace solmetix.Flows
                                 RestoreWindowPos(winKey);
                             }
                         }
+                        // A page kept from the last login is set up as the computer list's is.
+                        else
+                            OnHomeTabReady();
                         break;
                     default:
                         break;
