@@ -7,6 +7,7 @@ Module GlobalFunctions
             Process.Start(commandLine)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub
@@ -25,6 +26,7 @@ Module GlobalFunctions
             Directory.CreateDirectory(TheFolder)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub
@@ -39,8 +41,8 @@ Module GlobalFunctions
     End Sub
 
     ''' <summary>
-    ''' Any exception ends the loop, so files after the first failed copy are skipped without
-    ''' notice.
+    ''' Any exception ends the loop, so files after the first failed copy are skipped, and a
+    ''' message is shown.
     ''' </summary>
     Sub CopyFilesWithWildCard(ByVal fromFolder As String,
                               ByVal toFolder As String,
@@ -54,6 +56,7 @@ Module GlobalFunctions
                           Path.Combine(toFolder, filename), True)
             Next
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub
@@ -77,6 +80,7 @@ Module GlobalFunctions
             File.Copy(fromCopy, toCopy, True)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub
@@ -92,6 +96,7 @@ Module GlobalFunctions
             File.Copy(fromCopy, toCopy, True)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub
@@ -120,6 +125,7 @@ Module GlobalFunctions
                                            Path.Combine(toFolder, filename), True)
             Next
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub

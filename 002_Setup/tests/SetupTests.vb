@@ -131,12 +131,22 @@ Public Class SetupTests
     Public Sub AMissingFileIsSkippedAndTheRestIsInstalled()
         File.Delete(Path.Combine(Source, "Tool.exe"))
         Dim prog = Path.Combine(Root, "secondary")
-        Using f As New frmSetupRemote
+        ' The failed copy is told in a message box, which the timer answers.
+        Dim boxes As Integer = 0
+        Using f As New frmSetupRemote, answer As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler answer.Tick, Sub()
+                                        For Each box In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(b) b IsNot f).ToList()
+                                            box.Close()
+                                            boxes += 1
+                                        Next
+                                    End Sub
+            answer.Start()
             f.Show()
             f.user.Text = "88"
             f.programdirectory.Text = prog
             RunSetup(f)
         End Using
+        Assert.Equal(1, boxes)
         Assert.False(File.Exists(Path.Combine(prog, "Tool.exe")))
         Assert.True(File.Exists(Path.Combine(prog, "bzremote.cfg")))
         AssertInstalled(prog, "RAS Secondary Tool", "LORVIROTabs.dll", "SelronoSOS.exe", "nvClient.exe")
