@@ -275,8 +275,7 @@ Module GlobalFunctions
 
         If Not Directory.Exists(TheFolder) Then
 
-            ' New String(0) {} has one element that is Nothing, so callers must allow for it.
-            Return New String(0) {}
+            Return New String() {}
 
         End If
 

@@ -149,7 +149,9 @@ Module GlobalFunctions
                     ' Only files are moved. Source folders remain, emptied.
                     Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(fsInfo.FullName, destName, True)
                 Else
-                    MoveFolderWithSubfolders(fsInfo.FullName, destName)
+                    If Not MoveFolderWithSubfolders(fsInfo.FullName, destName) Then
+                        Return False
+                    End If
                 End If
             Next
         Catch ex As Exception
@@ -316,7 +318,7 @@ Module GlobalFunctions
             Next
             Return fileList.ToArray
         Else
-            Return New String(0) {}
+            Return New String() {}
         End If
     End Function
 
@@ -324,8 +326,10 @@ Module GlobalFunctions
         Dim isLocked As Boolean = False
         Try
             ' Only an IOException counts as locked. Other exceptions are not caught here.
-            Dim fs As FileStream = File.Open(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
+            Dim fs As FileStream = File.Open(filename, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             fs.Close()
+        Catch ex As FileNotFoundException
+            isLocked = False
         Catch ex As IOException
             isLocked = True
         End Try
