@@ -28,10 +28,13 @@ Public Class SSFavFolders
 
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
 
-        Dim fbd As New FolderBrowserDialog
-        Dim result As DialogResult = fbd.ShowDialog()
-        Dim strSelectedFolders As String = fbd.SelectedPath
-        listBox1.Items.Add(strSelectedFolders)
+        Using fbd As New FolderBrowserDialog
+            Dim result As DialogResult = fbd.ShowDialog()
+            If result = DialogResult.OK Then
+                Dim strSelectedFolders As String = fbd.SelectedPath
+                listBox1.Items.Add(strSelectedFolders)
+            End If
+        End Using
     End Sub
 
     Private Sub btnRemove_Click(sender As Object, e As EventArgs) Handles btnRemove.Click
@@ -58,7 +61,7 @@ Public Class SSFavFolders
             mainFormClient.SSInitialize()
             Close()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
