@@ -319,7 +319,7 @@ Module SSModule
                 If Not selectedFolder.Attributes.HasFlag(FileAttributes.System) AndAlso Not selectedFolder.Attributes.HasFlag(FileAttributes.Hidden) Then
 
                     Dim fils() = GetFileInfos(selectedFolder, strFileExtensions, SearchOption.AllDirectories)
-                    For Each fil In fils
+                    For Each fil In If(fils, New FileInfo() {})
                         ' Folder items are keyed by full path, but single files are keyed by
                         ' display name. A file queued on its own is therefore not seen as a
                         ' duplicate when its folder is added.
