@@ -57,10 +57,6 @@ Partial Friend Class mainFormClient
 
     Private Sub mainFormClient_Load(eventSender As Object, eventArgs As EventArgs) Handles MyBase.Load
 
-        If Not Directory.Exists(gDirectory) Then
-            AddMessage(Message10)
-        End If
-
         ' Only clremote.cfg keeps the remote-support controls. Any other config hides them and
         ' renames the window.
         If ConfigFileName = "clremote.cfg" Then
@@ -90,6 +86,10 @@ Partial Friend Class mainFormClient
 
         UpdateRAClient()
         statusBox.Text = "My Client ID is " & gUser & vbNewLine & "Double click to expand this text box" & vbNewLine
+
+        If Not Directory.Exists(gDirectory) Then
+            AddMessage(Message10)
+        End If
 
         SSInitialize()
 
