@@ -269,6 +269,10 @@ Partial Friend Class mainFormClient
             WriteFileLog("Sendonly 5")
 
             PutInfoTxt("clientinfo.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             WriteFileLog("Sendonly 6")
 

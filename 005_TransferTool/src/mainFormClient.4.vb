@@ -65,9 +65,15 @@ Partial Class mainFormClient
 
             ' We'll just copy the qbw files
             If gFilesToSend = "QBWs only" Then
-                CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.qbw")
+                If CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.qbw") = False Then
+                    AddMessage(Message12)
+                    Exit Sub
+                End If
             Else
-                CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.*")
+                If CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.*") = False Then
+                    AddMessage(Message12)
+                    Exit Sub
+                End If
             End If
             ' The local snapshot is marked read-only before the pull can overwrite the transfer
             ' folder.
@@ -305,6 +311,10 @@ Partial Class mainFormClient
 
             ' Begin copying files to the Firm
             DisplayMessage = Message4
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             WriteFileLog("SyncDirectory = " & gDirectory)
             WriteFileLog("PullDirectory = " & gDirectory)

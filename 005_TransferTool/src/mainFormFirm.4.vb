@@ -74,6 +74,10 @@ Partial Friend Class mainFormFirm
             DisplayMessage = Message4
 
             PutFirmInfoTxt("firminfo.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             WriteFileLog("FirmFROM 6")
 
@@ -337,6 +341,10 @@ Partial Friend Class mainFormFirm
                 WriteFileLog("FirmTO 4")
 
                 PutFirmInfoTxt("firminfo2.txt")
+                rsyncError = False
+                BadPasswordOrLogin = 0
+                TransferDisconnected = 0
+                VerifyClosed = 0
 
                 WriteFileLog("FirmTO 5")
 
@@ -508,6 +516,10 @@ Partial Friend Class mainFormFirm
             End If
 
             PutFirmInfoTxt("firminfo2.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             DisplayMessage = Message4
             WriteFileLog("SyncDirectory = " & gDirectory & "\" & gUser)
