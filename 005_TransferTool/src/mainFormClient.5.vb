@@ -30,6 +30,13 @@ Partial Class mainFormClient
         Return False
     End Function
 
+    Private Function FindSecureSendItem(ByVal itemText As String) As ListViewItem
+        For Each item As ListViewItem In lvSecureSend.Items
+            If String.Equals(item.Text, itemText, StringComparison.OrdinalIgnoreCase) Then Return item
+        Next
+        Return Nothing
+    End Function
+
     ''' <summary>
     ''' True if any file in gDirectory matching the wildcard has no copy in gDirectory\backup or is
     ''' newer than that copy. No matching files gives False; any error, such as a missing
@@ -70,8 +77,9 @@ Partial Class mainFormClient
 
             Dim objGovernance As New LORVIROLibrary.Governance
 
-            ' If login throws, objLogin and strToken keep their previous values. Callers decide
-            ' success by checking strToken afterwards.
+            ' If login throws, objLogin keeps its previous value and strToken stays empty. Callers
+            ' decide success by checking strToken afterwards.
+            strToken = ""
             objLogin = objGovernance.login(strUsername, strPassword, "client")
             strToken = objLogin.token
 
@@ -146,12 +154,13 @@ Partial Class mainFormClient
     End Sub
 
     Private Sub tv_BeforeExpand(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvAll.BeforeExpand, tvFavorites.BeforeExpand, tvMyDocuments.BeforeExpand
-        ' True when at least one drive on the machine is ready, not necessarily the drive being
-        ' expanded; False when none is.
-        Dim thereIsMedia As Boolean = DriveInfo.GetDrives().Where(Function(d) d.IsReady).Select(Function(d) d.IsReady).FirstOrDefault
+        ' True when the drive named by the node being expanded is ready; for a node without a
+        ' drive path, when at least one drive is ready.
+        Dim thereIsMedia As Boolean = DriveInfo.GetDrives().Where(Function(d) d.IsReady).Any(Function(d) Not e.Node.ImageKey.Contains(":\") OrElse e.Node.ImageKey.StartsWith(d.Name, StringComparison.OrdinalIgnoreCase))
 
         ' Normal expansion reads the folder from the node's Tag. Desktop and drive nodes reach the
-        ' branches below only when no drive is ready and the key is not an existing folder.
+        ' branches below only when their drive, or for Desktop every drive, is not ready and the key
+        ' is not an existing folder.
         If Not (e.Node.ImageKey = "Desktop" OrElse e.Node.ImageKey.Contains(":\")) OrElse thereIsMedia OrElse Directory.Exists(e.Node.ImageKey) Then
             ' Add subfolders to the node specified in the args
             e.Node.Nodes.Clear()
@@ -338,7 +347,7 @@ Partial Class mainFormClient
             For Each uploadFile As uploadFilesData In uploadFiles
                 ' The returned s3path is turned back to backslashes to find the list item by its
                 ' Text.
-                Dim item As ListViewItem = lvSecureSend.FindItemWithText(uploadFile.s3path.Replace("/", "\"))
+                Dim item As ListViewItem = FindSecureSendItem(uploadFile.s3path.Replace("/", "\"))
                 If GlobalFunctions.IsFileLocked(item.Tag.ToString) Then
                     MyMessageBox.ShowBox("Please close any open documents and try again")
                     sw.Close()
@@ -351,7 +360,7 @@ Partial Class mainFormClient
             swShort.WriteLine("Files sent:")
 
             For Each uploadFile As uploadFilesData In uploadFiles
-                Dim item As ListViewItem = lvSecureSend.FindItemWithText(uploadFile.s3path.Replace("/", "\"))
+                Dim item As ListViewItem = FindSecureSendItem(uploadFile.s3path.Replace("/", "\"))
                 ' A failed upload is only logged, and the item is still removed below, so it must
                 ' be queued again to retry.
                 Try
@@ -443,100 +452,108 @@ Partial Class mainFormClient
 
         Dim objDocuments As New LORVIROLibrary.Documents
 
-        '   Get Login credentials
-        SendLogin(gUser, password.Text)
+        Try
+            '   Get Login credentials
+            SendLogin(gUser, password.Text)
 
-        If strToken = "" Then
-            AddMessage(Message3)
-            sw.Close()
-            swShort.Close()
-        Else
-
-            ' Nothing is downloaded until the server reports the ID ready.
-            Dim IsReady As Boolean = objDocuments.SR_IsIDReady(strToken)
-
-            If IsReady = False Then
-                AddMessage("Data not ready")
-                sw.WriteLine("Data not ready")
+            If strToken = "" Then
+                AddMessage(Message3)
                 sw.Close()
                 swShort.Close()
-
             Else
-                '   Get files to be sent to Client Portal
-                Dim response As List(Of downloadFilesData) = objDocuments.SR_secureDownloadUrls(strToken, UniqueId)
 
-                If response.Count > 0 Then
-                    swShort.WriteLine("Files retrieved:")
-                    For Each downloadFile As downloadFilesData In response
-                        Try
-                            ' Entries with an empty s3file are skipped without writing any log
-                            ' line.
-                            If downloadFile.s3file <> "" Then
-                                ' Any segment that is two or more dots, such as ".." or "...",
-                                ' rejects the entry; a single "." passes. The IOException is
-                                ' caught below, so the file is logged and skipped and the rest
-                                ' continue.
-                                If HasParentSegment(downloadFile.s3path & "/" & downloadFile.s3file) Then
-                                    Throw New IOException("Invalid download path: " & downloadFile.s3path & downloadFile.s3file)
-                                End If
-                                ' Paths are joined without adding separators: SRFolder "C:\SR"
-                                ' with s3path "/Tax/" and s3file "a.pdf" gives "C:\SR\Tax\a.pdf".
-                                Dim strDestinationPath As String = SRFolder & downloadFile.s3path.Replace("/", "\")
-                                ' CreateDirectory does nothing if the folder already exists. The
-                                ' server copy is deleted only after download returns, so a
-                                ' download that throws leaves the file on the server.
-                                Directory.CreateDirectory(strDestinationPath)
-                                ' This function will download files one at a time from AWS as in v2
-                                objDocuments.download(downloadFile.s3url, strDestinationPath & downloadFile.s3file)
-                                '   Once downloaded, the file will be deleted from S3
-                                objDocuments.SR_deleteFile(strToken, UniqueId, downloadFile)
-                                AddMessage("Downloaded: " & strDestinationPath & downloadFile.s3file)
-                                sw.WriteLine("Downloaded: " & strDestinationPath & downloadFile.s3file)
-                                swShort.WriteLine(strDestinationPath & downloadFile.s3file)
-                                Refresh()
-                            End If
-                        Catch ex As Exception
-                            ' A failing file is logged, and the rest of the list continues.
-                            sw.WriteLine(ex)
-                        End Try
+                ' Nothing is downloaded until the server reports the ID ready.
+                Dim IsReady As Boolean = objDocuments.SR_IsIDReady(strToken)
 
-                    Next
-                    sw.WriteLine("")
+                If IsReady = False Then
+                    AddMessage("Data not ready")
+                    sw.WriteLine("Data not ready")
                     sw.Close()
-                    swShort.WriteLine("")
                     swShort.Close()
-                    ' Reloads the tree so the newly downloaded files appear.
-                    tvMyDocumentsLoad()
-
-                    AddMessage("Download(s) complete.")
-
-                    '   Tell SS to remove the Q because the files are successfully downloaded
-                    objDocuments.SR_DeleteFromQ(strToken, UniqueId)
-
-                    AxRAClient1.SendFile(My.Application.Info.DirectoryPath & "\receiver.SR.log")
-                    rsyncProcessing = True
-                    Do While rsyncProcessing = True
-                        Application.DoEvents()
-                    Loop
-
-                    AxRAClient1.SendFile(My.Application.Info.DirectoryPath & "\receiver.SR.last.log")
-                    rsyncProcessing = True
-                    Do While rsyncProcessing = True
-                        Application.DoEvents()
-                    Loop
-                    File.Delete(My.Application.Info.DirectoryPath & "\receiver.SR.last.log")
 
                 Else
+                    '   Get files to be sent to Client Portal
+                    Dim response As List(Of downloadFilesData) = objDocuments.SR_secureDownloadUrls(strToken, UniqueId)
 
-                    sw.Close()
-                    swShort.Close()
-                    AddMessage("No files to receive." & vbCrLf)
+                    If response.Count > 0 Then
+                        Dim downloadFailed As Boolean = False
+                        swShort.WriteLine("Files retrieved:")
+                        For Each downloadFile As downloadFilesData In response
+                            Try
+                                ' Entries with an empty s3file are skipped without writing any log
+                                ' line.
+                                If downloadFile.s3file <> "" Then
+                                    ' Any segment that is two or more dots, such as ".." or "...",
+                                    ' rejects the entry; a single "." passes. The IOException is
+                                    ' caught below, so the file is logged and skipped and the rest
+                                    ' continue.
+                                    If HasParentSegment(downloadFile.s3path & "/" & downloadFile.s3file) Then
+                                        Throw New IOException("Invalid download path: " & downloadFile.s3path & downloadFile.s3file)
+                                    End If
+                                    ' Paths are joined without adding separators: SRFolder "C:\SR"
+                                    ' with s3path "/Tax/" and s3file "a.pdf" gives "C:\SR\Tax\a.pdf".
+                                    Dim strDestinationPath As String = SRFolder & downloadFile.s3path.Replace("/", "\")
+                                    ' CreateDirectory does nothing if the folder already exists. The
+                                    ' server copy is deleted only after download returns, so a
+                                    ' download that throws leaves the file on the server.
+                                    Directory.CreateDirectory(strDestinationPath)
+                                    ' This function will download files one at a time from AWS as in v2
+                                    objDocuments.download(downloadFile.s3url, strDestinationPath & downloadFile.s3file)
+                                    '   Once downloaded, the file will be deleted from S3
+                                    objDocuments.SR_deleteFile(strToken, UniqueId, downloadFile)
+                                    AddMessage("Downloaded: " & strDestinationPath & downloadFile.s3file)
+                                    sw.WriteLine("Downloaded: " & strDestinationPath & downloadFile.s3file)
+                                    swShort.WriteLine(strDestinationPath & downloadFile.s3file)
+                                    Refresh()
+                                End If
+                            Catch ex As Exception
+                                ' A failing file is logged, and the rest of the list continues.
+                                sw.WriteLine(ex)
+                                downloadFailed = True
+                            End Try
+
+                        Next
+                        sw.WriteLine("")
+                        sw.Close()
+                        swShort.WriteLine("")
+                        swShort.Close()
+                        ' Reloads the tree so the newly downloaded files appear.
+                        tvMyDocumentsLoad()
+
+                        AddMessage("Download(s) complete.")
+
+                        '   Tell SS to remove the Q because the files are successfully downloaded
+                        If Not downloadFailed Then objDocuments.SR_DeleteFromQ(strToken, UniqueId)
+
+                        AxRAClient1.SendFile(My.Application.Info.DirectoryPath & "\receiver.SR.log")
+                        rsyncProcessing = True
+                        Do While rsyncProcessing = True
+                            Application.DoEvents()
+                        Loop
+
+                        AxRAClient1.SendFile(My.Application.Info.DirectoryPath & "\receiver.SR.last.log")
+                        rsyncProcessing = True
+                        Do While rsyncProcessing = True
+                            Application.DoEvents()
+                        Loop
+                        File.Delete(My.Application.Info.DirectoryPath & "\receiver.SR.last.log")
+
+                    Else
+
+                        sw.Close()
+                        swShort.Close()
+                        AddMessage("No files to receive." & vbCrLf)
+
+                    End If
 
                 End If
 
             End If
 
-        End If
+        Finally
+            sw.Close()
+            swShort.Close()
+        End Try
 
     End Sub
 

@@ -253,6 +253,7 @@ Partial Class mainFormFirm
         downloads = objDocuments.SS_secureDownloadUrls(strToken, strClientID)
 
         If downloads.Count > 0 Then
+            Dim downloadFailed As Boolean = False
             receivesLastLog.WriteLine("Files retrieved:")
             For Each download As downloadFilesData In downloads
                 Try
@@ -280,6 +281,7 @@ Partial Class mainFormFirm
                 Catch ex As Exception
                     receivesLog.WriteLine(ex)
                     receivesLastLog.WriteLine(ex)
+                    downloadFailed = True
                 End Try
             Next
             receivesLog.WriteLine("")
@@ -287,7 +289,7 @@ Partial Class mainFormFirm
             receivesLastLog.WriteLine("")
             receivesLastLog.Close()
             AddMessage("Download(s) complete.")
-            objDocuments.SS_DeleteFromQ(strToken, strClientID)
+            If Not downloadFailed Then objDocuments.SS_DeleteFromQ(strToken, strClientID)
             ' The finished client is removed, and the selection goes back to index 0, the
             ' placeholder entry.
             cboClients.Items.Remove(cboClients.SelectedItem)

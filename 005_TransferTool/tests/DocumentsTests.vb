@@ -35,6 +35,19 @@ Public Class DocumentsTests
     End Sub
 
     <Fact>
+    Public Sub AWrongPasswordStopsALaterSecureSend()
+        Put(Path.Combine(Root, "Downloads"), "a.pdf", "b.pdf")
+        Dim c = Client()
+        Queue(c, "a.pdf")
+        Member(c, "SendFiles")
+        c.password.Text = "wrong"
+        Queue(c, "b.pdf")
+        Member(c, "SendFiles")
+        Assert.Contains(Message3, c.statusBox.Text)
+        Assert.False(File.Exists(Path.Combine(Data, "docs", "ss", "1001", "b.pdf")))
+    End Sub
+
+    <Fact>
     Public Sub FirmSecureSendsAndClientRetrieves()
         Put(Path.Combine(Root, "Downloads"), "letter.pdf")
         Dim f = FirmSignedIn()
