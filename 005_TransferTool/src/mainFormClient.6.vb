@@ -120,8 +120,8 @@ Partial Class mainFormClient
     Private Sub btnOpenLeftSide_Click(sender As Object, e As EventArgs) Handles btnOpenLeftSide.Click
         Dim tnode As TreeNode
         tnode = tvMyDocuments.SelectedNode
-        ' Any failure is swallowed silently, including no selected node (tnode is Nothing) and a
-        ' path Process.Start cannot open.
+        ' Any failure is reported in a message box, including no selected node (tnode is Nothing)
+        ' and a path Process.Start cannot open.
         Try
             Dim toParse
             ' The first tree segment picks the root. For example, "Downloads\a.pdf" opens
@@ -136,7 +136,7 @@ Partial Class mainFormClient
             Process.Start(toParse)
 
         Catch ex As Exception
-
+            MyMessageBox.ShowBox("Unable to open the selected item" & vbLf & ex.Message)
         End Try
 
     End Sub
