@@ -133,7 +133,7 @@ Partial Friend Class mainFormFirm
             Dim datLastBackupDate As Date
             ' Today's date with the time of day dropped, so each file's age is counted in whole
             ' days.
-            Dim datValue As Date = CDate(Date.Now.ToString("MM/dd/yyyy"))
+            Dim datValue As Date = Date.Today
             Dim icometric As Object
 
             Dim files() As String
