@@ -431,7 +431,7 @@ Partial Friend Class mainFormClient
         gPassword = password.Text
 
         ' Unlike SRD and RWD, NoClick is not set here.
-        SWDContinue.Show()
+        SWDContinue.ShowDialog()
 
     End Sub
 

@@ -692,7 +692,7 @@ Partial Class mainFormClient
             Case SyncClientLib.State.stateSendingCopy
                 ' The bar shows a percentage of the current file. For example, 250 of 1000 bytes
                 ' gives 25.
-                FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
+                If e.totalBytes > 0 Then FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
@@ -708,7 +708,7 @@ Partial Class mainFormClient
                 TransferDisconnected = 0
                 VerifyClosed = 0
             Case SyncClientLib.State.stateReceiving
-                FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
+                If e.totalBytes > 0 Then FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If

@@ -284,11 +284,10 @@ Partial Class mainFormClient
                 ' way. Closing a StreamWriter twice is harmless.
                 Exit Sub
             End If
-            ' These relative names resolve against the current directory, while the sends and the
-            ' delete below use the application folder; they name the same file only when the two
-            ' match. sender.log accumulates across runs; sender.last.log is truncated each run.
-            sw = File.AppendText("sender.log")
-            swShort = File.CreateText("sender.last.log")
+            ' The logs are written in the application folder, where the sends and the delete below
+            ' read them. sender.log accumulates across runs; sender.last.log is truncated each run.
+            sw = File.AppendText(My.Application.Info.DirectoryPath & "\sender.log")
+            swShort = File.CreateText(My.Application.Info.DirectoryPath & "\sender.last.log")
             ' Write header for both logs.
             MakeDiagsHeader()
             For Each line As String In DiagsHeader
@@ -425,8 +424,8 @@ Partial Class mainFormClient
 
     Private Sub ReceiveFiles()
         ' Both logs are opened before login, and each branch below closes them.
-        Dim sw As StreamWriter = File.AppendText("receiver.SR.log")
-        Dim swShort As StreamWriter = File.CreateText("receiver.SR.last.log")
+        Dim sw As StreamWriter = File.AppendText(My.Application.Info.DirectoryPath & "\receiver.SR.log")
+        Dim swShort As StreamWriter = File.CreateText(My.Application.Info.DirectoryPath & "\receiver.SR.last.log")
         Dim rtnMsg As String = ""
 
         ' The login ID also serves as the queue ID passed to every download call.

@@ -103,7 +103,9 @@ Partial Class mainFormFirm
             AddMessage(Message2)
         ElseIf e.state = SyncClientLib.State.stateSendingCopy Then
             ' This is the percent done of the current file, e.g. 512 of 2048 bytes gives 25.
-            FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
+            If e.totalBytes > 0 Then
+                FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
+            End If
             If Not bWroteFile Then
                 bWroteFile = True
             End If
@@ -117,7 +119,9 @@ Partial Class mainFormFirm
             TransferDisconnected = 0
             VerifyClosed = 0
         ElseIf e.state = SyncClientLib.State.stateReceiving Then
-            FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
+            If e.totalBytes > 0 Then
+                FileProgressBar.Value = (e.bytesTransferred / e.totalBytes) * 100
+            End If
             If Not bWroteFile Then
                 bWroteFile = True
             End If
@@ -188,6 +192,7 @@ Partial Class mainFormFirm
             FillSRClientList()
 
         Catch objExcept As Exception
+            MyMessageBox.ShowBox(objExcept.Message)
         End Try
     End Sub
 
@@ -210,7 +215,8 @@ Partial Class mainFormFirm
                 Next
             End If
             cboClients.SelectedIndex = 0
-        Catch
+        Catch ex As Exception
+            MyMessageBox.ShowBox(ex.Message)
         End Try
         ' This sits outside the Try, so the cursor is restored even when the refresh fails.
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -225,8 +231,8 @@ Partial Class mainFormFirm
     Private Sub ReceiveFiles()
         ' receiver.log is appended to across runs as a running history. receiver.last.log is
         ' recreated, so it lists only this run.
-        Dim receivesLog As StreamWriter = File.AppendText("receiver.log")
-        Dim receivesLastLog As StreamWriter = File.CreateText("receiver.last.log")
+        Dim receivesLog As StreamWriter = File.AppendText(My.Application.Info.DirectoryPath & "\" & "receiver.log")
+        Dim receivesLastLog As StreamWriter = File.CreateText(My.Application.Info.DirectoryPath & "\" & "receiver.last.log")
         Dim strFolder As String = ""
         ' The client ID is the text before the first " - ". This matches the "ras_name - org_name"
         ' items built in SS_Login and RefreshClients.
@@ -250,7 +256,13 @@ Partial Class mainFormFirm
         Dim objDocuments As New Documents
 
         Dim downloads As List(Of downloadFilesData)
-        downloads = objDocuments.SS_secureDownloadUrls(strToken, strClientID)
+        Try
+            downloads = objDocuments.SS_secureDownloadUrls(strToken, strClientID)
+        Catch
+            receivesLog.Close()
+            receivesLastLog.Close()
+            Throw
+        End Try
 
         If downloads.Count > 0 Then
             Dim downloadFailed As Boolean = False
@@ -340,7 +352,7 @@ Partial Class mainFormFirm
     End Function
 
     Private Sub btnDownload_Click(sender As Object, e As System.EventArgs) Handles btnDownload.Click
-        If (Not cboClients.Text = "Select a Pending Client ...") And (cboClients.Items.Count > 0) Then
+        If (Not cboClients.Text = "Select a Pending Client ...") And (Not cboClients.Text = "No Pending Clients") And (cboClients.Items.Count > 0) Then
             ClearMessageBox()
             ReceiveFiles()
 
@@ -390,9 +402,9 @@ Partial Class mainFormFirm
     Private Sub tv_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvAll.BeforeExpand, tvFavorites.BeforeExpand
         ' Get the node being expanded. '
         Dim DrivesAvailable = From d In DriveInfo.GetDrives() Where (d.IsReady)
-        ' True when at least one drive reports ready. FirstOrDefault yields False when no drive is
-        ' ready.
-        Dim AnyDrivesAvailable As Boolean = DrivesAvailable.Select(Function(d) d.IsReady).FirstOrDefault()
+        ' True when the node's own drive reports ready; for nodes without a drive path, when at
+        ' least one drive reports ready. Any yields False when no drive is ready.
+        Dim AnyDrivesAvailable As Boolean = DrivesAvailable.Any(Function(d) Not e.Node.ImageKey.Contains(":\") OrElse e.Node.ImageKey.StartsWith(d.Name, StringComparison.OrdinalIgnoreCase))
         If (e.Node.ImageKey = "Desktop" OrElse e.Node.ImageKey.Contains(":\")) AndAlso Not AnyDrivesAvailable AndAlso Not Directory.Exists(e.Node.ImageKey) Then
             If e.Node.ImageKey = "Desktop" Then
                 e.Node.Nodes.Clear()
@@ -558,7 +570,7 @@ Partial Class mainFormFirm
         gUser = username.Text
         gPassword = password.Text
         NoClick = 1
-        STOContinue.Show()
+        STOContinue.ShowDialog()
         username.Text = ""
         password.Text = ""
         NoClick = 0

@@ -125,6 +125,8 @@ Public MustInherit Class Stand
             .mainFormClient = Nothing
             .mainFormFirm = Nothing
             .mainFormRemote = Nothing
+            .SWDContinue = Nothing
+            .STOContinue = Nothing
         End With
         Server.Stop()
         File.Delete(Path.Combine(ExeDir, "up.txt"))

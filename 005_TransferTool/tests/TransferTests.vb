@@ -13,8 +13,9 @@ Public Class TransferTests
         Api.SetFlag("ClientFrom", "1001", 1)
         Dim c = Client()
         Put(gDirectory, "company.qbw", "company.dat")
+        ' The confirmation is modal: its OK is pressed once it shows.
+        AddHandler Forms.SWDContinue.Shown, Sub() Forms.SWDContinue.btnOK.PerformClick()
         c.SWD()
-        Forms.SWDContinue.btnOK.PerformClick()
         Assert.Contains(Message9, c.statusBox.Text)
         Assert.Empty(Names(gDirectory))
         Assert.Equal({"company.dat", "company.qbw"}, Names(BackupDir))
@@ -89,8 +90,9 @@ Public Class TransferTests
         Api.SetFlag("FirmFrom", "1001", 1)
         Dim f = Firm()
         Put(gDirectory & "\1001", "company.qbw")
+        ' The confirmation is modal: its OK is pressed once it shows.
+        AddHandler Forms.STOContinue.Shown, Sub() Forms.STOContinue.btnOK.PerformClick()
         Click(f, "btnTransferSendToOffice_Click")
-        Forms.STOContinue.btnOK.PerformClick()
         Assert.Contains(Message9, f.statusBox.Text)
         Assert.Equal({"company.qbw"}, Names(gBackupDirectory & "\1001\tooffice"))
         Assert.Equal({1, 0}, {Flag("FirmToOffice"), Flag("FirmFrom")})
