@@ -38,6 +38,7 @@ Partial Class mainFormFirm
             MyMessageBox.ShowBox("Logs have been sent")
         Catch ex As Exception
             rsyncProcessing = False
+            MyMessageBox.ShowBox("Logs could not be sent" & vbCrLf & ex.Message)
         End Try
     End Sub
 
@@ -173,7 +174,9 @@ Partial Class mainFormFirm
             End If
             cbRetrieves.SelectedIndex = 0
         Catch ex As Exception
-
+            ' A firm that has not signed in to the portal has no list to fetch: a transfer still
+            ' runs this after the ID and password were typed in.
+            If LoginToken <> "" Then MyMessageBox.ShowBox("Pending clients could not be retrieved" & vbCrLf & ex.Message)
         End Try
         Cursor.Current = Cursors.Default
 
@@ -190,6 +193,9 @@ Partial Class mainFormFirm
     Private Sub cbRetrieves_Change(sender As Object, e As EventArgs) Handles cbRetrieves.SelectedIndexChanged
         Dim SelectedClient As String
 
+        If cbRetrieves.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         SelectedClient = cbRetrieves.SelectedItem.ToString
         For Each client In RetrieveList
             If SelectedClient = client.id & " - " & client.companyName Then
@@ -296,6 +302,9 @@ Partial Class mainFormFirm
     Private Sub cbSends_Change(sender As Object, e As EventArgs) Handles cbSends.SelectedIndexChanged
         Dim SelectedClient As String
 
+        If cbSends.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         SelectedClient = cbSends.SelectedItem.ToString
         For Each client In SendList
             If SelectedClient = client.id & " - " & client.companyName Then
@@ -355,8 +364,8 @@ Partial Class mainFormFirm
         If lvSecureSend.Items.Count > 0 Then
 
             Try
-                outputFile = File.AppendText("sender.SR.log")
-                outputFilelast = File.AppendText("sender.SR.last.log")
+                outputFile = File.AppendText(My.Application.Info.DirectoryPath & "\sender.SR.log")
+                outputFilelast = File.AppendText(My.Application.Info.DirectoryPath & "\sender.SR.last.log")
 
                 MakeDiagsHeader()
 
@@ -398,7 +407,14 @@ Partial Class mainFormFirm
 
                 For Each obj As LORVIROLibrary.uploadFilesData In objUploadFilesData
 
-                    Dim objListViewItem As ListViewItem = lvSecureSend.FindItemWithText(obj.s3path.Replace("/", "\"))
+                    Dim objListViewItem As ListViewItem = Nothing
+                    If lvSecureSend.Items.Count > 0 Then
+                        objListViewItem = lvSecureSend.FindItemWithText(obj.s3path.Replace("/", "\"), False, 0, False)
+                    End If
+                    If objListViewItem Is Nothing Then
+                        outputFile.WriteLine("No list item found for: " & obj.s3path)
+                        Continue For
+                    End If
 
                     Try
                         outputFile.WriteLine("Calling objDocuments.upload() for file: " & objListViewItem.Tag.ToString)
@@ -490,6 +506,9 @@ Partial Class mainFormFirm
     Private Sub cbSRClientList_Change(sender As Object, e As EventArgs) Handles cbSRClientList.SelectedIndexChanged
         Dim SelectedClient As String
 
+        If cbSRClientList.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         SelectedClient = cbSRClientList.SelectedItem.ToString
         Try
             For Each client In FullClientList
@@ -523,6 +542,8 @@ Partial Class mainFormFirm
 
         ra = New RASAPIInteract
 
+        ' A client's first transfer has no backup folder yet, so there is nothing to back up.
+        If Not Directory.Exists(TheFolder) Then Exit Sub
 
         Try
             lastDateTimeofDirection = ra.LastDateTimeofDirection(FlagName, gUser)
@@ -550,7 +571,7 @@ Partial Class mainFormFirm
             Next
 
         Catch ex As Exception
-
+            MyMessageBox.ShowBox("Live files could not be backed up" & vbCrLf & ex.Message)
         End Try
 
     End Sub
