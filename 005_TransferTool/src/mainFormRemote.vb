@@ -171,7 +171,7 @@ Friend Class mainFormRemote
         Dim DaysOld As Object
         Dim ChosenFolder As String = ReviewDir
         Try
-            NowDate = Date.Now.ToString("MM/dd/yyyy")
+            NowDate = Date.Today
 
             ' The default is gReviewDirectory\gUser, not ReviewDir. The review loop below never
             ' changes it.
@@ -792,7 +792,7 @@ Friend Class mainFormRemote
             If e.state = SyncClientLib.State.stateSendingCopy Then
                 ' This is the percentage of the current file. Example: 2,500,000 of 10,000,000
                 ' bytes gives 25.
-                ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
+                If e.totalBytes > 0 Then ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
@@ -808,7 +808,7 @@ Friend Class mainFormRemote
                     VerifyClosed = 0
                 Else
                     If e.state = SyncClientLib.State.stateReceiving Then
-                        ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
+                        If e.totalBytes > 0 Then ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
                         If bWroteFile = False Then
                             bWroteFile = True
                         End If
