@@ -117,7 +117,7 @@ namespace AlbeNix
 
             // An explicit index must be below the adapter count. For example, with 2 adapters,
             // index 2 is rejected.
-            if ((adapterIndex != 0xFFFE) && (((ulong)l.Count()) <= (ulong)adapterIndex))
+            if ((adapterIndex != 0xFFFE) && (adapterIndex != 0xFFFD) && (((ulong)l.Count()) <= (ulong)adapterIndex))
             {
                 DumpLog("[Player] check 4k h265, invalid index");
                 return rtn;
@@ -155,6 +155,7 @@ namespace AlbeNix
                 }
 
                 DumpLog(string.Format("[PlayerHw] 4k-h265, adapter-{0} support", u));
+                Release(h);
                 rtn = true;
             }
             return rtn;
@@ -237,6 +238,7 @@ namespace AlbeNix
                 }
 
                 DumpLog(string.Format("[PlayerHw] YUV444, adapter-{0} support", u));
+                Release(h);
                 rtn = true;
                 supportAdapterIndex = u;
             }
