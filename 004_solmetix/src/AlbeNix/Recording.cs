@@ -277,6 +277,7 @@ namespace AlbeNix
         private class RecordingTask : IDisposable
         {
             private readonly object _lock = new object();
+            private readonly object _encoderLock = new object();
 
             private string _savePath;
             private bool _vp9;
@@ -456,6 +457,7 @@ namespace AlbeNix
                             }
 
                             // encoder
+                            lock (_encoderLock)
                             if (frame.Width > frame.Pitch)
                             {
                                 _cbLog($"[{_uiKey}-{_displayID}-{frame.MonitorIdx}] Error, not perfect pitch, {frame.Width} {frame.Pitch}");
@@ -534,7 +536,7 @@ namespace AlbeNix
                 }
 
                 // video frame
-                if (_frameQueue.Count > 0)
+                while (_frameQueue.Count > 0)
                 {
                     var frame = _frameQueue.Dequeue();
                     if (frame != null)
@@ -798,6 +800,7 @@ namespace AlbeNix
                         _height = height;
                         // This is called inside _lock. AddBlackFrame takes the same lock again,
                         // which the re-entrant C# lock permits.
+                        lock (_encoderLock)
                         if (!InitEncoder(true))
                         {
                             _cbLog($"[{_uiKey}-{_displayID}] Failed to init encoder");
