@@ -50,7 +50,7 @@ namespace AlbeNix
             if (listMonitor != null)
             {
                 DllDelegate.EnumMonitor enumMonitor = null;
-                if (_interface != null && _interface.EnumVideoAdapter != IntPtr.Zero)
+                if (_interface != null && _interface.EnumMonitor != IntPtr.Zero)
                 {
                     enumMonitor = (DllDelegate.EnumMonitor)Marshal.GetDelegateForFunctionPointer(_interface.EnumMonitor, typeof(DllDelegate.EnumMonitor));
                 }
