@@ -226,7 +226,7 @@ namespace AlbeNix
 
             // Low-latency mode is dropped only above 70 fps at 4K or larger, for example 3840x2160
             // at 120 fps.
-            if ((_videoSource.GetVideoFPS() > 70) && ((PlayerParam.Width * PlayerParam.Height) >= (3840 * 2160)))
+            if (_videoSource != null && (_videoSource.GetVideoFPS() > 70) && ((PlayerParam.Width * PlayerParam.Height) >= (3840 * 2160)))
             {
                 PlayerParam.LowLatencyMode = 0;
             }
@@ -495,11 +495,15 @@ namespace AlbeNix
         /// </summary>
         private void StopRenderThread()
         {
-            if (_renderThread != null)
+            // A thread that re-initialises the player starts a new render thread before it
+            // exits, so the loop repeats until no render thread is left.
+            while (_renderThread != null)
             {
+                Thread thread = _renderThread;
                 _stopRenderThread = true;
-                _renderThread.Join();
-                _renderThread = null;
+                thread.Join();
+                if (_renderThread == thread)
+                    _renderThread = null;
             }
         }
         private void ReleasePlayerHandle()
