@@ -38,9 +38,8 @@ namespace solmetix.Cloud
             // The fixed value 3 is sent as the "os" parameter.
             uint mode = 3;
 
-            // A local 0 is sent for auto_login, so the AutoLogin property has no effect on the
-            // request.
-            int auto_login = 0;
+            // The AutoLogin property is sent as the auto_login parameter.
+            int auto_login = AutoLogin;
 
             var account = HttpUtility.UrlEncode(Account);
             var urlDevUUID = HttpUtility.UrlEncode(DeviceUUID);
