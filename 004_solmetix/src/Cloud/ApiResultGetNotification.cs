@@ -137,14 +137,19 @@ namespace solmetix.Cloud
                 {
                     get
                     {
-                        if (Time.FromDateTimeString(_jsonNode?["since"]?.GetValue<string?>(), out DateTime since))
+                        JsonNode node = _jsonNode?["since"];
+                        if (node is JsonValue jv && !jv.TryGetValue<string>(out _) && jv.TryGetValue(out DateTime stored))
+                        {
+                            return stored;
+                        }
+                        if (Time.FromDateTimeString(node?.GetValue<string?>(), out DateTime since))
                         {
                             return since;
                         }
                         return null;
                     }
-                    // The setter stores a DateTime node while the getter expects a string, so a
-                    // value set here may not read back through this getter.
+                    // The setter stores a DateTime node, which the getter returns as it is; only a
+                    // string value goes through Time.FromDateTimeString.
                     set { _jsonNode["since"] = value; }
                 }
 
@@ -152,7 +157,12 @@ namespace solmetix.Cloud
                 {
                     get
                     {
-                        if (Time.FromDateTimeString(_jsonNode?["until"]?.GetValue<string?>(), out DateTime until))
+                        JsonNode node = _jsonNode?["until"];
+                        if (node is JsonValue jv && !jv.TryGetValue<string>(out _) && jv.TryGetValue(out DateTime stored))
+                        {
+                            return stored;
+                        }
+                        if (Time.FromDateTimeString(node?.GetValue<string?>(), out DateTime until))
                         {
                             return until;
                         }
