@@ -248,8 +248,7 @@ namespace solmetix.Cloud
                 ServerInfo = new Info(_jsonNode?["info"]);
                 
                 // Each "action" key is converted before it is added. Two unrecognised keys both
-                // map to Unknown, and Dictionary.Add throws on the second one, so parsing fails in
-                // that case.
+                // map to Unknown, and only the first of them is kept.
                 Actions = [];
                 if (_jsonNode?["action"] is not null)
                 {
@@ -258,7 +257,7 @@ namespace solmetix.Cloud
                         ActionType type = Convert2ActionType(item.Key);
                         // A null action value passes the null-forgiving operator, and the
                         // resulting Action reads every property as null or false.
-                        Actions.Add(type, new Action(item.Value!));
+                        if (!Actions.ContainsKey(type)) Actions.Add(type, new Action(item.Value!));
                     }
                 }
             }
@@ -294,7 +293,7 @@ namespace solmetix.Cloud
                     }
 
                     // Maps each session type key to its list of active sessions. Unrecognised keys
-                    // map to Unknown, and a second unrecognised key makes Add throw.
+                    // map to Unknown, and only the first of them is kept.
                     CurrentSessions = [];
                     if (_jsonNode?["sessions"] is not null)
                     {
@@ -311,7 +310,7 @@ namespace solmetix.Cloud
                                     sessions.Add(new Session(snode));
                                 }
                                 SessionType type = Convert2SessionType(item.Key);
-                                CurrentSessions.Add(type, sessions);
+                                if (!CurrentSessions.ContainsKey(type)) CurrentSessions.Add(type, sessions);
                             }
                         }
                     }
@@ -325,7 +324,7 @@ namespace solmetix.Cloud
                         {
                             Session last_session = new(item.Value);
                             SessionType type = Convert2SessionType(item.Key);
-                            LastSessions.Add(type, last_session);
+                            if (!LastSessions.ContainsKey(type)) LastSessions.Add(type, last_session);
                         }
                     }
 
@@ -394,9 +393,8 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// The server string is parsed, then shifted by the local standard UTC offset.
-                /// BaseUtcOffset ignores daylight saving, so during DST the result is one hour off
-                /// local wall time. A missing or unparsable value gives null.
+                /// The server string is parsed, then shifted by the local UTC offset in effect at
+                /// that instant, daylight saving included. A missing or unparsable value gives null.
                 /// </summary>
                 public DateTime? ConnectedAt
                 {
@@ -405,7 +403,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["connected_at"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -497,7 +495,7 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// Uses the same parse and base-offset shift as ConnectedAt. A setter round trip is
+                /// Uses the same parse and offset shift as ConnectedAt. A setter round trip is
                 /// also not symmetric.
                 /// </summary>
                 public DateTime? LastActivityAt
@@ -507,7 +505,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["last_activity_at"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -529,7 +527,7 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// Uses the same parse and base-offset shift as ConnectedAt.
+                /// Uses the same parse and offset shift as ConnectedAt.
                 /// </summary>
                 public DateTime? OnlineSince
                 {
@@ -538,7 +536,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["online_since"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -560,7 +558,7 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// Uses the same parse and base-offset shift as ConnectedAt.
+                /// Uses the same parse and offset shift as ConnectedAt.
                 /// </summary>
                 public DateTime? LastSessionAt
                 {
@@ -569,7 +567,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["last_session_at"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -605,7 +603,7 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// Uses the same parse and base-offset shift as ConnectedAt.
+                /// Uses the same parse and offset shift as ConnectedAt.
                 /// </summary>
                 public DateTime? UpdateRequestedAt
                 {
@@ -614,7 +612,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["update_requested_at"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -662,7 +660,7 @@ namespace solmetix.Cloud
                 }
 
                 /// <summary>
-                /// Uses the same parse and base-offset shift as ConnectedAt.
+                /// Uses the same parse and offset shift as ConnectedAt.
                 /// </summary>
                 public DateTime? LastUpdateFailedAt
                 {
@@ -671,7 +669,7 @@ namespace solmetix.Cloud
                         var strTime = _jsonNode?["last_update_failed_at"]?.GetValue<string>();
                         if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                         {
-                            v += TimeZoneInfo.Local.BaseUtcOffset;
+                            v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                             return v;
                         }
                         else
@@ -734,7 +732,7 @@ namespace solmetix.Cloud
                     }
 
                     /// <summary>
-                    /// Uses the same parse and base-offset shift as the Info time properties.
+                    /// Uses the same parse and offset shift as the Info time properties.
                     /// </summary>
                     public DateTime? ConnectedAt
                     {
@@ -743,7 +741,7 @@ namespace solmetix.Cloud
                             var strTime = _jsonNode?["connected_at"]?.GetValue<string>();
                             if (strTime != null && Time.FromDateTimeString(strTime, out var v))
                             {
-                                v += TimeZoneInfo.Local.BaseUtcOffset;
+                                v += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(v, DateTimeKind.Utc));
                                 return v;
                             }
                             else

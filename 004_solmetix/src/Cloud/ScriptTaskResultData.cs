@@ -176,8 +176,8 @@ namespace solmetix.Cloud
             }
 
             /// <summary>
-            /// Read as a timestamp string and shifted by the local standard offset; for example, at
-            /// UTC+9 a stored 01:00 reads as 10:00.
+            /// Read as a timestamp string and shifted by the local offset in effect at that time,
+            /// daylight saving included; for example, at UTC+9 a stored 01:00 reads as 10:00.
             /// </summary>
             public DateTime? UpdatedAt
             {
@@ -185,9 +185,7 @@ namespace solmetix.Cloud
                 {
                     if (Time.FromDateTimeString(_jsonNode?["updated_at"]?.GetValue<string>(), out DateTime dtm))
                     {
-                        // BaseUtcOffset ignores daylight saving, so during summer time the result
-                        // differs from the true local time by the DST shift.
-                        dtm += TimeZoneInfo.Local.BaseUtcOffset;
+                        dtm += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(dtm, DateTimeKind.Utc));
                         return dtm;
                     }
                     return null;
@@ -218,7 +216,7 @@ namespace solmetix.Cloud
                 {
                     if (Time.FromDateTimeString(_jsonNode?["created_at"]?.GetValue<string>(), out DateTime dtm))
                     {
-                        dtm += TimeZoneInfo.Local.BaseUtcOffset;
+                        dtm += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(dtm, DateTimeKind.Utc));
                         return dtm;
                     }
                     return null;
