@@ -124,8 +124,8 @@ namespace solmetix.Cloud
                     set => _jsonNode["acquired_permission"] = value;
                 }
                 /// <summary>
-                /// The getter adds the local standard offset, ignoring daylight saving; for
-                /// example, at UTC+9 a stored 00:00 reads as 09:00.
+                /// The getter adds the local offset in effect at that time, daylight saving
+                /// included; for example, at UTC+9 a stored 00:00 reads as 09:00.
                 /// </summary>
                 public DateTime? UnattendedUtil
                 {
@@ -133,7 +133,7 @@ namespace solmetix.Cloud
                     {
                         if (Time.FromDateTimeString(_jsonNode?["unattended_util"]?.GetValue<string>(), out DateTime dtm))
                         {
-                            dtm += TimeZoneInfo.Local.BaseUtcOffset;
+                            dtm += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(dtm, DateTimeKind.Utc));
                             return dtm;
                         }
                         return null;
@@ -163,7 +163,7 @@ namespace solmetix.Cloud
                     {
                         if (Time.FromDateTimeString(_jsonNode?["created_at"]?.GetValue<string>(), out DateTime dtm))
                         {
-                            dtm += TimeZoneInfo.Local.BaseUtcOffset;
+                            dtm += TimeZoneInfo.Local.GetUtcOffset(DateTime.SpecifyKind(dtm, DateTimeKind.Utc));
                             return dtm;
                         }
                         return null;
