@@ -30,6 +30,10 @@ namespace solmetix.Cloud
             // QuicInfo is built once here, unlike the other nested wrappers which are rebuilt on
             // every get; replacing the "quic" node later does not refresh QuicInfo.
             QuicInfo = new Quic(_jsonNode?["quic"]);
+
+            var hex = CapabilityHex;
+            if (hex is not null)
+                CapabilityHexObj.FromHexString(hex);
         }
 
         #region Properties
@@ -115,8 +119,8 @@ namespace solmetix.Cloud
         public int? Capability { get { return _jsonNode?["capability"]?.GetValue<int>(); } set { _jsonNode!["capability"] = value; } }
 
         /// <summary>
-        /// Setting the hex string also loads the 64-bit CapabilityHexObj; reading JSON in through
-        /// the constructor does not, so the flags stay clear until this setter runs.
+        /// Setting the hex string also loads the 64-bit CapabilityHexObj; the constructor loads it
+        /// from the JSON when "capability_hex" is present.
         /// </summary>
         public string CapabilityHex
         {
@@ -186,7 +190,7 @@ namespace solmetix.Cloud
                 {
                     var array = new JsonArray();
                     foreach (var item in value)
-                        array.Add(item.GetRoot());
+                        array.Add(item.GetRoot()?.DeepClone());
 
                     _jsonNode!["network_interfaces"] = array;
                 }
