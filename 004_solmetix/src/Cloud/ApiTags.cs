@@ -134,9 +134,9 @@ namespace solmetix.Cloud
                     var jnArray = new System.Text.Json.Nodes.JsonArray();
                     foreach (var item in Tags)
                     {
-                        // Each tag is added as its serialised string, so "tags" becomes an array
-                        // of JSON strings, not of objects.
-                        jnArray.Add(item.ToJsonString());
+                        // Each tag is reparsed from its serialised string, so "tags" stays an
+                        // array of objects.
+                        jnArray.Add(System.Text.Json.Nodes.JsonNode.Parse(item.ToJsonString()));
                     }
                     _jsonNode["tags"] = jnArray;
                 }
