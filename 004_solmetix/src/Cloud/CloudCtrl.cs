@@ -225,6 +225,7 @@ public class CloudCtrl : ILogSource
         }
 
         _httpClient = new HttpClient(_httpClientHandler);
+        bRet = true;
 
         return bRet;
     }
@@ -383,7 +384,7 @@ public class CloudCtrl : ILogSource
         request.Headers.Add("X-SP-DevUUID", this._envData.DeviceUUID);
 
         //add date header due to windows app will not send date as standard header
-        string sDate = DateTime.Now.ToString("ddd, dd MMM yyyy HH:mm:ss", System.Globalization.CultureInfo.GetCultureInfo("en-US"));
+        string sDate = DateTime.UtcNow.ToString("ddd, dd MMM yyyy HH:mm:ss", System.Globalization.CultureInfo.GetCultureInfo("en-US"));
         sDate += " GMT";
         request.Headers.Add("Date", sDate);
 
