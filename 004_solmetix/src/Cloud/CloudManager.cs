@@ -92,8 +92,8 @@ namespace solmetix.Cloud
 
                 CloudSettings.TrackingAPI = string.IsNullOrEmpty(trackingAPI) ? tracking_api : trackingAPI;
                 CloudSettings.TrackingCas = string.IsNullOrEmpty(trackingCas) ? tracking_cas : trackingCas;
-                VerifyServerProtocol(CloudSettings.TrackingAPI);
-                VerifyServerProtocol(CloudSettings.TrackingCas);
+                CloudSettings.TrackingAPI = WithHttpsProtocol(CloudSettings.TrackingAPI);
+                CloudSettings.TrackingCas = WithHttpsProtocol(CloudSettings.TrackingCas);
             }
         }
 
@@ -171,13 +171,19 @@ namespace solmetix.Cloud
                 CLogger.LOG_ERR(ModuleName, "Failed to gen key({0})", Win32.GetLastError());
             }
 
-            // The per-session AES key is a hash of the current UTC time. For example, 1700000000 s
-            // and 42 ms give "1700000000-42", whose hash becomes ByAesKey. A new key is made each
-            // time the server object is rebuilt.
+            // The per-session AES key is a hash of the current UTC time and 32 random bytes. For
+            // example, 1700000000 s and 42 ms give "1700000000-42-" followed by the random bytes in
+            // base64, whose hash becomes ByAesKey. A new key is made each time the server object is
+            // rebuilt.
             var cur = System.DateTimeOffset.UtcNow;
             long unix_seconds = cur.ToUnixTimeSeconds();
             long millisecond = cur.Millisecond;
-            var src = string.Format("{0}-{1}", unix_seconds, millisecond);
+            var rnd = new byte[32];
+            using (var rng = System.Security.Cryptography.RandomNumberGenerator.Create())
+            {
+                rng.GetBytes(rnd);
+            }
+            var src = string.Format("{0}-{1}-{2}", unix_seconds, millisecond, System.Convert.ToBase64String(rnd));
             common.SensitiveDataEndec.MySha(System.Text.Encoding.UTF8.GetBytes(src), out byte[] aesKey);
             CloudSettings.ByAesKey = aesKey;
 
@@ -194,6 +200,13 @@ namespace solmetix.Cloud
             CheckAutoIgnoredSSLCertFlag(CloudSettings.FullCloudServerUrl);
         }
 
+        private static string WithHttpsProtocol(string url)
+        {
+            if (!url.StartsWith("http://") && !url.StartsWith("https://"))
+                return "https://" + url;
+            return url.Replace("http://", "https://");
+        }
+
         private void DestroyCloudServerObject()
         {
             if (_cloudServer != null)
@@ -208,7 +221,7 @@ namespace solmetix.Cloud
         /// </summary>
         public bool UpdateBEServerUrl(ApiServerType type, string url, bool toSave = true)
         {
-            if (string.IsNullOrEmpty(url))
+            if (string.IsNullOrEmpty(url) || BaseSettings == null)
                 return false;
 
             // convert url to CloudServerUrl type format
