@@ -244,9 +244,11 @@ namespace solmetix.Cloud
                 return false;
             }
 
-            CRegistry r = new CRegistry(RegistryHive.CurrentUser, Consts.REG_KEY_PATH);
-            Int32 regType = (Int32)r.GetDWordValue("CloudServerID", IsRTM ? (Int32)CloudServerType.Production : (Int32)CloudServerType.Slave1);
-            return (ServerType != (CloudServerType)regType) ? true : false;
+            using (CRegistry r = new CRegistry(RegistryHive.CurrentUser, Consts.REG_KEY_PATH))
+            {
+                Int32 regType = (Int32)r.GetDWordValue("CloudServerID", IsRTM ? (Int32)CloudServerType.Production : (Int32)CloudServerType.Slave1);
+                return (ServerType != (CloudServerType)regType) ? true : false;
+            }
         }
 
         /// <summary>
@@ -393,15 +395,17 @@ namespace solmetix.Cloud
         private bool SaveInfraGen(bool toClear = false)
         {
             bool bValid = true;
-            CRegistry r = new CRegistry(RegistryHive.CurrentUser, Consts.REG_KEY_PATH);
-            if (toClear)
+            using (CRegistry r = new CRegistry(RegistryHive.CurrentUser, Consts.REG_KEY_PATH))
             {
-                // After a delete the packed status is still written back, now with Current 0.
-                bValid = r.DeleteValue("CloudInfraGen");
-            }
-            if (bValid)
-            {
-                bValid = r.SetDWordValue("CloudInfraGen", (Int32)GetInfraGenStatus());
+                if (toClear)
+                {
+                    // After a delete the packed status is still written back, now with Current 0.
+                    bValid = r.DeleteValue("CloudInfraGen");
+                }
+                if (bValid)
+                {
+                    bValid = r.SetDWordValue("CloudInfraGen", (Int32)GetInfraGenStatus());
+                }
             }
 
             return bValid;
@@ -446,8 +450,10 @@ namespace solmetix.Cloud
                 InfraGenFlag.Highest, InfraGenFlag.Lowest, InfraGenFlag.Forced, InfraGenFlag.Current, gen_highest, gen_lowest, gen_forced);
             CLogger.LOG_INFO(ModuleName, "[InfraGen]     - AppForceGen({0}) rc({1}):gl({2})", _appForceInfraGen, bValid ? 1 : 0, GlobalLookup ? 1 : 0);
 
-            // Saves the stored bytes in any case; the announced bytes are only logged and never
-            // copied into InfraGenFlag.
+            // Copies the announced bytes into InfraGenFlag and saves them in any case.
+            InfraGenFlag.Highest = gen_highest;
+            InfraGenFlag.Lowest = gen_lowest;
+            InfraGenFlag.Forced = gen_forced;
             SaveInfraGen();
             ResetResult();
             return bValid;
@@ -586,9 +592,10 @@ namespace solmetix.Cloud
                 }
 
                 CLogger.LOG_INFO(ModuleName, "[InfraGen] Result infra gen rc({0})({1})[{2}].", (Int32)ret, foundGen, szHost);
-                if (_listener != null)
+                ICloudServerListener listener = _listener;
+                if (listener != null)
                 {
-                    _listener.OnUpdateInfraGenResult((int)ret, GetInfraGenStatus(), szHost);
+                    listener.OnUpdateInfraGenResult((int)ret, GetInfraGenStatus(), szHost);
                 }
             }
             // Checked again because a stop can arrive while the listener is being notified.
