@@ -42,10 +42,9 @@ namespace solmetix.Cloud
             {
                 if (Time.FromDateTimeString(_jsonNode?["updated_at"]?.GetValue<string>(), out DateTime dt))
                 {
-                    // The offset is applied without regard to daylight saving, so during DST the
-                    // displayed time is one hour off from true local time; the setter does not
-                    // subtract it back, so reading then writing shifts the stored value.
-                    dt += TimeZoneInfo.Local.BaseUtcOffset;
+                    // The stored UTC value is converted to local time, daylight saving included;
+                    // the setter converts back to UTC.
+                    dt = DateTime.SpecifyKind(dt, DateTimeKind.Utc).ToLocalTime();
                     return dt;
                 }
 
@@ -56,7 +55,7 @@ namespace solmetix.Cloud
             set
             {
                 if (value != null)
-                    _jsonNode["updated_at"] = value.Value.ToString("yyyy-MM-dd HH:mm:ss");
+                    _jsonNode["updated_at"] = value.Value.ToUniversalTime().ToString("yyyy-MM-dd HH:mm:ss");
                 else
                     _jsonNode["updated_at"] = null;
             }
@@ -231,9 +230,12 @@ namespace solmetix.Cloud
         public SrcActionResultData Data
         {
             get => info;
-            // The setter replaces the JSON only; the getter keeps returning the wrapper built at
-            // construction.
-            set => _jsonNode["data"] = value.GetRoot();
+            // The setter replaces both the JSON and the wrapper returned by the getter.
+            set
+            {
+                _jsonNode["data"] = value.GetRoot();
+                info = value;
+            }
         }
 
         public class SrcActionResultData : JsonInfoExt
