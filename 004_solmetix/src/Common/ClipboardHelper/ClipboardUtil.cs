@@ -54,7 +54,7 @@ namespace common.ClipboardHelper
             {
                 try
                 {
-                    text = System.Windows.Clipboard.GetText(TextDataFormat.Text);
+                    text = System.Windows.Clipboard.GetText(TextDataFormat.UnicodeText);
                     return text;
                 }
                 catch (COMException exception) when (exception.ErrorCode == -2147221040)
