@@ -31,10 +31,12 @@ namespace common.Controls.Adorners
             // 获取 `TextBox` 的内边距
             double paddingLeft = textBox.Padding.Left + 2.0; // 额外增加 2px，模拟 caret 的位置
             double paddingTop = textBox.Padding.Top + 1.0;   // 额外增加 1px，确保文字对齐
-            // Clamped at zero so a box narrower or shorter than its padding still gives valid text
-            // bounds.
+            // Clamped at zero so a box narrower than its padding still gives valid text bounds; a
+            // box with no height left inside its padding draws nothing.
             double maxWidth = Math.Max(0, textBox.ActualWidth - paddingLeft - textBox.Padding.Right);
             double maxHeight = Math.Max(0, textBox.ActualHeight - paddingTop - textBox.Padding.Bottom);
+            if (maxHeight <= 0)
+                return;
 
             FormattedText formattedText = new(
                 Placeholder,
