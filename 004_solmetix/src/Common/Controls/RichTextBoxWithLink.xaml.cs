@@ -125,11 +125,11 @@ namespace common.Controls
                     paragraph.Inlines.Add(new Run(text.Substring(lastMatchEnd, match.Index - lastMatchEnd)));
                 }
 
-                if (EnableAutoHyperlink)
+                if (EnableAutoHyperlink && Uri.TryCreate(match.Value, UriKind.Absolute, out Uri? uri))
                 {
                     var hyperlink = new Hyperlink(new Run(match.Value))
                     {
-                        NavigateUri = new Uri(match.Value)
+                        NavigateUri = uri
                     };
                     hyperlink.RequestNavigate += Hyperlink_RequestNavigate;
                     paragraph.Inlines.Add(hyperlink);
