@@ -61,12 +61,12 @@ namespace solmetix.Common
             catch (SqliteException ex)
             {
                 CLogger.LOG_ERR(ModuleName, $"SQLiteException: {ex.Message}");
-                _db = null;
+                Disconnect();
             }
             catch (Exception ex)
             {
                 CLogger.LOG_ERR(ModuleName, $"Exception: {ex.Message}");
-                _db = null;
+                Disconnect();
             }
 
             // Failures are logged, not thrown, and the caller learns the outcome from this return
@@ -103,20 +103,20 @@ namespace solmetix.Common
                 try
                 {
                     result = true;
-                    var command = _db.CreateCommand();
-                    command.CommandText = statement;
-                    command.ExecuteNonQuery();
+                    using (var command = _db.CreateCommand())
+                    {
+                        command.CommandText = statement;
+                        command.ExecuteNonQuery();
+                    }
                 }
                 catch (SqliteException ex)
                 {
                     CLogger.LOG_ERR(ModuleName, $"SQLiteException: {ex.Message}");
-                    _db = null;
                     result = false;
                 }
                 catch (Exception ex)
                 {
                     CLogger.LOG_ERR(ModuleName, $"Exception: {ex.Message}");
-                    _db = null;
                     result = false;
                 }
             }
@@ -147,13 +147,11 @@ namespace solmetix.Common
                 catch (SqliteException ex)
                 {
                     CLogger.LOG_ERR(ModuleName, $"SQLiteException: {ex.Message}");
-                    _db = null;
                     result = false;
                 }
                 catch (Exception ex)
                 {
                     CLogger.LOG_ERR(ModuleName, $"Exception: {ex.Message}");
-                    _db = null;
                     result = false;
                 }
             }
