@@ -143,7 +143,15 @@ namespace common
             dataOut = null;
             if (!string.IsNullOrEmpty(dataIn))
             {
-                byte[] decoded_result = Convert.FromBase64String(dataIn);
+                byte[] decoded_result;
+                try
+                {
+                    decoded_result = Convert.FromBase64String(dataIn);
+                }
+                catch (FormatException)
+                {
+                    return false;
+                }
                 if (DecryptWithPrvKey(type, uuid, prvKey, in decoded_result, out dataOut))
                 {
                     bRet = true;
