@@ -64,7 +64,7 @@ namespace common.Utilities
 						// next push chains onto this step.
 						this._lastTask = this._lastTask.ContinueWith(async a =>
 						{
-							await this._dispatcherObj?.Dispatcher.BeginInvoke(new Func<Task>(async () =>
+							await await this._dispatcherObj?.Dispatcher.InvokeAsync(new Func<Task>(async () =>
 							{
 								// Zero or a negative interval disables the pause.
 								if (this.IntervalBetweenEvents > 0)
@@ -98,13 +98,13 @@ namespace common.Utilities
 						_lastTask = this._dispatcherObj?.Dispatcher.InvokeAsync(async () =>
 						{
 							await handler();
-						}).Task;
+						}).Task.Unwrap();
 					}
 					else
 					{
 						_lastTask = _lastTask.ContinueWith(async t =>
 						{
-							await this._dispatcherObj?.Dispatcher.InvokeAsync(async () =>
+							await await this._dispatcherObj?.Dispatcher.InvokeAsync(async () =>
 							{
 								if (this.IntervalBetweenEvents > 0)
 								{
