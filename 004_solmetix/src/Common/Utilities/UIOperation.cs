@@ -280,7 +280,7 @@ namespace common.Utilities
 			AsyncHelper.RunInUIThread(() =>
 			{
 				var window = Window.GetWindow(ele);
-				window.Activate();
+				window?.Activate();
 
 				ele.Focus();
 				Keyboard.Focus(ele);
