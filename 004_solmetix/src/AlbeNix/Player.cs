@@ -9,8 +9,8 @@ namespace AlbeNix
     {
         /// <summary>
         /// Compares the running OS version field by field, from the most significant part down. A
-        /// minor, build or revision of zero means "don't care". For example, (6, 1) accepts 6.1 and
-        /// 10.0 but rejects 6.0.
+        /// minor, build or revision of zero is the lowest value of that part. For example, (6, 1)
+        /// accepts 6.1 and 10.0 but rejects 6.0.
         /// </summary>
         public static bool IsWindowsVersionAtLeast(OperatingSystem os, int major, int minor = 0, int build = 0, int revision = 0)
         {
@@ -19,7 +19,7 @@ namespace AlbeNix
             else if (major < os.Version.Major)
                 return true;
 
-            if (minor > 0)
+            if (minor >= 0)
             {
                 if (minor > os.Version.Minor)
                     return false;
@@ -27,7 +27,7 @@ namespace AlbeNix
                     return true;
             }
 
-            if (build > 0)
+            if (build >= 0)
             {
                 if (build > os.Version.Build)
                     return false;

@@ -241,18 +241,18 @@ namespace common.Utilities
 		/// <returns>true if the version of the operation system is equal or greater than the specified version.</returns>
 		public static bool IsWindowsVersionAtLeast(this OperatingSystem os, int major, int minor = 0, int build = 0, int revision = 0)
 		{
-			// A zero minor, build or revision means that part is not compared. (10) holds on
+			// A zero minor, build or revision is the lowest value of that part. (10) holds on
 			// 10.0.19045, and (6, 2) holds on 6.3.
 			if (major > os.Version.Major) return false;
 			if (major < os.Version.Major) return true;
 
-			if (minor > 0)
+			if (minor >= 0)
 			{
 				if (minor > os.Version.Minor) return false;
 				if (minor < os.Version.Minor) return true;
 			}
 
-			if (build > 0)
+			if (build >= 0)
 			{
 				if (build > os.Version.Build) return false;
 				if (build < os.Version.Build) return true;
