@@ -5,6 +5,7 @@ using System.Net.Sockets;
 using System.Text;
 using System.Threading;
 using solmetix.Communication;
+using solmetix.Iris;
 using solmetix.Sessions;
 using Xunit;
 
@@ -85,6 +86,40 @@ namespace solmetix.Tests
                     var header = TcpPacketHeader.FromBytes(reply);
                     Assert.Equal(1, header.packetType);
                     Assert.Equal(100u, header.connectionType);
+                }
+            }
+            finally
+            {
+                clipboard.Close();
+                dock.Stop();
+            }
+        }
+
+        // A clipboard item's JSON can reach the socket in more than one piece.
+        [Fact]
+        public void ClipboardSocket_TakesADataPacketThatArrivesInPieces()
+        {
+            var dock = new TcpListener(IPAddress.Loopback, 0);
+            dock.Start();
+            var got = new BlockingCollection<string>();
+            var clipboard = new ClipboardSocket(BidirectionalSocket.RoleType.Client);
+            try
+            {
+                Assert.True(clipboard.Start((h, d, n, id) => got.Add(Encoding.UTF8.GetString(d, 0, n)), ((IPEndPoint)dock.LocalEndpoint).Port) > 0);
+                using (var peer = dock.AcceptSocket())
+                {
+                    byte[] json = Encoding.UTF8.GetBytes("{\"type\":\"file\",\"name\":\"report.pdf\"}");
+                    var ftcHeader = new byte[8];
+                    new FTCHeader { JsonLength = (uint)json.Length }.Read(ftcHeader, 0, 8);
+                    peer.Send(new TcpPacketHeader { packetType = 5 }.ToBytes());
+                    peer.Send(ftcHeader);
+                    peer.Send(json, 0, 10, SocketFlags.None);
+                    Thread.Sleep(200);
+                    peer.Send(json, 10, json.Length - 10, SocketFlags.None);
+
+                    Assert.True(got.TryTake(out _, 5000));
+                    Assert.True(got.TryTake(out var text, 5000));
+                    Assert.Equal(Encoding.UTF8.GetString(json), text);
                 }
             }
             finally

@@ -158,7 +158,7 @@ namespace solmetix.Communication
             internalArgs.socket.Close();
         }
 
-        private static bool ReceiveAll(Socket socket, byte[] buffer, int count)
+        protected static bool ReceiveAll(Socket socket, byte[] buffer, int count)
         {
             int received = 0;
             while (received < count)

@@ -73,7 +73,11 @@ namespace solmetix.Communication
                     //1. receive the TCP header of 12 bytes
                     int tcpHeaderSize = Marshal.SizeOf(typeof(TcpPacketHeader));
 
-                    internalArgs.bytesReceived = internalArgs.socket.Receive(internalArgs.data, tcpHeaderSize, 0);
+                    internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, internalArgs.data, tcpHeaderSize) ? tcpHeaderSize : 0;
+                    if (internalArgs.bytesReceived == 0)
+                    {
+                        break;
+                    }
                     if (internalArgs.bytesReceived != tcpHeaderSize)
                     {
                         continue;
@@ -97,7 +101,7 @@ namespace solmetix.Communication
                     {
                         Log.CLogger.LOG_INFO(ModuleName, "Receive TCP_PACKET_TYPE_CMD");
                         uiReqHeader.tag = 0;
-                        internalArgs.bytesReceived = internalArgs.socket.Receive(internalArgs.data, (int)respTcpHeader.packetLen, 0);
+                        internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, internalArgs.data, (int)respTcpHeader.packetLen) ? (int)respTcpHeader.packetLen : 0;
 
                         if (internalArgs.bytesReceived == respTcpHeader.packetLen && internalArgs.onReceive != null)
                         {
@@ -117,7 +121,7 @@ namespace solmetix.Communication
                         FTCInfo vftcInfo = new FTCInfo();
                         byte[] headerBuffer = new Byte[8]; ;
 
-                        internalArgs.bytesReceived = internalArgs.socket.Receive(headerBuffer, 8, 0);
+                        internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, headerBuffer, 8) ? 8 : 0;
 
                         if (internalArgs.bytesReceived == 8)
                         {
@@ -134,7 +138,7 @@ namespace solmetix.Communication
                                 vftcInfo.JsonBuffer = new Byte[vftcInfo.Header.JsonLength];
                                 vftcInfo.JsonBufferSize = (int)vftcInfo.Header.JsonLength;
 
-                                internalArgs.bytesReceived = internalArgs.socket.Receive(vftcInfo.JsonBuffer, vftcInfo.JsonBufferSize, 0);
+                                internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, vftcInfo.JsonBuffer, vftcInfo.JsonBufferSize) ? vftcInfo.JsonBufferSize : 0;
 
                                 if (internalArgs.bytesReceived == vftcInfo.JsonBufferSize)
                                 {
@@ -150,7 +154,7 @@ namespace solmetix.Communication
                                 vftcInfo.DataBuffer = new Byte[vftcInfo.Header.DataLength];
                                 vftcInfo.DataBufferSize = (int)vftcInfo.Header.DataLength;
 
-                                internalArgs.bytesReceived = internalArgs.socket.Receive(vftcInfo.DataBuffer, vftcInfo.DataBufferSize, 0);
+                                internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, vftcInfo.DataBuffer, vftcInfo.DataBufferSize) ? vftcInfo.DataBufferSize : 0;
 
                                 if (internalArgs.bytesReceived == vftcInfo.DataBufferSize)
                                 {
@@ -164,8 +168,10 @@ namespace solmetix.Communication
 
                     }
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    Log.CLogger.LOG_INFO(ModuleName, string.Format("Receive v3 cb data failed: {0}", ex.Message));
+                    break;
                 }
             }
 
