@@ -30,7 +30,7 @@ public partial class AssignGroupDialog : ILogSource
         double leftWidth = args.NewSize.Width - _occupiedButtonWidth;
         if (leftWidth < this.DefaultGroupButton.ActualWidth)
         {
-            this.DefaultGroupButton.Width = leftWidth;
+            this.DefaultGroupButton.Width = System.Math.Max(0, leftWidth);
         }
         else
         {
