@@ -31,8 +31,7 @@ namespace solmetix.Controls
             new PropertyMetadata(0, OnLengthChanged));
 
         /// <summary>
-        /// Holds the text box of each created border in panel order; boxes are only added, never
-        /// removed, so this list can be longer than the boxes on screen.
+        /// Holds the text box of each border on the panel, in panel order.
         /// </summary>
         private List<TextBox> _lstDigitControls = new List<TextBox>();
 
@@ -149,9 +148,9 @@ namespace solmetix.Controls
 
             if (count < _lstDigitControls.Count)
             {
-                // Removes the surplus borders from the panel but keeps their text boxes in the
-                // list, so Text and FillWithText still visit them.
+                // Removes the surplus borders from the panel and their text boxes from the list.
                 InputCollectionPanel.Children.RemoveRange(count, _lstDigitControls.Count - count);
+                _lstDigitControls.RemoveRange(count, _lstDigitControls.Count - count);
             }
         }
 
@@ -304,6 +303,8 @@ namespace solmetix.Controls
 
         private void TextBox_TextChanged(object sender, TextChangedEventArgs args)
         {
+            SetCurrentValue(TextProperty, Text);
+
             if (sender is not TextBox tb)
             {
                 return;
