@@ -158,6 +158,22 @@ namespace solmetix.Controls
 
             ControlCornerRadius = new CornerRadius(circleRadius);
             CircleDiameter = circleDiameter;
+
+            // A checked knob rests at the far end, which moves with the width and diameter, so the
+            // held animation value is released and the resting offset is set again.
+            TranslateTransform transform = (TranslateTransform)mainToggleButton.Template.FindName(
+                "CircleButtonTransform",
+                mainToggleButton);
+            if (IsCheckedState && transform is not null && border is not null && toggleBorder is not null &&
+                mainToggleButton.ActualWidth > 0)
+            {
+                double offsetX = mainToggleButton.ActualWidth -
+                                (2 * (toggleBorder.Padding.Left + border.Padding.Left +
+                                      mainToggleButton.Padding.Left)) -
+                                CircleDiameter;
+                transform.BeginAnimation(TranslateTransform.XProperty, null);
+                transform.X = offsetX;
+            }
         }
 
         public Color ToggleButtonOnBackground
