@@ -44,14 +44,14 @@ namespace solmetix.Controls
         private string _historyInputKey = "";
 
         /// <summary>
-        /// The getter is true when both controls are enabled, which is the opposite of the loading
-        /// state the setter applies.
+        /// The getter is true when both controls are disabled, which matches the loading state the
+        /// setter applies.
         /// </summary>
         public bool LoadingMode
         {
             get
             {
-                return OftenList.IsEnabled && FileListView.IsEnabled;
+                return !OftenList.IsEnabled && !FileListView.IsEnabled;
             }
             set
             {
@@ -629,7 +629,11 @@ namespace solmetix.Controls
                             }
                         }
 
-                        // This fails when the list is empty, since index 0 does not exist.
+                        // An empty list has no index 0, so nothing is selected.
+                        if (lv.Items.Count == 0)
+                        {
+                            break;
+                        }
                         var item0 = lv.Items[currentIndex];
                         _DataContext.DirectoryItemsSelectedIndex = lv.Items.IndexOf(item0);
                         lv.ScrollIntoView(item0);
@@ -895,11 +899,10 @@ namespace solmetix.Controls
         private void StartAnimation()
         {
             // Only one animation task runs at a time. A show that arrives while the previous loop
-            // is still finishing is ignored, so the spinner may stay still until it is shown
-            // again.
+            // is still running clears the stop request, so that loop keeps going.
+            _stopRefresh = false;
             if (_refreshTask?.IsCompleted ?? true)
             {
-                _stopRefresh = false;
                 _refreshTask = Task.Run(async () =>
                 {
                     int idx = 0;
