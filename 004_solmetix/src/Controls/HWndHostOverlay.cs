@@ -37,12 +37,12 @@ namespace solmetix.Controls
                     Window win = this.ContentComponent as Window;
                     if (win != null)
                     {
-                        // Turning transparency off restores alpha 80, whatever Transparency
+                        // Turning transparency off restores the alpha that Transparency
                         // currently holds.
                         if (_isBackgroundTransparent)
                             win.Background = new SolidColorBrush(Color.FromArgb(0, 0, 0, 0));
                         else
-                            win.Background = new SolidColorBrush(Color.FromArgb(80, 0, 0, 0));
+                            win.Background = new SolidColorBrush(Color.FromArgb(_transparency, 0, 0, 0));
                     }
                 }
             }
@@ -54,13 +54,13 @@ namespace solmetix.Controls
         public byte Transparency
         {
             get { return _transparency; }
-            // Once Load has run, this repaints the window at once; before Load, the value is only
-            // stored for Load to use.
+            // Once Load has run, this repaints the window at once unless the background is
+            // transparent; before Load, the value is only stored for Load to use.
             set
             {
                 this._transparency = value;
                 Window win = this.ContentComponent as Window;
-                if (win != null)
+                if (win != null && !_isBackgroundTransparent)
                 {
                     win.Background = new SolidColorBrush(Color.FromArgb(value, 0, 0, 0));
                 }
@@ -76,6 +76,7 @@ namespace solmetix.Controls
             base.Load();
 
             var oldContent = this.Content;
+            this.Content = null;
 
             Window win = new Window();
             win.Width = 1;

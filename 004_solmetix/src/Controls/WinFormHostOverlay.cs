@@ -24,6 +24,7 @@ namespace solmetix.Controls
             base.Load();
 
             var oldContent = this.Content;
+            this.Content = null;
 
             UserControl control = new UserControl();
             control.Background = new SolidColorBrush(Color.FromArgb(0, 0, 0, 0));
