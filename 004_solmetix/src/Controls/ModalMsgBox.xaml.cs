@@ -113,9 +113,8 @@ namespace solmetix.Controls {
                 if (textBox != null) {
                     TextBoxInputCounting.Text = $"{textBox.Text.Length}/{vm.InputTextLimitation}";
                     if (!vm.AllowSubmitEmpty) {
-                        // This trims only spaces, while the initial check trims all whitespace, so
-                        // tab-only text enables the button here.
-                        if (string.IsNullOrEmpty(textBox.Text.Trim(' '))) {
+                        // This trims all whitespace, matching the initial check.
+                        if (string.IsNullOrEmpty(textBox.Text.Trim())) {
                             PrimaryButton.IsEnabled = false;
                         }
                         else {
@@ -147,8 +146,8 @@ namespace solmetix.Controls {
         private void StartAnimation() {
             // A new loop starts only when none is running; a loop still counting down its delay
             // just resumes, since the stop flag is cleared.
+            _stopLoading = false;
             if (_loadingTask?.IsCompleted ?? true) {
-                _stopLoading = false;
                 _loadingTask = Task.Run(async () => {
                     int idx = 0;
                     do {
