@@ -15,12 +15,20 @@ namespace solmetix.Controls
     public partial class OptionItem : UserControl
     {
         /// <summary>
-        /// The name registered here differs from the CLR wrapper name ItemType, so XAML bindings or
-        /// styles that target "ItemType" do not reach this property; only the ItemType setter runs
-        /// SetControlType.
+        /// Registered under the CLR wrapper name ItemType; every change runs SetControlType
+        /// through OnItemTypeChanged.
         /// </summary>
         public static readonly DependencyProperty ItemTypeProperty =
-            DependencyProperty.Register("ItemTypeProperty", typeof(string), typeof(OptionItem), new PropertyMetadata(""));
+            DependencyProperty.Register("ItemType", typeof(string), typeof(OptionItem), new PropertyMetadata("", OnItemTypeChanged));
+
+        private static void OnItemTypeChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            OptionItem control = d as OptionItem;
+            if (control != null)
+            {
+                control.SetControlType(e.NewValue as string);
+            }
+        }
 
         /// <summary>
         /// Registered under the name "Text" while the wrapper is TitleText, so bindings must use
@@ -150,11 +158,10 @@ namespace solmetix.Controls
         public string ItemType
         {
             get { return (string)GetValue(ItemTypeProperty); }
-            // SetControlType runs only through this CLR setter; a value set by binding, style or
-            // SetValue changes the stored property but not which control is visible.
+            // SetControlType runs from OnItemTypeChanged, so values set by binding, style or
+            // SetValue also change which control is visible.
             set
             {
-                SetControlType(value);
                 SetValue(ItemTypeProperty, value);
             }
 
