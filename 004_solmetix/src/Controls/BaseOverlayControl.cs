@@ -19,7 +19,7 @@ namespace solmetix.Controls
 
         void OverlayControl_Loaded(object sender, RoutedEventArgs args)
         {
-            if (this._immediately)
+            if (this._immediately && this.ContentComponent == null)
             {
                 this.Load();
             }

@@ -24,7 +24,7 @@ namespace solmetix.Controls
 
         void OverlayControl_Loaded(object sender, RoutedEventArgs e)
         {
-            if (this._immediately)
+            if (this._immediately && this.host == null)
             {
                 this.Load();
             }
@@ -54,6 +54,7 @@ namespace solmetix.Controls
                 }
             }
 
+            this.Content = null;
             w = new OverlayWindow();
             w.Content = oldContent;
             // Show forces the handle to be created, and Hide keeps the window from flashing as a
