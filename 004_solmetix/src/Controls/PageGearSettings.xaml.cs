@@ -66,9 +66,9 @@ public partial class PageGearSettings : UserControl, ILogSource
     {
         if (_adornerPlaceholder == null)
         {
-            // The placeholder is attached once, only after the width first reaches 322 and the
-            // adorner layer exists; until then no hint is drawn on the note.
-            if (args.NewSize.Width >= 322)
+            // The placeholder is attached once, only after the width first reaches 322, the view
+            // model is set and the adorner layer exists; until then no hint is drawn on the note.
+            if (args.NewSize.Width >= 322 && _DataContext is not null)
             {
                 var layer = AdornerLayer.GetAdornerLayer(TextBoxNote);
                 if (layer != null)
