@@ -190,6 +190,7 @@ namespace solmetix.Controls
 
 		protected override void OnOpened(EventArgs args)
 		{
+			base.OnOpened(args);
 			UpdateWindow();
 		}
 
