@@ -17,9 +17,9 @@ namespace solmetix.Controls
 		public SessionConnectingView()
 		{
 			InitializeComponent();
-			// The view model is read once here; if DataContext is not set yet it stays null, and
-			// later data context changes are not picked up.
+			// The view model is read here and again whenever the data context changes.
 			vm = (SessionConnectingViewModel)this.DataContext;
+			this.DataContextChanged += (s, e) => vm = e.NewValue as SessionConnectingViewModel;
 		}
 		private BitmapImage LoadImage(string filename)
 		{
