@@ -30,6 +30,7 @@ namespace solmetix.Controls
 
         void OverlayControl_Loaded(object sender, RoutedEventArgs e)
         {
+            this.Dispose();
             this._win = new WatermarkWindow(this._info);
             // The hook is set before Show, so messages sent during window creation also reach it.
             this._win.WndProcHook = this._wndProcHook;
