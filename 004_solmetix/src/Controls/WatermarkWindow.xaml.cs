@@ -14,7 +14,7 @@ namespace solmetix.Controls
     public partial class WatermarkWindow : Window
     {
         /// <summary>
-        /// A single Message is reused for every call, with only Msg, WParam and LParam refreshed.
+        /// A single Message is reused for every call, with Msg, WParam and LParam refreshed and Result cleared.
         /// </summary>
         private System.Windows.Forms.Message _msg;
 
@@ -73,6 +73,7 @@ namespace solmetix.Controls
                 _msg.Msg = msg;
                 _msg.WParam = wParam;
                 _msg.LParam = lParam;
+                _msg.Result = IntPtr.Zero;
 
                 WndProcHook(ref _msg);
                 handled = _msg.Result != IntPtr.Zero;
