@@ -32,6 +32,8 @@ namespace solmetix.Controls
 			TabRemote item = this.DataContext as TabRemote;
 			if (item != null)
 			{
+				if (_DataContext != null)
+					_DataContext.ArObjects.CollectionChanged -= ArObjects_CollectionChanged;
 				_DataContext = item;
 				_DataContext.ArObjects.CollectionChanged += ArObjects_CollectionChanged;
 			}
@@ -148,7 +150,7 @@ namespace solmetix.Controls
 
 		private void ArListView_OnSelectionChanged(object sender, SelectionChangedEventArgs e)
 		{
-			ArObjectItem arObjectItem = sender as ArObjectItem;
+			ArObjectItem arObjectItem = ArListView.SelectedItem as ArObjectItem;
 			int index = ArListView.Items.IndexOf(arObjectItem);
 
 			if (_DataContext.ArObjectSelectedIndex != index)
