@@ -1,6 +1,8 @@
+using System;
 using System.Text;
 using System.Text.Json.Nodes;
 using common.ClipboardHelper;
+using solmetix.DragDrop;
 using solmetix.Flows;
 using solmetix.Iris;
 using solmetix.Utilities;
@@ -30,6 +32,25 @@ namespace solmetix.Tests
 
             Assert.Equal(13, scd.Type);
             Assert.Equal(text, scd.Data.ToHexArray());
+        }
+
+        // The local clipboard's file list as the session sends it to the streamer for a paste
+        // (DragDropFileUtil.PackJsonInfo, "updateClipboard"): each date is the file's FILETIME in
+        // decimal, here one whose low half has its top bit set.
+        [Fact]
+        public void ClipboardFileList_CarriesTheDatesOfTheFiles()
+        {
+            var modified = new DateTime(2024, 3, 5, 14, 8, 0, DateTimeKind.Utc);
+            var file = new DragDropFileUtil.DropFileInfo
+            {
+                FileName = "report.pdf", FileFullPath = @"C:\docs\report.pdf", FileSize = 1234,
+                CreationTime = Time.FromDateTime(modified), LastAccessTime = Time.FromDateTime(modified), LastWriteTime = Time.FromDateTime(modified),
+            };
+
+            JsonNode packed = JsonNode.Parse(DragDropFileUtil.PackJsonInfo("updateClipboard", "", new[] { file }))["files"][0];
+
+            Assert.Equal(modified.ToFileTime().ToString(), (string)packed["modifyDate"]);
+            Assert.Equal(modified.ToFileTime().ToString(), (string)packed["createDate"]);
         }
     }
 }

@@ -88,11 +88,11 @@ namespace solmetix.DragDrop
                     if (requestType != "fileDragEnter" && requestType != "fileListRequest")
                     {
                         jsonFile["fileSize"] = info.FileSize.ToString();
-                        UInt64 uTime = ((UInt64)info.CreationTime.dwHighDateTime << 32) + (UInt64)info.CreationTime.dwLowDateTime;
+                        UInt64 uTime = ((UInt64)info.CreationTime.dwHighDateTime << 32) + (UInt64)(uint)info.CreationTime.dwLowDateTime;
                         jsonFile["createDate"] = uTime.ToString();
-                        uTime = ((UInt64)info.LastAccessTime.dwHighDateTime << 32) + (UInt64)info.LastAccessTime.dwLowDateTime;
+                        uTime = ((UInt64)info.LastAccessTime.dwHighDateTime << 32) + (UInt64)(uint)info.LastAccessTime.dwLowDateTime;
                         jsonFile["accessDate"] = uTime.ToString();
-                        uTime = ((UInt64)info.LastWriteTime.dwHighDateTime << 32) + (UInt64)info.LastWriteTime.dwLowDateTime;
+                        uTime = ((UInt64)info.LastWriteTime.dwHighDateTime << 32) + (UInt64)(uint)info.LastWriteTime.dwLowDateTime;
                         jsonFile["modifyDate"] = uTime.ToString();
                         JsonObject jsonAttr = new JsonObject { ["isHidden"] = info.IsHiddenFile ? "1" : "0", ["isSystem"] = info.IsSystemFile ? "1" : "0", ["isReadonly"] = info.IsReadOnly ? "1" : "0" };
                         var jsonAttrs = new JsonArray();
@@ -251,7 +251,16 @@ namespace solmetix.DragDrop
             string strRootFolder = "";
             foreach (string item in listFiles)
             {
-                FileAttributes faFiles = File.GetAttributes(item);
+                FileAttributes faFiles;
+                try
+                {
+                    faFiles = File.GetAttributes(item);
+                }
+                catch (Exception ex)
+                {
+                    Log.CLogger.LOG_ERR(ModuleName, "Failed to get attributes of ({0}), error:{1}({2}),", item, ex.Message, ex.HResult);
+                    continue;
+                }
                 string strFileName = "";
                 int nPos = item.LastIndexOf("\\");
                 if (nPos >= 0 && nPos + 1 < item.Length)

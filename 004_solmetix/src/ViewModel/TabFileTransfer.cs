@@ -293,7 +293,7 @@ namespace solmetix.ViewModel
                                                                   fi.TypeName, 
                                                                   fi.IsDirectory(), 
                                                                   fi.IsDirectory() ? -1L : (long)fi.FileSize, 
-                                                                  ((long)fi.ModifyTime.dwHighDateTime << 32) + fi.ModifyTime.dwLowDateTime, 
+                                                                  ((long)fi.ModifyTime.dwHighDateTime << 32) + (uint)fi.ModifyTime.dwLowDateTime, 
                                                                   (fi.ModifyTime.dwHighDateTime == 0 && fi.ModifyTime.dwLowDateTime == 0) ? "" : Utilities.Time.FromFILETIME(fi.ModifyTime).ToString(_dateTimeFormat),
                                                                   null, 
                                                                   idx);
