@@ -646,7 +646,7 @@ public class FileTransferHelper : solmetix.Log.ILogSource, solmetix.Sessions.FTC
 		// is shown instead of a speed.
 		uint interval = (uint)((Environment.TickCount - _tickCount) / 1000);
 
-		if (_tickCount > 0 && interval > 0)
+		if (_tickCount != 0 && interval > 0)
 		{
 			lock (_lockFileBLock)
 			{

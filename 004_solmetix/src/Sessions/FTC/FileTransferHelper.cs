@@ -632,7 +632,7 @@ namespace solmetix.Sessions.FTC
             // Whole seconds since the current file's task was added; in the first second this is
             // 0, which takes the else branch below and avoids a division by zero in the speed.
             uint tickCount = (uint)((Environment.TickCount - _tickCount)/1000); // unit is second
-            if (_tickCount > 0 && tickCount > 0)
+            if (_tickCount != 0 && tickCount > 0)
             {
                 lock (_lockFileBLock)
                 {
