@@ -235,6 +235,10 @@ namespace solmetix.Flows
                                 {
                                     cTab.DisplayName = myDisplayName.Substring(0, i);
                                 }
+                                else
+                                {
+                                    cTab.DisplayName = myDisplayName;
+                                }
                             }
                         }
                     }, 500);
