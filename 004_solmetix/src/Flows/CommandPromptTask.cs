@@ -154,7 +154,7 @@ namespace solmetix.Flows
                     // The current state is read from the icon on the toolbar button. While full
                     // screen is active the icon is "end full screen", so this is true and a cancel
                     // request is sent.
-                    bool isFullScreen = tabVM.FullScreenMenuItem.IconUri.IndexOf("icon_toolbar_end_full_screen") > -1;
+                    bool isFullScreen = tabVM?.FullScreenMenuItem.IconUri.IndexOf("icon_toolbar_end_full_screen") > -1;
 
                     // Do request
                     if (isFullScreen)
@@ -790,13 +790,12 @@ namespace solmetix.Flows
 
                 // This loop re-prompts while the entered account contains the account the client
                 // itself is logged in with. Each retry sets error type 12 and the pre-filled flag.
-                // Because Contains is used, an empty login account matches every entry and the
-                // loop never exits.
+                // Cancelling the dialog, or an empty login account, ends the loop.
                 while (true)
                 {
                     (isCancel, newCredential) = await ShowOSCAsync(credential, false, isPred, false);
 
-                    if (!newCredential.Account.Contains(_sessionDataModel.BaseSetting.LoginInformation.Account))
+                    if (isCancel || string.IsNullOrEmpty(_sessionDataModel.BaseSetting.LoginInformation.Account) || !newCredential.Account.Contains(_sessionDataModel.BaseSetting.LoginInformation.Account))
                     {
                         break;
                     }
