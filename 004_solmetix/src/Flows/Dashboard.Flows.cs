@@ -208,8 +208,8 @@ namespace solmetix.Flows
             {
                 // Blocks the caller until the save finishes; an id above zero means success.
                 int id = AsyncHelper.RunSync(async () => await SosInvitationTemplateSave(sosiVM));
-                // A save counts as failed unless customization is allowed, even with a valid id.
-                if (id > 0 && sosiVM.AllowCustomization)
+                // A save counts as succeeded whenever a valid id comes back.
+                if (id > 0)
                 {
                     CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Saved ID:{0}", id);
                     sosiVM.Modified = SosInviteViewModel.ModifiedFlag.None;
