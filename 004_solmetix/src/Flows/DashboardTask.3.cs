@@ -374,20 +374,29 @@ namespace solmetix.Flows
 
                 if (args.Length <= 1)
                 {
-                    tabVM.UserAccount = _sessionDataModel.BaseSetting.LoginInformation.Account;
-                    tabVM.SsoAccount = _sessionDataModel.BaseSetting.LoginInformation.Account;
+                    if (tabVM != null)
+                    {
+                        tabVM.UserAccount = _sessionDataModel.BaseSetting.LoginInformation.Account;
+                        tabVM.SsoAccount = _sessionDataModel.BaseSetting.LoginInformation.Account;
+                    }
 
                     ClientDataObj.MyAccounts.TryRemove(_sessionDataModel.BaseSetting.LoginInformation.Account, out var loginInfo);
                     AsyncHelper.RunInUIThread(() =>
                     {
-                        tabVM.OnSwitchUI?.Invoke((UILoginMode)(loginInfo.IsSSO ? 1 : 0));
+                        if (loginInfo != null)
+                        {
+                            tabVM?.OnSwitchUI?.Invoke((UILoginMode)(loginInfo.IsSSO ? 1 : 0));
+                        }
                     });
                     ClientDataObj.ReasonForLogout = LogoutReason.EndSession;
                 }
                 else if (string.IsNullOrEmpty(accountInput))
                 {
-                    tabVM.UserAccount = string.Empty;
-                    tabVM.SsoAccount = string.Empty;
+                    if (tabVM != null)
+                    {
+                        tabVM.UserAccount = string.Empty;
+                        tabVM.SsoAccount = string.Empty;
+                    }
                     ClientDataObj.ReasonForLogout = LogoutReason.AddAccount;
                 }
 
@@ -737,7 +746,7 @@ namespace solmetix.Flows
             if (APIHandlerBasicCheck("run diagnostic tool"))
             {
                 var connInfo = ConstructConnectInfo(srsUuid, SessionTypeDefs.Diagnostic);
-                _srAPIHandler.DoRunDiagnosticTool(srsUuid, connInfo);
+                return _srAPIHandler.DoRunDiagnosticTool(srsUuid, connInfo);
             }
             return false;
 
