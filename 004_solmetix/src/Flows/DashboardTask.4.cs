@@ -346,7 +346,7 @@ namespace solmetix.Flows
                             // The notification poll timer is armed only when the server sends an
                             // interval; the 1000 fallback applies only if the value turns null
                             // between the check and the read.
-                            SetTimer(25, (int)(policySrc.Commands.UpdateNotification ?? 1000u), OnTimerGetNotification);
+                            SetTimer(25, (int)((policySrc.Commands.UpdateNotification * 1000u) ?? 1000u), OnTimerGetNotification);
                         }
                         // A non-empty gateway connects the web socket and marks it open.
                         if (!string.IsNullOrEmpty(_sessionDataModel.PolicySrc.WebSocket.ApiGateway)) {
