@@ -119,7 +119,7 @@ namespace solmetix.Flows
                                         tabVM.OnFillInfo?.Invoke(tabVM.SsoAccount, string.Empty, CloudAuthMethod.SSO);
                                     }
                                 }
-                                else if (string.IsNullOrEmpty(tabVM.UserAccount))
+                                else if (tabVM.AuthMethod != (int)CloudAuthMethod.SSO && string.IsNullOrEmpty(tabVM.UserAccount))
                                 {
                                     tabVM.UserAccount = _sessionDataModel.BaseSetting.LoginInformation.Account;
                                     if (tabVM.StayLoggedIn)
