@@ -517,6 +517,8 @@ namespace solmetix.Flows
             return RemoteUsbAutoRedirectHelper.UninstallUsbService(true);
         }
 
+        private bool _isUsbStubTimeoutArmed;
+
         private void OnTimerCheckUsbStub()
         {
             KillTimer((int)OnTimer.CheckUsbStub);
@@ -526,6 +528,7 @@ namespace solmetix.Flows
             if (CheckInstallUsbStubDone(!this._isDeviceRedirectionDrvInstalled))
             {
                 KillTimer((int)OnTimer.CheckUsbStubTimeout);
+                _isUsbStubTimeoutArmed = false;
                 if (Tabs.FindFirst<TabOptionConfig>(out var tabVM))
                 {
                     this._isDeviceRedirectionDrvInstalled = !this._isDeviceRedirectionDrvInstalled;
@@ -534,10 +537,15 @@ namespace solmetix.Flows
             }
             else
             {
-                // If the service has not reached the target yet, this arms a timeout instead of
-                // re-arming the check. The check timer was already killed above, so a later check
-                // only happens if something else sets it again.
-                SetTimer((int)OnTimer.CheckUsbStubTimeout, TIMESPAN_IDLE_CHECK, OnTimerCheckUsbStubTimeout);
+                // If the service has not reached the target yet, the check is re-armed for the next
+                // second, as the request armed it, and a timeout is armed once for the pending
+                // operation.
+                SetTimer((int)OnTimer.CheckUsbStub, 1 * 1000, OnTimerCheckUsbStub);
+                if (!_isUsbStubTimeoutArmed)
+                {
+                    _isUsbStubTimeoutArmed = true;
+                    SetTimer((int)OnTimer.CheckUsbStubTimeout, TIMESPAN_IDLE_CHECK, OnTimerCheckUsbStubTimeout);
+                }
             }
         }
 
@@ -548,6 +556,7 @@ namespace solmetix.Flows
             // before the request.
             KillTimer((int)OnTimer.CheckUsbStubTimeout);
             KillTimer((int)OnTimer.CheckUsbStub);
+            _isUsbStubTimeoutArmed = false;
 
             CLogger.LOG_ERR(ModuleName, "[Opt] {0} Usb Stub timeout.", (!this._isDeviceRedirectionDrvInstalled ? "Install" : "Uninstall"));
             if (Tabs.FindFirst<TabOptionConfig>(out var tabVM))
