@@ -543,9 +543,8 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
             if (strAccount != _sessionDataModel.BaseSetting.LoginInformation.Account)
             {
                 nRes = -726;
-                // Logs only the first 3 characters; this throws for a non-empty account shorter
-                // than 3.
-                CLogger.LOG_DEBUG(ModuleName, "[QuickLaunch] Wrong account...{0}***", strAccount?.Substring(0, 3));
+                // Logs at most the first 3 characters.
+                CLogger.LOG_DEBUG(ModuleName, "[QuickLaunch] Wrong account...{0}***", strAccount?.Substring(0, Math.Min(3, strAccount.Length)));
             }
         }
         return nRes;
@@ -659,7 +658,7 @@ public partial class DashboardTask : BgTask, ILogSource, IDataBindingNotificatio
         SosInvitationProceedInProgress(sosiVM, () =>
         {
             var res = AsyncHelper.RunSync(() => DeleteSosTemplateId(sosiVM));
-            CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Deleted rc:{0}", res.Result);
+            CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Deleted rc:{0}", res?.Result);
 
             // Only 20200 counts as success. A null result falls through to the failure dialog.
             if (res?.Result == 20200)
