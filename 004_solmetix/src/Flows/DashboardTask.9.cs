@@ -90,7 +90,7 @@ namespace solmetix.Flows
 
                 // The comparison ignores case, so changing only the letter case of a name counts
                 // as the same name and nothing is renamed.
-                if (newGroupName.Equals(oldGroupName, StringComparison.InvariantCultureIgnoreCase))
+                if (string.IsNullOrEmpty(newGroupName) || newGroupName.Equals(oldGroupName, StringComparison.InvariantCultureIgnoreCase))
                 {
                     CLogger.LOG_INFO(ModuleName, "Abort to rename group due to the same string or invalid string.");
                     return;
