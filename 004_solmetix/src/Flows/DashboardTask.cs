@@ -218,18 +218,21 @@ namespace solmetix.Flows
                             if (HomePage == HomePageType.SosPlusComputerList)
                             {
                                 TabBase tabHome = TryGetHomePage();
-                                // A TabInfo is built just for this dispatch and is never added to
-                                // Tabs; UITemplateId -1 marks it as not created from a template.
-                                tabInfo = new TabInfo
+                                if (tabHome != null)
                                 {
-                                    UITemplateId = -1,
-                                    Key = tabHome.UIKey,
-                                    ViewModel = tabHome,
-                                    SocketId = socketId
-                                };
-                                // The key in the message is rewritten so that downstream handlers
-                                // see the home tab's key rather than the unknown one.
-                                jNode["UIKey"] = tabHome.UIKey;
+                                    // A TabInfo is built just for this dispatch and is never added to
+                                    // Tabs; UITemplateId -1 marks it as not created from a template.
+                                    tabInfo = new TabInfo
+                                    {
+                                        UITemplateId = -1,
+                                        Key = tabHome.UIKey,
+                                        ViewModel = tabHome,
+                                        SocketId = socketId
+                                    };
+                                    // The key in the message is rewritten so that downstream handlers
+                                    // see the home tab's key rather than the unknown one.
+                                    jNode["UIKey"] = tabHome.UIKey;
+                                }
                             }
                         }
 
@@ -705,19 +708,19 @@ namespace solmetix.Flows
                     break;
 
                 case "ShowBusinessSupport":
-                    Process.Start(new ProcessStartInfo(URL_SELRONO_BUSINESS_SUPPORT));
+                    Process.Start(new ProcessStartInfo(URL_SELRONO_BUSINESS_SUPPORT) { UseShellExecute = true });
                     break;
 
                 case "CheckServerConnectivity":
-                    Process.Start(new ProcessStartInfo(URI_SELRONO_SERVER_CONNECTIVITY));
+                    Process.Start(new ProcessStartInfo(URI_SELRONO_SERVER_CONNECTIVITY) { UseShellExecute = true });
                     break;
 
                 case "CheckServerStatus":
-                    Process.Start(new ProcessStartInfo(URL_SELRONO_SERVER_STATUS));
+                    Process.Start(new ProcessStartInfo(URL_SELRONO_SERVER_STATUS) { UseShellExecute = true });
                     break;
 
                 case "ShowSetupRemotePrint":
-                    Process.Start(new ProcessStartInfo(URL_SETUP_REMOTE_PRINT));
+                    Process.Start(new ProcessStartInfo(URL_SETUP_REMOTE_PRINT) { UseShellExecute = true });
                     break;
 
                 case "ShowSendDebugLog":
@@ -892,9 +895,11 @@ namespace solmetix.Flows
             TabInfo tabInfo;
             if (Tabs.TryGetValue(tabBase.UIKey, out tabInfo))
             {
-                // The task is not awaited, so exceptions thrown by the command handlers are never
-                // seen here.
-                ExecuteCommandAction(param, tabInfo, new JsonObject());
+                // The task is not awaited; exceptions thrown by the command handlers are logged
+                // when it faults.
+                _ = ExecuteCommandAction(param, tabInfo, new JsonObject()).ContinueWith(
+                    t => CLogger.LOG_ERR(ModuleName, "ExecuteCommandAction({0}) failed:{1}", param, t.Exception),
+                    TaskContinuationOptions.OnlyOnFaulted);
             }
         }
 
