@@ -250,7 +250,7 @@ namespace solmetix.Flows
                 credential.SessionType = SessionType;
                 // The window is brought to the front only before SSH is established, so a
                 // re-prompt during a live session does not grab focus.
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)IRIS_SESSION_STATUS.SESSION_STATUS_SSH_ESTABLISHED))
+                if (tabVM != null && !_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)IRIS_SESSION_STATUS.SESSION_STATUS_SSH_ESTABLISHED))
                     RequestSetWindowState(tabVM.UIKey, WinState.BringToFront);
 
                 (isCancel, newCredential) = await RequestOSCredentialAsync(credential);
@@ -463,9 +463,16 @@ namespace solmetix.Flows
 
             if ( cmd == "closetab" || cmd == "CloseWindow" )
             {
-                // Each file-transfer tab asks for confirmation if a transfer is in progress, and
-                // closes directly otherwise.
-                Tabs.IterateTabAndDo<TabFileTransfer>(ConfirmCloseTab);
+                // The tab asks for confirmation if a transfer is in progress, and closes directly
+                // otherwise; closing the window does so for each file-transfer tab.
+                if (cmd == "closetab" && tabVM is TabFileTransfer ftTab)
+                {
+                    ConfirmCloseTab(ftTab);
+                }
+                else
+                {
+                    Tabs.IterateTabAndDo<TabFileTransfer>(ConfirmCloseTab);
+                }
             }
 
             return canDispatch;
@@ -708,14 +715,14 @@ namespace solmetix.Flows
                 credential.AllowSaveCredential = _sessionDataModel.PolicySrc.SecurityControl.AllowSaveOSC;
                 bool isFirstErrorResponse = false;
 
-                // The dialog is shown again for as long as the entered account contains the cloud
-                // login account. Each repeat sets ErrorType 12 and marks the prompt as a follow-up
-                // error response.
+                // Unless cancelled, the dialog is shown again for as long as the entered account
+                // contains the cloud login account. Each repeat sets ErrorType 12 and marks the
+                // prompt as a follow-up error response.
                 while (true)
                 {
                     (isCancel, newCredential) = await ShowOSCAsync(credential, false, isFirstErrorResponse, false);
                     //Make sure newCredential is not failed credential
-                    if (!newCredential.Account.Contains(_sessionDataModel.BaseSetting.LoginInformation.Account))
+                    if (isCancel || !newCredential.Account.Contains(_sessionDataModel.BaseSetting.LoginInformation.Account))
                     {
                         break;
                     }
