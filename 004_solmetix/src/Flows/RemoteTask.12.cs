@@ -432,7 +432,7 @@ namespace solmetix.Flows
                 // The history is cleared first so it holds only the devices detached by this
                 // press. A later press then re-attaches exactly that set.
                 _attachHistory.Clear();
-                foreach (var item in RemoteDevices)
+                foreach (var item in RemoteDevices.ToList())
                 {
                     if (item.IsSelfAttach)
                     {
