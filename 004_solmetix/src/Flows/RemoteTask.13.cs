@@ -305,7 +305,7 @@ namespace solmetix.Flows
                     return;
                 }
 
-                ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_CANNOT_CONNECT_HEADER, Properties.Resources.IDS_CANNOT_CONNECT_HEADER + $"({extCode})" + "\n{{0}}",
+                ShowModalMessageBoxWithHyperlinkInline(Properties.Resources.IDS_CANNOT_CONNECT_HEADER, Properties.Resources.IDS_CANNOT_CONNECT_HEADER + $"({extCode})" + "\n{0}",
                     Properties.Resources.IDS_DIAGNOSTIC_RUN_TOOL, string.Format("{0}?sessiontype=diag&uuid={1}", Consts.URI_V3, _sessionDataModel.BaseSetting.SrsUUID)
                     , link2Target: "", "", "", "", ModalMsgBoxType.Common,
                     new KeyValuePair<string, Action<object?>>[]
@@ -338,7 +338,7 @@ namespace solmetix.Flows
                 tabVM?.OnShowMask?.Invoke(true);
             });
 
-            ShowNotificationView(Properties.Resources.IDS_RECONNECTING_S, displayDuration, iconType);
+            ShowNotificationView(msg, displayDuration, iconType);
         }
 
         private void HideLoadingViewAndSelfMask()
@@ -405,9 +405,10 @@ namespace solmetix.Flows
                 {
                     // Only a change from the last reported size triggers a request. Steady window
                     // sizes therefore cost nothing beyond the size query.
-                    if (size.Width != _sizeRDPAdaptiveRenderArea.Width || size.Height != _sizeRDPAdaptiveRenderArea.Height)
+                    if (Math.Max(Math.Min(size.Width, RDP_MAX_DIMENSION), RDP_MIN_DIMENSION_WIDTH) != _sizeRDPAdaptiveRenderArea.Width ||
+                        Math.Max(Math.Min(size.Height, RDP_MAX_DIMENSION), RDP_MIN_DIMENSION_HEIGHT) != _sizeRDPAdaptiveRenderArea.Height)
                     {
-                        // Clamping happens after the change test, and the clamped value is what
+                        // The change test compares clamped values, and the clamped value is what
                         // gets stored for the next comparison.
                         if (size.Width > RDP_MAX_DIMENSION)
                             size.Width = RDP_MAX_DIMENSION;
