@@ -51,7 +51,7 @@ namespace solmetix.Flows
 
             AsyncHelper.RunInUIThread(async () =>
             {
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)SRSFLAG5InSessionStatus.SRSFLAG5InSessionStatus_Enum.SRS_FLAG5_IN_SESSION_STATUS_IS_MONITOR_MODE)) {
+                if (_sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.IsFlagOn((uint)SRSFLAG5InSessionStatus.SRSFLAG5InSessionStatus_Enum.SRS_FLAG5_IN_SESSION_STATUS_IS_MONITOR_MODE)) {
                     while (true) {
                         await Task.Delay(30);
                         if (IsMonitorMenuEnabled()) {
@@ -115,10 +115,10 @@ namespace solmetix.Flows
                     // The old media manager is disposed and cleared before the retry is requested,
                     // so the retry builds a fresh one. _needHandleMediaClosed is cleared first so
                     // the close event from the old media does not end the session.
+                    _needHandleMediaClosed = false;
                     _mediaManager.Dispose();
                     _mediaManager = null;
                     _remoteUIMode = (uint)REMOTEUI_MODE.RM_RETRY_SESSION;
-                    _needHandleMediaClosed = false;
                     RequestRetryDisplaySession();
                     // This return skips SendExitSessionMsg, because the session continues as a
                     // retry.
@@ -572,7 +572,7 @@ namespace solmetix.Flows
             // Constrained by view handling
             Tabs.IterateTabAndDo(async (tabVM, objEx) =>
             {
-                RemoteTask remoteCtrl = (RemoteTask)objEx;
+                RemoteTask remoteCtrl = this;
                 UInt32 mediaResolutionFlags = remoteCtrl._sessionDataModel.Preference.MediaResolution;
                 string status;
                 // The microphone is enabled only when both the local preference and the new
@@ -1031,7 +1031,7 @@ namespace solmetix.Flows
                 // and the paths are still cleared, so a later cleanup does not retry.
                 if (step == (int)CliprdrStatus.STEP_FILE_TRANSFER_TOREMOTE_CLEANUP)
                 {
-                    if (downloadedTempFilePath == null) return;
+                    if (downloadedTempFilePath == null) { CreateClipDataObject(step, msg); return; }
                     CLogger.LOG_INFO(ModuleName, "Handle_SRS_HOST_FILE_TRANSFER_STEP downloadedTempFilePath delete({0})", notificationClrTransferTempFile);
                     try
                     {
@@ -1318,9 +1318,9 @@ namespace solmetix.Flows
                     break;
 
                 default:
-                    // msg is inserted into the JSON unescaped, so a quote in msg makes the text
-                    // invalid JSON.
-                    _ipcHandler.Send(IPC_ROLE.SRC_MAIN, IPC_OBJ_EVENT.COMMON_ERROR, 0, (int)extNumber, $"{{\"param\":0, \"errCode\": {errCode}, \"msg\":\"{msg}\"}}", this);
+                    // msg is encoded as a JSON string value before it is inserted into the
+                    // JSON text.
+                    _ipcHandler.Send(IPC_ROLE.SRC_MAIN, IPC_OBJ_EVENT.COMMON_ERROR, 0, (int)extNumber, $"{{\"param\":0, \"errCode\": {errCode}, \"msg\":{JsonSerializer.Serialize(msg)}}}", this);
                     break;
             }
         }
@@ -1329,11 +1329,8 @@ namespace solmetix.Flows
         {
             if (nErrCode != 0)
             {
-                Tabs.IterateTabAndDo((tabVM) =>
-                {
-                    // This sends one result message per tab, not one in total.
-                    _ipcHandler.Send(IPC_ROLE.SRC_MAIN, IPC_OBJ_EVENT.SRS_HOST_FEATURES_UPDATE_RESULT, nErrCode, 0, null, this);
-                });
+                // This sends one result message in total.
+                _ipcHandler.Send(IPC_ROLE.SRC_MAIN, IPC_OBJ_EVENT.SRS_HOST_FEATURES_UPDATE_RESULT, nErrCode, 0, null, this);
                 CLogger.LOG_INFO(ModuleName, "SessionCtrl OnUpdateResult:{0}", nErrCode);
             }
 
