@@ -62,9 +62,9 @@ namespace solmetix.Flows
                 Windows = AttachableObjHelper.GetWindows(obj.type)
             };
 
-            // ArObjects is changed on the UI thread, because this method may resume on a worker
-            // thread after the await.
-            Application.Current.Dispatcher.Invoke(() => { tabVM.ArObjects.Add(item); });
+            // ArObjectCtrlList is changed on the UI thread, because this method may resume on a
+            // worker thread after the await.
+            Application.Current.Dispatcher.Invoke(() => { info.ArObjectCtrlList.Add(item); });
 
             return true;
         }
@@ -94,7 +94,7 @@ namespace solmetix.Flows
             {
                 // With param 1 the display is paused. The icon and title are chosen by that value.
                 tabVM.SosArPauseDisplayMenuItem.IconUri = param == 1 ? "icon_toolbar_ar_pause" : "icon_toolbar_ar_play";
-                tabVM.SosArPauseDisplayMenuItem.Title = param == 1 ? Resources.IDS_TOOLBAR_BTN_PAUSE_DISPLAY : Resources.IDS_TOOLBAR_BTN_START_DISPLAY;
+                tabVM.SosArPauseDisplayMenuItem.Title = param == 1 ? Resources.IDS_TOOLBAR_BTN_START_DISPLAY : Resources.IDS_TOOLBAR_BTN_PAUSE_DISPLAY;
             }
         }
         /// <summary>
