@@ -116,10 +116,10 @@ namespace solmetix.Flows
 
                         if (received && buildComplete)
                         {
-                            // Unlike the other packed events, this decodes only the current chunk
-                            // (recvData), not the assembled pack. Anything before the first '{' is
-                            // cut off so that only the JSON object reaches the parser.
-                            var jsonStr = Encoding.UTF8.GetString(recvData);
+                            // As with the other packed events, this decodes the assembled pack.
+                            // Anything before the first '{' is cut off so that only the JSON
+                            // object reaches the parser.
+                            var jsonStr = Encoding.UTF8.GetString(_ipcHandler.GetPackFullData(header));
                             int startIndex = jsonStr.IndexOf('{');
                             // A payload with no '{' is logged as an error and the current policy
                             // stays as it was.
@@ -142,9 +142,9 @@ namespace solmetix.Flows
 
                         if (received && buildComplete)
                         {
-                            // As with the policy update, only the current chunk is decoded, and
+                            // As with the policy update, the assembled pack is decoded, and
                             // any prefix before the first '{' is dropped.
-                            var jsonStr = Encoding.UTF8.GetString(recvData);
+                            var jsonStr = Encoding.UTF8.GetString(_ipcHandler.GetPackFullData(header));
                             int startIndex = jsonStr.IndexOf('{');
                             if (startIndex >= 0)
                             {
