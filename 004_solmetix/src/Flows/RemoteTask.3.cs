@@ -207,12 +207,12 @@ namespace solmetix.Flows
                     if (extJson != null)
                     {
                         // JsonNode.Parse throws on malformed JSON, and a missing "domain" or
-                        // "name" key makes the indexer return null, so GetValue would throw.
+                        // "name" key makes the indexer return null, which is read as a null value.
                         var node = JsonNode.Parse(extJson);
                         if (node != null)
                         {
-                            var domainName = node["domain"].GetValue<string>();
-                            var name = node["name"].GetValue<string>();
+                            var domainName = node["domain"]?.GetValue<string>();
+                            var name = node["name"]?.GetValue<string>();
                             if (name != null)
                             {
                                 // An empty domain gives a bare login name. Otherwise the result is
@@ -554,12 +554,14 @@ namespace solmetix.Flows
 
         private bool SelectSosArObject(int id)
         {
+            bool found = false;
             Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
             {
                 foreach (var item in tabVM.ArObjects)
                 {
                     if (item.ID == id)
                     {
+                        found = true;
                         Application.Current.Dispatcher.Invoke(() =>
                         {
                             tabVM.ArObjectSelectedIndex = tabVM.ArObjects.IndexOf(item);
@@ -568,7 +570,7 @@ namespace solmetix.Flows
                     }
                 }
             });
-            return false;
+            return found;
         }
 
         private void SosArObjectClearByID(int id)
