@@ -341,7 +341,7 @@ namespace solmetix.Flows
                 stream.Seek(0, SeekOrigin.Begin);
 
 
-                Bitmap bmap = new Bitmap(stream);
+                using Bitmap bmap = new Bitmap(stream);
 
                 // The cursor is scaled by the local DPI factor so it matches on-screen pixels. For
                 // example, a 32x32 bitmap at a DPIScale of 1.5 becomes 48x48; the cast truncates
@@ -614,7 +614,7 @@ namespace solmetix.Flows
             _sessionDataModel.BaseSetting.ClientFlagsObj.InSessionStatusFlagObj.SetFlag(
                 (uint)InSessionStatusFlag.DragFileJsonInfoSynced, true);
 
-            CLogger.LOG_DEBUG(ModuleName, "{0} file drag info [len({1})]", _sessionDataModel.DumpLogPrefix, data.Length);
+            CLogger.LOG_DEBUG(ModuleName, "{0} file drag info [len({1})]", _sessionDataModel.DumpLogPrefix, data?.Length ?? 0);
             if (string.IsNullOrEmpty(data))
             {
                 CLogger.LOG_ERR(ModuleName, "{0} Empty file drag info.", _sessionDataModel.DumpLogPrefix);
