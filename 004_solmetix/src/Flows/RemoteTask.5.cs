@@ -29,11 +29,11 @@ namespace solmetix.Flows
     {
         public void OnClipboard2OPDataReceive(int jsonDataLen, byte[] jsonData, int dataLen, byte[] data)
         {
-            // The payload is decoded as UTF-8 before the null check below, so a null jsonData
-            // throws here rather than being skipped; the JSON itself is parsed again as ASCII.
-            string message = Encoding.UTF8.GetString(jsonData);
+            // The payload is decoded as UTF-8 after the null check below, so a null jsonData
+            // is skipped; the JSON itself is parsed again as ASCII.
             if (jsonData != null)
             {
+                string message = Encoding.UTF8.GetString(jsonData);
                 try
                 {
                     // Any parse failure, a missing "type" property or a non-string "type" lands in
@@ -788,7 +788,7 @@ namespace solmetix.Flows
             // succeeds.
             if (_videoPerformanceLogger != null && _videoPerformanceLogger.IsWrittingLog)
             {
-                string timeStamp = string.Format(string.Format("{0}, ACT:CONTROL_MSG_LBUTTONUP", (int)0), DateTime.Now.ToString("HH:mm:ss.fff"));
+                string timeStamp = string.Format(string.Format("{{0}}, ACT:CONTROL_MSG_LBUTTONUP", (int)0), DateTime.Now.ToString("HH:mm:ss.fff"));
                 _videoPerformanceLogger.WriteVideoLog(VIDEOLOG_TYPE.INFO, timeStamp);
                 CommandMsg cmdMsg = new CommandMsg();
                 cmdMsg.pluginID = 0;
