@@ -634,7 +634,7 @@ namespace solmetix.Flows
         {
             if (_sessionDataModel.BaseSetting.ClientFlagsObj.EnableAVSync)
             {
-                BenchmarkObj.UpdateRttAck();
+                BenchmarkObj?.UpdateRttAck();
             }
 
             // Processing time is the tick count now minus the tick recorded when the frame
