@@ -160,7 +160,7 @@ namespace solmetix.Flows
                         tabRemote.MonitorSpaceMenu.IsEnabled = true;
 
                         int id = 0;
-                        int checkedId = 0;
+                        int checkedId = -1;
                         string iconUri = "";
                         bool hasAllInOneWindow = false;
                         bool hasMultiMonitorsWindows = false;
@@ -449,10 +449,17 @@ namespace solmetix.Flows
                                 Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                                 {
                                     tabVM.MonitorMenu.IconUri = tabVM.MonitorMenu.GetIconUri();
-                                    // ActiveDisplayId is used here directly as a child index of
-                                    // the menu, so this relies on the menu order matching the
-                                    // active display id.
-                                    tabVM.MonitorMenu.Children[(int)_sessionDataModel.ActiveDisplayId].IsChecked = true;
+                                    // The entry is found by its action, which carries the active
+                                    // display id.
+                                    string activeCmd = $"{UIEvents.RSSwitchMonitors}_{_sessionDataModel.ActiveDisplayId}";
+                                    for (int j = 0; j < tabVM.MonitorMenu.Children.Count; j++)
+                                    {
+                                        if (tabVM.MonitorMenu.Children[j].Action == activeCmd)
+                                        {
+                                            tabVM.MonitorMenu.Children[j].IsChecked = true;
+                                            break;
+                                        }
+                                    }
                                 });
 
                                 goto BailOut;
@@ -550,14 +557,15 @@ namespace solmetix.Flows
                             }
 
                             // The menu stays disabled and dispatching stopped until the new
-                            // display arrives; a failed send only sets rc -5 and does not undo
-                            // these.
+                            // display arrives; a failed send sets rc -5 and restores both.
                             EnableMonitorMenu(false);
                             StopVideoDispatching();
 
                             if (_sessionCtrl.SwitchMonitor(monID) != ERROR_RESULT.ERROR_SUCCESS)
                             {
                                 rc = -5;
+                                EnableMonitorMenu(true);
+                                ResumeVideoDispatching();
                             }
                         }
                     }
