@@ -66,39 +66,38 @@ namespace solmetix.Flows
             tabBase?.InvalidateVisualHandler?.Invoke();
 
             // A pending clipboard size is acted on only when a tab gains focus. Each check that
-            // fails returns from the whole method, which leaves the size set and also skips the
-            // clean-clipboard step below.
+            // fails leaves the size set.
             if (_pendingCB2DataSize > 0)
             {
                 if (!_sessionDataModel.IsSupportClipboard2())
                 {
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Not support clipboard2 request");
-                    return;
                 }
-                if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL) ||
+                else if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL) ||
                     !_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRC_AGGREGATE_SESSION_PERMISSION.CLIPBOARD_REMOTE_TO_LOCAL_FILE))
                 {
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Clipboard l2r not support");
-                    return;
                 }
-                if ((!_sessionDataModel.Preference.EnableClibpardSync || !_sessionDataModel.Preference.ClipboardSyncUpstream))
+                else if ((!_sessionDataModel.Preference.EnableClibpardSync || !_sessionDataModel.Preference.ClipboardSyncUpstream))
                 {
                     CLogger.LOG_INFO(ModuleName, $"[{_sessionDataModel.DumpLogPrefix}] Clipboard l2r disabled");
-                    return;
-                }
-                // Data over the session's limit asks the user first, unless that alert was hidden.
-                // Otherwise the sync timer fires at once with a delay of 0.
-                if (_pendingCB2DataSize > _sessionCtrl.Clipboard2MaxDataSize && (!_hideClipboardSyncAlert))
-                {
-                    ShowModalMessageBox(Properties.Resources.IDS_MSGBOX_CLIPBOARDSYNC_ALERT_CAPTION, Properties.Resources.IDS_MSGBOX_CLIPBOARDSYNC_ALERT_CONTENT, ModalMsgBoxType.ClipboardSyncCancel);
                 }
                 else
                 {
-                    SetTimer(TaskTimerID.Clipboard2SyncData, 0/*fire directly*/, SyncClipboard2Data);
+                    // Data over the session's limit asks the user first, unless that alert was hidden.
+                    // Otherwise the sync timer fires at once with a delay of 0.
+                    if (_pendingCB2DataSize > _sessionCtrl.Clipboard2MaxDataSize && (!_hideClipboardSyncAlert))
+                    {
+                        ShowModalMessageBox(Properties.Resources.IDS_MSGBOX_CLIPBOARDSYNC_ALERT_CAPTION, Properties.Resources.IDS_MSGBOX_CLIPBOARDSYNC_ALERT_CONTENT, ModalMsgBoxType.ClipboardSyncCancel);
+                    }
+                    else
+                    {
+                        SetTimer(TaskTimerID.Clipboard2SyncData, 0/*fire directly*/, SyncClipboard2Data);
+                    }
+                    // The size is cleared whether the sync ran or the alert was shown, so one pending
+                    // item is handled only once.
+                    _pendingCB2DataSize = 0;
                 }
-                // The size is cleared whether the sync ran or the alert was shown, so one pending
-                // item is handled only once.
-                _pendingCB2DataSize = 0;
             }
 
             if (_cleanClipboard)
@@ -412,12 +411,9 @@ namespace solmetix.Flows
                 }));
                 return;
             }
-            // Other sessions are told a call is starting (false) before the checks run, so it
-            // happens even if a check below aborts the start. StopVoiceCall later sends true.
-            NotifyVoiceCallStatusToAllSessions(false);
             // AR SOS sessions bypass the subscription, remote-support and admin-permission checks.
             if(!_sessionDataModel.IsARSOS) {
-                if (!_sessionDataModel.TeamFeaturesInfo.IsSupportVoiceCall(_sessionDataModel.BaseSetting.IsSos))
+                if (_sessionDataModel.TeamFeaturesInfo?.IsSupportVoiceCall(_sessionDataModel.BaseSetting.IsSos) != true)
                 {
                     ShowModalMessageBox(Properties.Resources.IDS_VOICECALL_MESSAGE_CAPTION, Properties.Resources.IDS_COMMON_NO_SUBSCRIPTION);
                     CLogger.LOG_ERR(ModuleName, "Voice call is not available by subscription.");
@@ -449,6 +445,9 @@ namespace solmetix.Flows
                     return;
                 }
             }
+            // Other sessions are told a call is starting (false) once the checks pass.
+            // StopVoiceCall later sends true.
+            NotifyVoiceCallStatusToAllSessions(false);
 
             if (_voiceChatMgr != null)
             {
@@ -503,7 +502,8 @@ namespace solmetix.Flows
                 });
             }));
             // A new thread is started for every call that gets this far. Each thread runs until
-            // the stop flag is set or the manager is cleared.
+            // the stop flag is set or the manager is cleared or replaced.
+            _isVoiceCallStop = false;
             _voiceCallTimer = new Thread(VoiceCallDurationTimer);
             _voiceCallTimer.Start();
             Tabs.IterateTabAndDo<TabRemote>((tabVM)=>{
@@ -675,10 +675,10 @@ namespace solmetix.Flows
 
         private void VoiceCallDurationTimer()
         {
-            // The stop flag is cleared here, on the timer thread, rather than by the caller.
+            // The stop flag is cleared by the caller before this thread starts.
             // StopVoiceCall sets it to true before disposing the manager, so the loop below ends
-            // after its current sleep.
-            _isVoiceCallStop = false;
+            // after its current sleep. The loop also ends once the manager it began with is replaced.
+            var voiceChatMgr = _voiceChatMgr;
             TimeSpan _voiceCallTimeSpan = TimeSpan.FromSeconds(0);
 
             // The loop polls every 10 ms until the call is answered and counts time only after
@@ -687,7 +687,7 @@ namespace solmetix.Flows
             do
             {
                 //wait for the call state becomes busy
-                if (_voiceChatMgr == null)
+                if (_voiceChatMgr == null || _voiceChatMgr != voiceChatMgr)
                 {
                     break;
                 }
