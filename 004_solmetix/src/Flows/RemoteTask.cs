@@ -634,6 +634,11 @@ namespace solmetix.Flows
                                     tabBase.IsClosing = true;
                                 }
                             }
+                            else
+                            {
+                                tabVM.IsClosing = true;
+                                RequestUIClose(tabVM.UIKey);
+                            }
                         });
 
                         ShowModalMessageBox("File", string.Format("Are you sure you want to close this session?"), ModalMsgBoxType.YesNo, new[] { new KeyValuePair<string, Action<object>>("OK", actionOK) }, tabVM);
