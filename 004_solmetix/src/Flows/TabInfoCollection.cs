@@ -377,11 +377,20 @@ namespace solmetix.Flows
 
                     CLogger.LOG_INFO(ModuleName, " {0} ms delayed, tab count={1}", Environment.TickCount - timeStart, Count);
                     // The action gets null when no tab appeared within the wait.
-                    action(tabInfo?.ViewModel);
-                    // Releases the gate taken above so the next waiter can proceed. If the action
-                    // throws, this line is skipped and the gate stays closed until SetReadyToPopup
-                    // is called.
-                    _popupReady.Set();
+                    try
+                    {
+                        action(tabInfo?.ViewModel);
+                    }
+                    catch (Exception ex)
+                    {
+                        CLogger.LOG_INFO(ModuleName, " popup action failed: {0}", ex);
+                    }
+                    finally
+                    {
+                        // Releases the gate taken above so the next waiter can proceed, even when
+                        // the action throws.
+                        _popupReady.Set();
+                    }
                 }));
             }
         }
