@@ -163,9 +163,10 @@ namespace solmetix.Flows
                     }
                     else
                     {
-                        // With no pending edits this calls Reset, while the confirmed path calls
-                        // AddNewTemplate.
-                        sosiVM.Reset();
+                        // With no pending edits the template is added directly, as on the
+                        // confirmed path.
+                        sosiVM.AddNewTemplate();
+                        CLogger.LOG_DEBUG(ModuleName, "[SOSInvite] Template:{0}, added", sosiVM.TemplateName);
                     }
                     break;
 
