@@ -332,7 +332,7 @@ namespace solmetix.Flows
                                             {
                                                 tabContainer.MinWinWidth = objWidth;
                                             }
-                                            win.MinWidth = tabContainer.MinWinWidth;
+                                            if (win != null) win.MinWidth = tabContainer.MinWinWidth;
                                             break;
                                         case nameof(solmetix.ViewModel.TabContainer.MinWinHeight):
                                             int objHeight = param.Value?.GetValue<int>() ?? 676;
@@ -342,8 +342,8 @@ namespace solmetix.Flows
                                             }
                                             // The minimum height is raised only when the window is
                                             // currently shorter than the tab's minimum. The
-                                            // minimum width is always applied.
-                                            if (win.ActualHeight < tabContainer.MinWinHeight)
+                                            // minimum width is applied whenever a window is found.
+                                            if (win != null && win.ActualHeight < tabContainer.MinWinHeight)
                                             {
                                                 win.MinHeight = tabContainer.MinWinHeight;
                                             }
@@ -378,9 +378,9 @@ namespace solmetix.Flows
                 string strUIKey = jNode["UIKey"].GetValue<string>();
                 if (Tabs.ContainsKey(strUIKey) && Tabs[strUIKey].ViewModel != null)
                 {
-                    // Socket ids of 2 and above are client sessions, so closing one releases its
-                    // wake lock when running in background mode.
-                    if(_sessionDataModel.Preference.IsV3InBackgroundMode && Tabs[strUIKey].SocketId >= 2)
+                    // Session tabs take a wake lock when created, so closing one releases its
+                    // wake lock.
+                    if(IsSessionTab(Tabs[strUIKey].UITemplateId))
                     {
                         ProcScreenSaverSetting(false, false);
                     }
@@ -784,13 +784,13 @@ namespace solmetix.Flows
                     if (tb.MinWinHeight > h) h = tb.MinWinHeight;
                 }
             }
-            // The minimum is changed only when it already lies within 0.1 of the computed maximum.
+            // The minimum is changed only when it differs by 0.1 or more from the computed maximum.
             // Other values are left as they are.
-            if (Math.Abs(win.MinWidth - w) < 0.1)
+            if (Math.Abs(win.MinWidth - w) >= 0.1)
             {
                 win.MinWidth = w;
             }
-            if (Math.Abs(win.MinHeight - h) < 0.1)
+            if (Math.Abs(win.MinHeight - h) >= 0.1)
             {
                 win.MinHeight = h;
             }
@@ -1452,7 +1452,7 @@ namespace solmetix.Flows
             {
                 int clientSocketId = jNode["SocketClose"].GetValue<int>();
                 List<TabInfo> RSTabs = new List<TabInfo>();
-                if(Tabs.FindBySocketId(clientSocketId, out var v)) RSTabs.Add(v);
+                RSTabs.AddRange(Tabs.GetTabInfoCollection(tiv => tiv.SocketId == clientSocketId));
                 List<WindowBase> windowInTabs = new List<WindowBase>();
 
                 //Remove cached tabs accessed from the given client socket.
