@@ -171,13 +171,13 @@ namespace solmetix.Flows
                 switch (type)
                 {
                     case VIDEOLOG_TYPE.INFO:
-                        header = String.Format("I, " + strLog + "\n");
+                        header = "I, " + strLog + "\n";
                         break;
                     case VIDEOLOG_TYPE.PREFORMANCE:
-                        header = String.Format("V, " + strLog + "\n");
+                        header = "V, " + strLog + "\n";
                         break;
                     case VIDEOLOG_TYPE.BENCHMARK:
-                        header = String.Format("B, " + strLog + "\n");
+                        header = "B, " + strLog + "\n";
                         break;
                 }
 
