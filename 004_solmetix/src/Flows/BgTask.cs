@@ -197,7 +197,7 @@ namespace solmetix.Flows
 
             if (tag == UIReqTag.Relay)
             {
-                HandleRelay(data, data.Length);
+                HandleRelay(data, bytesReceived);
             }
         }
 

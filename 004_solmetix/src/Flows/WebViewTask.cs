@@ -117,8 +117,8 @@ namespace solmetix.Flows
             // immediate relay (from controller to target)
             if (tag == UIReqTag.Relay)
             {
-                // Uses data.Length, not bytesReceived, so the full buffer is passed on.
-                HandleRelay(data, data.Length);
+                // Uses bytesReceived, so only the received bytes are passed on.
+                HandleRelay(data, bytesReceived);
             }
         }
 
