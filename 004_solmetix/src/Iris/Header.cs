@@ -916,10 +916,9 @@ namespace solmetix.Iris {
         public override int Read(byte[] buffer, int offset, int count) {
             int ret = offset;
             ret = ret + base.Read(buffer, offset, count);
-            // max is set to count alone rather than ret + count, so the bound is an absolute
-            // buffer index only when offset and the header length are both zero; with a nonzero
-            // start, fields stop being copied earlier than the caller's count allows.
-            int max = count;
+            // The limit is measured from after the header, so count bounds the body and not the
+            // whole message.
+            int max = ret + count;
             byte[] b = null;
             for (int i = 0; i < 9; i++) {
                 switch (i) {
