@@ -652,7 +652,7 @@ namespace solmetix.Iris
                         size = plugin_bitmap.Length;
                         break;
                 }
-                if (pos + sizeof(int) > end)
+                if (pos + size > end)
                 {
                     break;
                 }
