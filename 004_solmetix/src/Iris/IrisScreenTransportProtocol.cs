@@ -13,6 +13,12 @@ namespace solmetix.Iris
     {
         public SessionClipboardFileData(string jstr) : base(jstr) { }
 
+        private static JsonNode? Detach(JsonNode? node)
+        {
+            if (node?.Parent is JsonArray parent) { parent.Remove(node); }
+            return node;
+        }
+
         public List<CPFileInfo>? Files
         {
             get
@@ -41,7 +47,7 @@ namespace solmetix.Iris
                     JsonArray jarray = new JsonArray();
                     foreach (CPFileInfo finfo in value)
                     {
-                        jarray.Add(finfo.GetRoot());
+                        jarray.Add(Detach(finfo.GetRoot()));
                     }
                     _jsonNode["files"] = jarray;
                 }
@@ -86,19 +92,18 @@ namespace solmetix.Iris
 
             public long FileSize
             {
-                // fileSize is parsed from a JSON string. The setter stores a JSON number, and
-                // GetValue<string> on a number node throws, so a value written through the setter
-                // cannot be read back through this getter. Unparsable text reads as 0.
+                // fileSize is parsed from a JSON string, and the setter stores the value as a
+                // string too. Unparsable text reads as 0.
                 get => _jsonNode?["fileSize"] != null ? long.TryParse(_jsonNode["fileSize"].GetValue<string>(), out long fs) ? fs : 0 : 0;
-                set { if (FileSize != value) { _jsonNode["fileSize"] = value; } }
+                set { if (FileSize != value) { _jsonNode["fileSize"] = value.ToString(); } }
             }
 
             public bool IsFolder
             {
                 // Same pattern as FileSize: the getter expects "true" or "false" as a string,
-                // while the setter writes a JSON boolean.
+                // and the setter writes one.
                 get => _jsonNode["isFolder"] != null ? bool.TryParse(_jsonNode["isFolder"].GetValue<string>(), out bool a) ? a : false : false;
-                set { if (IsFolder != value) { _jsonNode["isFolder"] = value; } }
+                set { if (IsFolder != value) { _jsonNode["isFolder"] = value ? "true" : "false"; } }
             }
 
             public string? ModifyDate
@@ -129,7 +134,7 @@ namespace solmetix.Iris
                         JsonArray jarray = new JsonArray();
                         foreach (WindowFileAttr fattr in value)
                         {
-                            jarray.Add(fattr.GetRoot());
+                            jarray.Add(Detach(fattr.GetRoot()));
                         }
                         _jsonNode["windowsAttr"] = jarray;
                     }
@@ -218,15 +223,15 @@ namespace solmetix.Cloud
         private AssignTagResultData? info = null;
         public ApiResultAssignTag(string jstr) : base(jstr)
         {
-            // Built eagerly from "data". Setting Data later replaces the JSON node but not this
-            // cached object, so the getter keeps returning the old one.
+            // Built eagerly from "data". Setting Data later replaces both the JSON node and this
+            // cached object.
             info = new AssignTagResultData(_jsonNode?["data"]);
         }
 
         public AssignTagResultData Data
         {
             get => info!;
-            set { _jsonNode["data"] = value.GetRoot(); }
+            set { _jsonNode["data"] = value.GetRoot(); info = value; }
         }
 
         public class AssignTagResultData : JsonInfoExt
@@ -411,9 +416,9 @@ namespace solmetix.Cloud
         {
             // Each sub-command object is created only when its key is present, so a null property
             // means the server did not send that command.
-            Popup = _jsonNode?["pop_up"] != null ? new ApiResultPopup(_jsonNode?["pop_up"]!) : null;
-            ResetPwd = _jsonNode?["reset_password"] != null ? new ApiResultResetPwd(_jsonNode?["reset_password"]!) : null;
-            PostureCheck = _jsonNode?["update_posture_check_src"] != null ? new ApiResultPostureCheck(_jsonNode?["update_posture_check_src"]!) : null;
+            _popup = _jsonNode?["pop_up"] != null ? new ApiResultPopup(_jsonNode?["pop_up"]!) : null;
+            _resetPwd = _jsonNode?["reset_password"] != null ? new ApiResultResetPwd(_jsonNode?["reset_password"]!) : null;
+            _postureCheck = _jsonNode?["update_posture_check_src"] != null ? new ApiResultPostureCheck(_jsonNode?["update_posture_check_src"]!) : null;
         }
 
         public bool? UpdatePolicy
@@ -445,11 +450,17 @@ namespace solmetix.Cloud
         { get => _jsonNode?["update_infra_gen"]?.GetValue<uint>(); set { _jsonNode["update_infra_gen"] = value; } }
         public ulong? QuestionNaireId
         { get => _jsonNode?["questionnaire"]?.GetValue<ulong>(); set { _jsonNode["questionnaire"] = value; } }
-        public ApiResultPopup? Popup { get; set; }
+        private ApiResultPopup? _popup;
+        public ApiResultPopup? Popup
+        { get => _popup; set { _popup = value; _jsonNode["pop_up"] = value?.GetRoot(); } }
         public uint? UpdateNotification
         { get => _jsonNode?["update_notification"]?.GetValue<uint>(); set { _jsonNode["update_notification"] = value; } }
-        public ApiResultResetPwd? ResetPwd { get; set; }
-        public ApiResultPostureCheck? PostureCheck { get; set; }
+        private ApiResultResetPwd? _resetPwd;
+        public ApiResultResetPwd? ResetPwd
+        { get => _resetPwd; set { _resetPwd = value; _jsonNode["reset_password"] = value?.GetRoot(); } }
+        private ApiResultPostureCheck? _postureCheck;
+        public ApiResultPostureCheck? PostureCheck
+        { get => _postureCheck; set { _postureCheck = value; _jsonNode["update_posture_check_src"] = value?.GetRoot(); } }
         public uint? Reconnect
         { get => _jsonNode?["reconnect"]?.GetValue<uint>(); set { _jsonNode["reconnect"] = value; } }
     }
