@@ -28,7 +28,14 @@ namespace solmetix.Iris
 			}
 			set
 			{
-				this._jsonNode["session_interface_v4"] = value;
+				if(value == -1)
+				{
+					this._jsonNode.AsObject().Remove("session_interface_v4");
+				}
+				else
+				{
+					this._jsonNode["session_interface_v4"] = value;
+				}
 			}
 		}
 
@@ -49,7 +56,14 @@ namespace solmetix.Iris
 				return GetBooleanValue(this._jsonNode["lock_kbms_tp"]) != false ? 1 : 0;
 			}
 			set {
-				this._jsonNode["lock_kbms_tp"] = value;
+				if(value == -1)
+				{
+					this._jsonNode.AsObject().Remove("lock_kbms_tp");
+				}
+				else
+				{
+					this._jsonNode["lock_kbms_tp"] = value;
+				}
 			}
 		}
 	}
