@@ -20,9 +20,8 @@ namespace solmetix.Iris
 			get => this._jsonNode["max_ip_version"] == null ? false : (this._jsonNode["max_ip_version"]).GetValue<int>() >= 6;
 			set
 			{
-				// The setter writes under network_control, not at the top level where the getter
-				// reads.
-				this._jsonNode["network_control"]["max_ip_version"] = (value ? 6 : 4);
+				// The setter writes max_ip_version at the top level, where the getter reads.
+				this._jsonNode["max_ip_version"] = (value ? 6 : 4);
 			}
 		}
 	}
