@@ -44,8 +44,8 @@ namespace solmetix.Iris
 				List<string> chnls = new List<string>();
 				JsonArray arr = null;
 
-				// Only a JSON array is read. A comma string, which is what the setter writes,
-				// reads back as an empty list.
+				// A JSON array is read element by element. A comma string, which is what the setter
+				// writes, is split on commas.
 				if(this._jsonNode["subscribable"] is JsonArray)
 				{
 					arr = this._jsonNode["subscribable"]?.AsArray();
@@ -59,6 +59,11 @@ namespace solmetix.Iris
 						string val = channel.GetValue<string>();
 						chnls.Add(val);
 					}
+				}
+
+				else if(this._jsonNode["subscribable"] is JsonValue sval && sval.TryGetValue<string>(out string joined))
+				{
+					chnls.AddRange(joined.Split(new[] { ',' }, System.StringSplitOptions.RemoveEmptyEntries));
 				}
 
 				return chnls;
