@@ -377,9 +377,9 @@ namespace solmetix.Iris
             }
             set
             {
-                // The guard compares against ServerKey, not RdsUUID, so whether "rds_uuid" is
-                // written depends on the current server key.
-                if (ServerKey == null || ServerKey != value)
+                // The guard compares against the stored RdsUUID, so "rds_uuid" is written
+                // whenever it is missing or differs.
+                if (RdsUUID == null || RdsUUID != value)
                 {
                     if (_jsonNode["session"] == null)
                     {
