@@ -1188,6 +1188,9 @@ namespace solmetix.JalbeLio
             var maxTestSendlength = 1920;
 
             _ftcchLock.WaitOne();
+            try
+            {
+            _ftcchLock.WaitOne();
             FTCHeader ftcHeader = new FTCHeader();
             try
             {
@@ -1276,6 +1279,8 @@ namespace solmetix.JalbeLio
             }
 
             return retValue;
+            }
+            finally { _ftcchLock.ReleaseMutex(); }
         }
 
         public (RESULT, byte[]) SendData(TLV_TYPE tlv, byte[] sendData, bool receive = false)
