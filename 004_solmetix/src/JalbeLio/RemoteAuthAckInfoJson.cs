@@ -53,7 +53,7 @@ namespace solmetix.JalbeLio
                 int frBase = 10;
                 if (_jsonNode?["usbOp"] != null)
                 {
-                    string inTemp = _jsonNode?["usbOp"].GetValue<string>();
+                    string inTemp = _jsonNode?["usbOp"].ToString();
                     // Only a lowercase "0x" prefix switches to base 16. "0X10" stays in base 10
                     // and fails to parse.
                     if (inTemp.StartsWith("0x"))
@@ -71,8 +71,7 @@ namespace solmetix.JalbeLio
                 }
                 return value;
             }
-            // Written back as a number, not a string, so a later read depends on GetValue<string>
-            // accepting whatever the node holds.
+            // Written back as a number, not a string, so a later read parses the node's text form.
             set { _jsonNode["usbOp"] = value; }
         }
         public int? PpConfig { get { return _jsonNode?["ppConfig"]?.GetValue<int>(); } set { _jsonNode["ppConfig"] = value; } }
