@@ -253,7 +253,7 @@ namespace solmetix.JalbeLio
 
         public string? EnforceSrcRelayUrl
         {
-            get { return _jsonNode[SessionJsonDef.EnforceSrcRelayUrl]?.GetValue<string>(); }
+            get { return _jsonNode?[SessionJsonDef.EnforceSrcRelayUrl]?.GetValue<string>(); }
             set { _jsonNode[SessionJsonDef.EnforceSrcRelayUrl] = value; }
         }
 
@@ -734,6 +734,9 @@ namespace solmetix.JalbeLio
         /// </summary>
         public override string ToJsonString()
         {
+            // The list is written from Displays below, so any stored "displays" value is dropped first.
+            if (Displays != null && Displays.Items.Count > 0)
+                (_jsonNode as JsonObject)?.Remove(SessionJsonDef.Displays);
             string result = base.ToJsonString();
 
             int pos = result.LastIndexOf('}');
