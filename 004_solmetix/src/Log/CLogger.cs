@@ -255,7 +255,8 @@ namespace solmetix.Log
                 bool recvData = false;
 
                 ////check log queue firstly
-                if (_logger != null && _logQueue.Count > 0)
+                CLoggerHandler logger = _logger;
+                if (logger != null && _logQueue.Count > 0)
                 {
                     string content = "";
                     lock (_lockObj)
@@ -265,7 +266,7 @@ namespace solmetix.Log
                             content = outputData;
                         }
                     }
-                    _logger.WriteLog(content);
+                    logger.WriteLog(content);
                     recvData = true;
                 }
                 //check local log queue secondarily
@@ -506,11 +507,10 @@ namespace solmetix.Log
                 return;
             }
             // Runs through the Dispatcher of whichever thread calls this. On the logger thread
-            // that is a new Dispatcher. Invoke returns as soon as the async lambda reaches its
-            // first await.
-            Dispatcher.CurrentDispatcher.Invoke(async () =>
+            // that is a new Dispatcher. Invoke returns after the line is written and flushed.
+            Dispatcher.CurrentDispatcher.Invoke(() =>
             {
-                await sw.WriteAsync(msg);
+                sw.Write(msg);
                 sw.Flush();
             });
         }
