@@ -110,6 +110,7 @@ namespace solmetix.PageControls {
             StreamerList = this.DataContext as TabComputerList;
 
             if (lvStreamers.View is GridView view) {
+                view.Columns.CollectionChanged -= Columns_CollectionChanged;
                 view.Columns.CollectionChanged += Columns_CollectionChanged;
             }
 
@@ -118,8 +119,11 @@ namespace solmetix.PageControls {
             }
 
             CreateHook();
+            lvStreamers.PreviewMouseMove -= OnListViewPreviewMouseMove;
             lvStreamers.PreviewMouseMove += OnListViewPreviewMouseMove;
+            lvStreamers.PreviewMouseLeftButtonUp -= OnListViewPreviewMouseLeftButtonUp;
             lvStreamers.PreviewMouseLeftButtonUp += OnListViewPreviewMouseLeftButtonUp;
+            this.Unloaded -= OnUnloaded;
             this.Unloaded += OnUnloaded;
         }
 
@@ -931,7 +935,7 @@ namespace solmetix.PageControls {
             }
             lvStreamers.ScrollIntoView(sd);
             bool result = true;
-            await this.Dispatcher.BeginInvoke(async () => {
+            await await this.Dispatcher.InvokeAsync(async () => {
                         await Task.Delay(100);
                         ListViewItem lvi = null;
                         // If the container is not realised, or if the call only seeks, the item is
