@@ -326,7 +326,7 @@ namespace solmetix.PageControls
         /// </summary>
         private void RemotePrintIcon_Click(object sender, RoutedEventArgs e)
         {
-            System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(Consts.URL_SETUP_REMOTE_PRINT));
+            System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(Consts.URL_SETUP_REMOTE_PRINT) { UseShellExecute = true });
         }
     }
 }
