@@ -110,10 +110,19 @@ namespace solmetix.PageControls
 		private async void SaveBtn_Click(object sender, RoutedEventArgs e)
         {
 			ShowLoading(true);
-			// The spinner stays visible until the save completes. If the save throws, the
-			// exception skips ShowLoading(false) and the spinner keeps running.
-			await ((TabOptionConfig)this.DataContext).SaveProxySetting();
-			ShowLoading(false);
+			// The spinner stays visible until the save completes or fails.
+			try
+			{
+				await ((TabOptionConfig)this.DataContext).SaveProxySetting();
+			}
+			catch (Exception ex)
+			{
+				Log.CLogger.LOG_ERR("OptionProxy", "Save proxy setting failed: {0}", ex.Message);
+			}
+			finally
+			{
+				ShowLoading(false);
+			}
 		}
 
         private void IconButton_Click(object sender, RoutedEventArgs e)
