@@ -29,6 +29,7 @@ namespace solmetix.PageControls
         DpiScale _dpiScale;
         UserIdleTicker _userIdleTicker;
         TaskCompletionSource<IntPtr> _tcsSpareWnd;
+        HwndSource _hookedSource;
 
         IconItem _lastThroughIconicToolbarItem = null;
 
@@ -37,6 +38,7 @@ namespace solmetix.PageControls
             InitializeComponent();
 
             Loaded += OnLoaded;
+            Unloaded += OnUnloaded;
 
             // The first callback fires 2000 ms after construction and then every 1000 ms on a
             // thread-pool thread. Any UI change from it therefore has to go through the
@@ -67,6 +69,8 @@ namespace solmetix.PageControls
             {
                 _userIdleTicker.Stop();
             }
+
+            _timer?.Dispose();
 
             _DataContext?.CommandAction.Execute("ToolbarDisConn");
         }
@@ -157,7 +161,15 @@ namespace solmetix.PageControls
             // The hook is attached to the HwndSource of the hosting window, so WndProc sees
             // messages for the whole window, not only this control.
             var source = (HwndSource)PresentationSource.FromVisual(this);
+            _hookedSource?.RemoveHook(new HwndSourceHook(WndProc));
+            _hookedSource = source;
             source.AddHook(new HwndSourceHook(WndProc));
+        }
+
+        private void OnUnloaded(object sender, RoutedEventArgs args)
+        {
+            _hookedSource?.RemoveHook(new HwndSourceHook(WndProc));
+            _hookedSource = null;
         }
 
         protected override void OnDpiChanged(DpiScale oldDpi, DpiScale newDpi)
