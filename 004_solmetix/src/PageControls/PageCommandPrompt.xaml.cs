@@ -70,6 +70,9 @@ namespace solmetix.PageControls
         //输入队列
         private readonly List<byte> _inputQueue = new List<byte>();
 
+        //等待低位代理项的高位代理项
+        private char _pendingHighSurrogate = '\0';
+
         //上一次经过的工具栏项目
         private Controls.IconItem _lastThroughIconicToolbarItem = null;
 
@@ -572,9 +575,19 @@ namespace solmetix.PageControls
                     }
 
                     var ascii = (char)(int)wParam;
-                    // One UTF-16 unit is encoded on its own, so a character outside the BMP
-                    // arrives as two separate halves and does not encode as one character.
-                    var byChar = System.Text.Encoding.UTF8.GetBytes(new[] { ascii });
+                    // A character outside the BMP arrives as two halves; the high half is held
+                    // until the low half comes so the pair is encoded as one character.
+                    if (char.IsHighSurrogate(ascii))
+                    {
+                        _pendingHighSurrogate = ascii;
+                        handled = true;
+                        break;
+                    }
+                    var chars = char.IsLowSurrogate(ascii) && _pendingHighSurrogate != '\0'
+                        ? new[] { _pendingHighSurrogate, ascii }
+                        : new[] { ascii };
+                    _pendingHighSurrogate = '\0';
+                    var byChar = System.Text.Encoding.UTF8.GetBytes(chars);
                     var ssh = _dataContext?.BackgroundTask as CommandPromptTask;
                     ssh?.SendInput(byChar); //直接传出ascii，目的端会按照shell的设置来解析（默认是utf-8）
                     handled = true;
@@ -987,7 +1000,7 @@ namespace solmetix.PageControls
                 {
                     // The high word of wParam is the wheel delta; positive means away from the
                     // user, which scrolls up.
-                    var z = (short)((wParam.ToInt32() >> 16) & 0xffff);
+                    var z = (short)((wParam.ToInt64() >> 16) & 0xffff);
                     var half = 0;
 
                     lock (_lockRenderer)//锁定渲染，防止其他线程操作
