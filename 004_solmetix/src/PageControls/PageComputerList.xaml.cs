@@ -72,6 +72,12 @@ namespace solmetix.PageControls
 
         private int _tickLastInputAction = 0;
 
+        private HwndSource _hookedSource = null;
+
+        private IntPtr _clipboardListenerHandle = IntPtr.Zero;
+
+        private bool _searchHotkeyAdded = false;
+
         private bool _isSidePaneCollapsed = true;
 
         private DoubleAnimation _sidePaneAnimation = new DoubleAnimation();
@@ -161,13 +167,17 @@ namespace solmetix.PageControls
             {
                 // global inits
 
-                if (PresentationSource.FromVisual(this) is HwndSource windowSource)
+                if (PresentationSource.FromVisual(this) is HwndSource windowSource && windowSource.Handle != _clipboardListenerHandle)
                 {
                     // Needed so WM_CLIPBOARDUPDATE reaches WndProc; on failure the page still
                     // works, only clipboard notices are lost.
                     if (!Win32.AddClipboardFormatListener(windowSource.Handle))
                     {
                         CLogger.LOG_ERR(ModuleName, $"AddClipboardFormatListener failed.0x{windowSource.Handle:X8}");
+                    }
+                    else
+                    {
+                        _clipboardListenerHandle = windowSource.Handle;
                     }
                 }
 
@@ -293,7 +303,13 @@ namespace solmetix.PageControls
                 (_dataContext?.BackgroundTask as Flows.IDataBindingNotification)?.OnPageLoaded(_dataContext);
             }
 
-            ((HwndSource)HwndSource.FromVisual(this)).AddHook(WndProc);
+            var hwndSource = (HwndSource)HwndSource.FromVisual(this);
+            if (hwndSource != _hookedSource)
+            {
+                _hookedSource?.RemoveHook(WndProc);
+                hwndSource.AddHook(WndProc);
+                _hookedSource = hwndSource;
+            }
 
             var window = Window.GetWindow(this);
 
@@ -302,7 +318,11 @@ namespace solmetix.PageControls
             // 初始化搜索建议
             TextBoxSearch.BackgroundTips = $"{solmetix.Properties.Resources.IDS_SEARCH_TOOLTIP} (Ctrl + F)";
             // Ctrl+F goes through the keyboard handler fed by the preview key events below.
-            _kbdInput3Handler.AddHotkey(new List<Key>() { Key.LeftCtrl, Key.F }, () => { common.Utilities.UIOperation.FocusOnUIElement(TextBoxSearch, 10); });
+            if (!_searchHotkeyAdded)
+            {
+                _searchHotkeyAdded = true;
+                _kbdInput3Handler.AddHotkey(new List<Key>() { Key.LeftCtrl, Key.F }, () => { common.Utilities.UIOperation.FocusOnUIElement(TextBoxSearch, 10); });
+            }
 
             return;
         }
@@ -886,6 +906,7 @@ namespace solmetix.PageControls
 
             // _sidePaneAnimation is a DoubleAnimation
             _sidePaneAnimation.Duration = new Duration(TimeSpan.FromMilliseconds(120));
+            _sidePaneAnimation.Completed -= SidePaneAnimation_Completed;
             _sidePaneAnimation.Completed += SidePaneAnimation_Completed;
 
             Timeline.SetDesiredFrameRate(_sidePaneAnimation, 30);
