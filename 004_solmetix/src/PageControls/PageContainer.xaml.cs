@@ -71,6 +71,7 @@ namespace solmetix.PageControls
                 viewModel.PropertyChanged -= OnViewModelPropertyChanged;
                 viewModel.PropertyChanged += OnViewModelPropertyChanged;
 
+                viewModel.OnThemeRefresh -= new Action(RefreshTheme);
                 viewModel.OnThemeRefresh += new Action(RefreshTheme);
 
                 // Setting the flag raises PropertyChanged, which reaches
@@ -78,6 +79,8 @@ namespace solmetix.PageControls
                 // subscribed.
                 if (viewModel.IsWndAttached == false)
                     viewModel.IsWndAttached = true; // Cause side effect to attach wnd.
+                else
+                    AttachWnd(viewModel.HWNDAttached);
             }
         }
 
@@ -130,13 +133,17 @@ namespace solmetix.PageControls
                 // Unsubscribing stops a detached page from attaching or detaching windows for this
                 // view model.
                 viewModel.PropertyChanged -= OnViewModelPropertyChanged;
+                viewModel.OnThemeRefresh -= new Action(RefreshTheme);
             }
 
             // Dispose the window container in app UI thread.
             await System.Windows.Application.Current.Dispatcher.BeginInvoke(new Action(() =>
             {
+                if (this.borderMain.Child is WndContainer)
+                    this.borderMain.Child = null;
                 _wndContainer?.Dispose();
                 _wndContainer = null;
+                _hwnd = IntPtr.Zero;
             }), System.Array.Empty<object>());
         }
         #endregion // Event Handlers
@@ -157,10 +164,6 @@ namespace solmetix.PageControls
             {
                 return;
             }
-            // Stored before the try, so a failed attach still counts this handle as attached and a
-            // retry with it returns early.
-            _hwnd = hwnd;
-
             try
             {
                 if (_wndContainer == null)
@@ -177,6 +180,7 @@ namespace solmetix.PageControls
                     _wndContainer.AttachWin((int)hwnd);
                 }
                 this.borderMain.Child = _wndContainer;
+                _hwnd = hwnd;
             }
             catch (Exception e)
             {
@@ -195,13 +199,15 @@ namespace solmetix.PageControls
                 return;
             }
 
-            // Only a WndContainer child is removed and disposed; the _wndContainer field still
-            // refers to it afterwards.
+            // Only a WndContainer child is removed and disposed; the _wndContainer field and the
+            // attached handle are cleared afterwards.
             if (this.borderMain.Child is WndContainer wndContainer)
             {
                 this.borderMain.Child = null;
                 wndContainer.Dispose();
             }
+            _wndContainer = null;
+            _hwnd = IntPtr.Zero;
 
             CLogger.LOG_DEBUG(ModuleName, "Detaching--");
         }
