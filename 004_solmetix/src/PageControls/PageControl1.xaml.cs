@@ -212,7 +212,7 @@ namespace solmetix.PageControls
             {
                 FileName = executablePath
             };
-            var process = new Process { StartInfo = processInfo };
+            using var process = new Process { StartInfo = processInfo };
             process.Start();
 
             // Fixed wait for the launched process to create its window before it is searched for
@@ -310,7 +310,7 @@ namespace solmetix.PageControls
                 }
                 else
                 {
-                    _wndContainer.AttachWin(0);
+                    _wndContainer.AttachWin((int)hwnd);
                 }
 
                 this.borderTest.Child = _wndContainer;
