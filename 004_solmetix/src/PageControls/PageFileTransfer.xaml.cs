@@ -37,6 +37,7 @@ namespace solmetix.PageControls
         IconItem                _lastThroughIconicToolbarItem;
         List<RecordMsg>         _RecordList = new List<RecordMsg>();
         private readonly object _RecordLock = new object();
+        HwndSource              _hwndSource;
 
         public PageFileTransfer()
         {
@@ -158,9 +159,12 @@ namespace solmetix.PageControls
             // Hooks the window's message loop so the page sees WM_COMMAND and WM_MOUSEMOVE sent to
             // the hosting window.
             HwndSource source = (HwndSource)HwndSource.FromVisual(this);
+            _hwndSource?.RemoveHook(WndProc);
+            _hwndSource = source;
             source.AddHook(new HwndSourceHook(WndProc));
-            // The toolbar row stays collapsed at load; the timer opens it later.
-            rowTopPane.Height = new GridLength(0);
+            // The toolbar row stays collapsed at the first load; the timer opens it later.
+            if (_firstTimeConnected)
+                rowTopPane.Height = new GridLength(0);
 
             if (_DataContext.TabClosedHandler == null)
             {
@@ -295,6 +299,8 @@ namespace solmetix.PageControls
             {
                 _userIdleTicker.Stop();
             }
+            _timer?.Dispose();
+            _hwndSource?.RemoveHook(WndProc);
             
             // In session mode only the file manager is stopped; otherwise the whole connection is
             // torn down through the toolbar command.
@@ -494,15 +500,24 @@ namespace solmetix.PageControls
                 {
                     path = dii.Path.Substring(0, dii.Path.Length - dii.Name.Length);
                 } 
-                Process proc = new Process()
+                try
                 {
-                    StartInfo = new ProcessStartInfo()
+                    using (Process proc = new Process()
                     {
-                        FileName = dii.Name,
-                        WorkingDirectory = path
+                        StartInfo = new ProcessStartInfo()
+                        {
+                            FileName = dii.Name,
+                            WorkingDirectory = path
+                        }
+                    })
+                    {
+                        proc.Start();
                     }
-                };
-                proc.Start();
+                }
+                catch (Exception ex)
+                {
+                    CLogger.LOG_ERR(this.ModuleName, "open file failed: " + ex.Message);
+                }
             }
         }
         private void OnPathChanged(FMViewType type)
@@ -608,10 +623,10 @@ namespace solmetix.PageControls
                         EnableFileTransferringButton(isUpload: true, selfFVC.ButtonHome.IsEnabled);
                 }
 
-                // Needs FileMgr to be set; the null-conditional covers only the data context.
-                fvcLocal.SetHiddenFileButton(_DataContext?.FileMgr.LocalShowHiddenFiles == true);
+                // The null-conditionals cover both the data context and its file manager.
+                fvcLocal.SetHiddenFileButton(_DataContext?.FileMgr?.LocalShowHiddenFiles == true);
                 if(fvcRemote.IsEnabled == true)
-                    fvcRemote.SetHiddenFileButton(_DataContext?.FileMgr.RemoteShowHiddenFiles == true); 
+                    fvcRemote.SetHiddenFileButton(_DataContext?.FileMgr?.RemoteShowHiddenFiles == true); 
             }));
         }
 
