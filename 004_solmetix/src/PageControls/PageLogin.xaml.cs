@@ -95,6 +95,7 @@ namespace solmetix.PageControls
             // nothing if the control is no longer hosted in a window.
             Dispatcher.BeginInvoke(new Action(() =>
             {
+                _lineTimer?.Stop();
                 var window = Window.GetWindow(this);
                 if (window != null)
                 {
