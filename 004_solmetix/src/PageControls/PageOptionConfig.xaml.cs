@@ -132,7 +132,7 @@ namespace solmetix.PageControls
 
             // The animation limits must be set before Relayout, which may call ShowOptionMenuPane.
             InitSidePaneAnimation();
-            Relayout(this.Width);
+            Relayout(this.ActualWidth);
         }
 
 
@@ -147,11 +147,10 @@ namespace solmetix.PageControls
                 // "not on an edge", and the message goes to default handling.
                 case 0x0084: // WM_NCHITTEST
                 {
-                    // lParam holds packed 16-bit screen coordinates. They are read as unsigned, so
-                    // negative positions on monitors left of or above the primary do not come out
-                    // negative.
-                    uint x = Win32.LoWord((uint)lParam.ToInt32());
-                    uint y = Win32.HiWord((uint)lParam.ToInt32());
+                    // lParam holds packed 16-bit screen coordinates. They are read as signed, so
+                    // positions on monitors left of or above the primary come out negative.
+                    int x = (short)Win32.LoWord((uint)lParam.ToInt64());
+                    int y = (short)Win32.HiWord((uint)lParam.ToInt64());
 
                     int hitTest = ProcNcHitTest(new Point(x, y));
                     if (hitTest != -2)
