@@ -44,6 +44,7 @@ namespace solmetix.PageControls
 
         private System.Threading.Tasks.TaskCompletionSource<IntPtr> _tcsSpareWnd = null;
         private bool _firstTimeConnected = true;
+        private HwndSource? _hookedSource = null;
 
         public string SosSessionCode { get; set; } = string.Empty;
         private static string[] _menuText = new string[] {
@@ -101,7 +102,7 @@ namespace solmetix.PageControls
             if (_dataContext != null)
             {
                 HwndSource? src = PresentationSource.FromVisual(this) as HwndSource;
-                if (src != null)
+                if (src != null && src != _hookedSource)
                 {
                     // This registers the window for WM_CLIPBOARDUPDATE, which WndProc forwards to
                     // the dashboard task.
@@ -166,7 +167,11 @@ namespace solmetix.PageControls
                 // The hook is added only when a model is present. The cast assumes the page is
                 // hosted in an HwndSource.
                 var src2 = (HwndSource)PresentationSource.FromVisual(this);
-                src2.AddHook(WndProc);
+                if (src2 != _hookedSource)
+                {
+                    src2.AddHook(WndProc);
+                    _hookedSource = src2;
+                }
             }
         }
 
@@ -833,7 +838,7 @@ namespace solmetix.PageControls
                 }
                 else
                 {
-                    tb.Text = strPaste;
+                    tb.Text = strPaste.Length > maxLen ? strPaste.Substring(0, maxLen) : strPaste;
                     tb.CaretIndex = tb.Text.Length;
                 }
                 // The paste is always marked handled, so the TextBox's own paste never runs and
