@@ -68,6 +68,7 @@ namespace solmetix.PageControls
         public string ModuleName { get { return nameof(TabWebView); } }
         private TabWebView _dataContext;
         private IdentifyWnd _identifyWindow = null;
+        private bool _webViewInitStarted = false;
 
         public PageWebView()
         {
@@ -167,8 +168,12 @@ namespace solmetix.PageControls
                 _dataContext.OnTabClose = OnTabClosed;
                 _dataContext.OnSwitchSystemTool = OnSwitchSystemTool;
             }
-            // Starts browser setup without awaiting; failures are handled inside InitializeAsync.
-            InitializeAsync();
+            // Starts browser setup once, without awaiting; failures are handled inside InitializeAsync.
+            if (!_webViewInitStarted)
+            {
+                _webViewInitStarted = true;
+                InitializeAsync();
+            }
 
         }
 
