@@ -75,6 +75,7 @@ namespace solmetix.PageControls
         {
             if (lvControl.View is GridView gridView)
             {
+                gridView.Columns.CollectionChanged -= Columns_CollectionChanged;
                 gridView.Columns.CollectionChanged += Columns_CollectionChanged;
             }
 
@@ -83,9 +84,12 @@ namespace solmetix.PageControls
                 SourceCollection = rtcvm;
                 rtcvm.OnUpdateHeaderSortIcon = this.UpdateHeaderSortIcon;
                 CreateHook();
+                lvControl.PreviewMouseMove -= OnListViewPreviewMouseMove;
                 lvControl.PreviewMouseMove += OnListViewPreviewMouseMove;
+                lvControl.PreviewMouseLeftButtonUp -= OnListViewPreviewMouseLeftButtonUp;
                 lvControl.PreviewMouseLeftButtonUp += OnListViewPreviewMouseLeftButtonUp;
             }
+            Unloaded -= OnUnloaded;
             Unloaded += OnUnloaded;
         }
 
@@ -511,6 +515,8 @@ namespace solmetix.PageControls
         /// </summary>
         private void CreateHook()
         {
+            _hwndSource?.RemoveHook(WndProc);
+            _autoScrollTimer?.Stop();
             _hwndSource = PresentationSource.FromVisual(this) as HwndSource;
             _hwndSource?.AddHook(WndProc);
             // A 16 ms interval gives about 60 ticks per second. At AUTO_SCROLL_SPEED 10, that is
@@ -770,9 +776,8 @@ namespace solmetix.PageControls
         }
 
         /// <summary>
-        /// Returns the value of result before the delayed lookup has run. The awaited BeginInvoke
-        /// finishes once the async lambda reaches its first await, so the false set later is never
-        /// returned.
+        /// Returns the value of result after the delayed lookup has run. The awaited operation
+        /// finishes only once the async lambda has completed, so the false set there is returned.
         /// </summary>
         private async Task<bool> FocusOnListViewItem(StreamerDetails sd, bool justTrySeeking = false)
         {
@@ -784,7 +789,7 @@ namespace solmetix.PageControls
             // 100 ms later.
             lvControl.ScrollIntoView(sd);
             bool result = true;
-            await this.Dispatcher.BeginInvoke(async () =>
+            await await this.Dispatcher.InvokeAsync(async () =>
             {
                 await Task.Delay(100);
                 if (TryGetListViewItemContainer(sd, out var lvi))
