@@ -19,7 +19,7 @@ public class WndButton : Button
 
     private void OnMouseUp(object sender, MouseEventArgs args)
     {
-        ButtonState state = ButtonState.Normal;
+        ButtonState state = ClientRectangle.Contains(args.Location) ? ButtonState.Hover : ButtonState.Normal;
         this.ImageIndex = (int)state;
     }
 
