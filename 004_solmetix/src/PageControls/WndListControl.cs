@@ -10,6 +10,8 @@ public class WndListControl : ListView
 
     private PerformanceCounter _paintTimeCounter = new();
 
+    private bool _cursorHidden;
+
     public WndListControl()
     {
         FullRowSelect = false;
@@ -73,16 +75,21 @@ public class WndListControl : ListView
     protected override void OnMouseEnter(System.EventArgs args)
     {
         base.OnMouseEnter(args);
-        // The cursor is hidden only when HideCursor is set, but it is shown again on every leave.
-        if (HideCursor)
+        // The cursor is hidden only when HideCursor is set, and shown again on leave only if it was hidden.
+        if (HideCursor && !_cursorHidden)
         {
             Cursor.Hide();
+            _cursorHidden = true;
         }
     }
 
     protected override void OnMouseLeave(System.EventArgs args)
     {
         base.OnMouseLeave(args);
-        Cursor.Show();
+        if (_cursorHidden)
+        {
+            Cursor.Show();
+            _cursorHidden = false;
+        }
     }
 }
