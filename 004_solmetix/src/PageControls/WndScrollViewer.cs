@@ -12,7 +12,7 @@ public class WndScrollViewer : ScrollableControl
     protected override void WndProc(ref Message msg)
     {
         const int WM_NCHITTEST = 0x0084;
-        const int HTTRANSPARENT = 0x11;
+        const int HTTRANSPARENT = -1;
 
         base.WndProc(ref msg);
 
