@@ -311,7 +311,7 @@ namespace PelreRia
             {
                 // A message that already starts with a tag is joined without a space, so "[x] msg"
                 // becomes "[Type][x] msg".
-                if (msg[0] == '[')
+                if (!string.IsNullOrEmpty(msg) && msg[0] == '[')
                 {
                     _cbLog.Invoke($"[{GetType().FullName}]{msg}");
                 }
