@@ -95,17 +95,23 @@ namespace solmetix.RemoteUsb
             }
 
             var services = ServiceController.GetServices();
+            var exists = services.Any(s => s.ServiceName == USB_SERVICE_NAME);
+            foreach (var s in services)
+            {
+                s.Dispose();
+            }
 
             // Checks that the service exists before building a controller, so reading Status is
             // not done for a missing service.
-            if (!services.Any(s => s.ServiceName == USB_SERVICE_NAME))
+            if (!exists)
             {
                 return false;
             }
 
-            var srv = new ServiceController(USB_SERVICE_NAME);
-
-            return srv.Status == ServiceControllerStatus.Running;
+            using (var srv = new ServiceController(USB_SERVICE_NAME))
+            {
+                return srv.Status == ServiceControllerStatus.Running;
+            }
         }
 
         public static bool InstallUsbService(bool bAsync)
@@ -161,9 +167,9 @@ namespace solmetix.RemoteUsb
             if (!bAsync)
             {
                 process.WaitForExit(1000);
-                // Returns whether the service is still running after up to 1 second, so a
-                // completed uninstall returns false.
-                return IsUsbServiceRunning();
+                // Returns whether the service is no longer running after up to 1 second, so a
+                // completed uninstall returns true.
+                return !IsUsbServiceRunning();
             }
 
             return true;
