@@ -122,13 +122,15 @@ namespace SRConsoleRenderer
             {
                 _callbackParam.Free();
             }
+
+            _mutex.Dispose();
         }
 
         protected void DumpLog(LOG_LEVEL level, string msg)
         {
             if (_cbLog != null)
             {
-                if (msg[0] == '[')
+                if (msg.Length > 0 && msg[0] == '[')
                 {
                     _cbLog(level, String.Format("[SRCRC]" + msg));
                 }
