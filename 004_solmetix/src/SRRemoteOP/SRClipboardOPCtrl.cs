@@ -307,7 +307,7 @@ namespace solmetix.SRRemoteOP
                 {
                     tcpConn.ConnSetting.Mode = JalbeLio.CONN_MODE.RELAY_WEBSOCKET;
                     tcpConn.ConnSetting.EnableTunnel = false;
-                    tcpConn.SSLCheckCert = false;
+                    tcpConn.SSLCheckCert = true;
                     tcpConn.SSLExtHostName = _connectInfo.Host;
                     if (_connectInfo.WebSocketPath.Length > 0 && _connectInfo.WebSocketPath != "/")
                     {
