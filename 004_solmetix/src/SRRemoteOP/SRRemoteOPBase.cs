@@ -181,7 +181,10 @@ namespace solmetix.SRRemoteOP
 
         public bool IsAlive()
         {
-            return _socket != null && _socket.Connected;
+            lock (_socketLock)
+            {
+                return _socket != null && _socket.Connected;
+            }
         }
 
         protected abstract override void Run();     // run thread
