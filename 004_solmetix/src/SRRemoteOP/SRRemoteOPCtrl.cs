@@ -68,15 +68,27 @@ namespace solmetix.SRRemoteOP
                         }
 
                         // 1. Request new session information - IP, Port, (UDP, KEY)
-                        if (IsStopRunning() || !IsRunning() || RequestNewSessionInfo() != ERROR_RESULT.ERROR_SUCCESS)
+                        if (IsStopRunning() || !IsRunning())
                         {
                             break;
+                        }
+                        if (RequestNewSessionInfo() != ERROR_RESULT.ERROR_SUCCESS)
+                        {
+                            if (!_autoReconnect)
+                            {
+                                break;
+                            }
+                            continue;
                         }
 
                         // 2. Create socket manager and connect to it
                         if (IsStopRunning() || !IsRunning() || CreateSocketMgr() != ERROR_RESULT.ERROR_SUCCESS)
                         {
-                            break;
+                            if (!_autoReconnect)
+                            {
+                                break;
+                            }
+                            continue;
                         }
 
                         // 3. Handshake & Auth
