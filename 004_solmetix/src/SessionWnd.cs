@@ -680,8 +680,8 @@ namespace solmetix
                         type = NotificationType.FullPageWithTranslucentBackground;
                         break;
                     case AnimationViewIconType.Error:
-                        if (vm is NotificationViewModel)
-                            _notificationViewModel.Image = this.FindResource("icon_32px_error") as DrawingImage;
+                        if (vm is NotificationViewModel envm)
+                            envm.Image = this.FindResource("icon_32px_error") as DrawingImage;
                         notificationVM = vm;
                         type = NotificationType.FullPageWithTranslucentBackground;
                         break;
@@ -732,7 +732,7 @@ namespace solmetix
                 // A null view model here means the icon type was not handled, such as the default
                 // case or a SessionConnecting call with another view model type.
                 if (notificationVM != null)
-                    await ShowNotification(type, notificationVM);
+                    _ = ShowNotification(type, notificationVM);
                 else
                     CLogger.LOG_ERR(ModuleName, "[Notification] Animation icon type:{0}, err, vm:{1}", (int)iconType, vm.GetType().Name);
             });
