@@ -161,9 +161,10 @@ namespace solmetix.Sessions
             // Otherwise limit to 3 retries:
             if (IsInRetryMode(SESSION_RETRY_MODE.INIT_RETRY))
             {
-                if (_initRetryLast <= 0)
+                if (_initRetryLast == 0)
                 {
                     UpdateInitRetryRemainMS();
+                    _initRetryLast = Environment.TickCount;
                 }
                 else
                 {
@@ -187,7 +188,7 @@ namespace solmetix.Sessions
 
             if (uriAutoReconnect)
             {
-                if (_reconnectLast > 0)
+                if (_reconnectLast != 0)
                 {
                     UpdateAutoReconnectRemainMS(Environment.TickCount - _reconnectLast);
                 }
