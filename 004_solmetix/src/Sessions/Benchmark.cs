@@ -456,6 +456,7 @@ namespace solmetix.Sessions
             _threadRunning = false;
 
             _ping.Reset();
+            _rtt.Reset();
             _inSessionSec = 0;
             _lastTick = 0;
             _startTick = 0;
@@ -477,11 +478,12 @@ namespace solmetix.Sessions
 
         private void ResetVideoBenchmark()
         {
+            bool acquired = false;
             try
             {
-                // ReleaseMutex in the finally runs even if WaitOne timed out. In that case it
-                // throws, because this thread does not own the mutex.
-                if (_mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
+                // ReleaseMutex in the finally runs only if WaitOne succeeded, because otherwise
+                // this thread does not own the mutex.
+                if (acquired = _mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
                 {
                     foreach (var element in _videoList)
                     {
@@ -491,7 +493,10 @@ namespace solmetix.Sessions
             }
             finally
             {
-                _mutex.ReleaseMutex();
+                if (acquired)
+                {
+                    _mutex.ReleaseMutex();
+                }
             }
         }
         
@@ -532,6 +537,7 @@ namespace solmetix.Sessions
             }
 
             _stopRunning = false;
+            _threadRunning = true;
             Thread runThread = new Thread(Run);
             runThread.Start();
         }
@@ -977,9 +983,10 @@ namespace solmetix.Sessions
         /// </summary>
         public void UpdateVideoUIIndex(List<int> uiIndex, bool tmmMode)
         {
+            bool acquired = false;
             try
             {
-                if (_mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
+                if (acquired = _mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
                 {
                     List<int> addIndex = new List<int>();                   // Add index list
                     List<int> removeIndex = new List<int>();                // Remove index list
@@ -1022,7 +1029,10 @@ namespace solmetix.Sessions
             }
             finally
             {
-                _mutex.ReleaseMutex();
+                if (acquired)
+                {
+                    _mutex.ReleaseMutex();
+                }
             }
         }
         
@@ -1069,9 +1079,13 @@ namespace solmetix.Sessions
 
             if (_rtt.Start != 0)
             {
-                // Wrap-safe elapsed ms. A zero result leaves Start set, so the probe stays
-                // outstanding and no new one is sent until a later, nonzero ack.
+                // Wrap-safe elapsed ms. A zero result is bumped to 1 so it always registers
+                // and clears Start.
                 _rtt.Current = (uint)Environment.TickCount - _rtt.Start;
+                if (_rtt.Current == 0)
+                {
+                    _rtt.Current = 1;
+                }
 
                 if (_rtt.Current > 0)
                 {
@@ -1166,9 +1180,10 @@ namespace solmetix.Sessions
         
         public void UpdateReceivedFirstFrameTick(int indexUI)
         {
+            bool acquired = false;
             try
             {
-                if (_mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
+                if (acquired = _mutex.WaitOne(TIMEOUT_WAIT_MUTEX))
                 {
                     // Once set, this flag is only cleared by Reset. Reconnect handling happens per
                     // view in BenchmarkVideo.
@@ -1190,7 +1205,10 @@ namespace solmetix.Sessions
             }
             finally
             {
-                _mutex.ReleaseMutex();
+                if (acquired)
+                {
+                    _mutex.ReleaseMutex();
+                }
             }
         }
 
