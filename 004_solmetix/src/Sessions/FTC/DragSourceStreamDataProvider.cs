@@ -246,12 +246,12 @@ namespace solmetix.Sessions.FTC
                                     idxData = new byte[_blockSize];
                                 }
 
-                                // Even when this read fails, the write below still runs with the
-                                // buffer's previous contents and the block is still marked as
-                                // received in this same loop.
+                                // When this read fails, the block is neither written nor marked
+                                // as received, and the loop stops on its next pass.
                                 if (this.ReadFile(this._tmpDataFile, _cHeader.DataLen, _fileID, ref idxData) != _cHeader.DataLen)
                                 {
                                     _isInternalErr = true;
+                                    continue;
                                 }
 
                                 CLogger.LOG_DEBUG(ModuleName, "file[{2}] Got index block data ({0}/{1})", _cHeader.CurrentBlock,
@@ -265,10 +265,10 @@ namespace solmetix.Sessions.FTC
                                 {
                                     // write block to tmp file
                                     long offset = (long)_cHeader.CurrentBlock * _blockSize;
-                                    _tmpFile.Seek(offset, SeekOrigin.Begin);
-                                    _tmpFile.Write(idxData, 0, _cHeader.DataLen);
                                     lock (_lockCurrentSize)
                                     {
+                                        _tmpFile.Seek(offset, SeekOrigin.Begin);
+                                        _tmpFile.Write(idxData, 0, _cHeader.DataLen);
                                         _currentSize += _cHeader.DataLen;
                                     }
 
@@ -284,7 +284,8 @@ namespace solmetix.Sessions.FTC
                                     }
                                     else
                                     {
-                                        _blockStatusList[_cHeader.CurrentBlock] = true;
+                                        lock (_lockCurrentSize)
+                                            _blockStatusList[_cHeader.CurrentBlock] = true;
                                         // The index is deleted only after the block is stored,
                                         // because the sender treats an existing index file as
                                         // "previous block not yet consumed" and waits.
@@ -414,8 +415,11 @@ namespace solmetix.Sessions.FTC
             if (needReadSize > 0)
             {
                 byte[] buf = new byte[needReadSize];
-                _tmpFile.Seek(pos, SeekOrigin.Begin);
-                readSize = _tmpFile.Read(buf, 0, needReadSize);
+                lock (_lockCurrentSize)
+                {
+                    _tmpFile.Seek(pos, SeekOrigin.Begin);
+                    readSize = _tmpFile.Read(buf, 0, needReadSize);
+                }
                 Array.Copy(buf, data, readSize);
             }
             // remove tmp file
