@@ -109,9 +109,8 @@ namespace solmetix.Sessions.FTC
         }
         public void Dispose()
         {
-            // Each entry here is the same index path, so the data and error files are not deleted
-            // here.
-            string[] tmpFiles = { _tmpFilePath + _fileID + ".idx", _tmpFilePath + _fileID + ".idx", _tmpFilePath + _fileID + ".idx" };
+            // The index, data and error files of this transfer are all deleted here.
+            string[] tmpFiles = { _tmpFilePath + _fileID + ".idx", _tmpFilePath + _fileID + ".dat", _tmpFilePath + _fileID + ".stp" };
             try
             {
                 foreach (string tmpFile in tmpFiles)
