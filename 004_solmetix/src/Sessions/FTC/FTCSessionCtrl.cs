@@ -875,7 +875,7 @@ namespace solmetix.Sessions.FTC
                     tcpConnParam.ConnSetting.Mode = CONN_MODE.RELAY_WEBSOCKET;
                     tcpConnParam.ConnSetting.EnableTunnel = false;
 
-                    tcpConnParam.SSLCheckCert = false;
+                    tcpConnParam.SSLCheckCert = true;
                     tcpConnParam.SSLExtHostName = _connectInfo.Host;
 
                     if ((_connectInfo.WebSocketPath.Length > 0) && (_connectInfo.WebSocketPath != "/"))
