@@ -64,6 +64,7 @@ namespace solmetix.Sessions.FTC
             // resets only after that stop.
             this.Destroy(3000);
             this._createFTCSessionCnt = 0;
+            this._hasError = false;
             return this.Start();
         }
 
