@@ -43,6 +43,7 @@ namespace solmetix.Tests
             public JsonNode Request;
             public int BlockSize;
             public byte[] Served;                 // the streamer's file, for a download
+            public bool BlockAnsweredAtOnce;      // a block's answer comes before SendData returns
             public DateTime ServedModified;
             public readonly ManualResetEvent Closed = new ManualResetEvent(false);
 
@@ -94,11 +95,14 @@ namespace solmetix.Tests
                     return BitConverter.ToString(hash.ComputeHash(data)).Replace("-", "").ToLower();
             }
 
-            // The streamer answers later, on its own thread.
+            // The streamer answers later, on its own thread; a block's answer at once if asked.
             private void Answer(JsonObject answer, byte[] data = null)
             {
                 byte[] bytes = Encoding.UTF8.GetBytes(answer.ToJsonString());
-                ThreadPool.QueueUserWorkItem(_ => { Thread.Sleep(20); Task.OnDataReceived(bytes.Length, bytes, data?.Length ?? 0, data); });
+                if (BlockAnsweredAtOnce && (string)answer["request"] == "downloadBlock")
+                    Task.OnDataReceived(bytes.Length, bytes, data?.Length ?? 0, data);
+                else
+                    ThreadPool.QueueUserWorkItem(_ => { Thread.Sleep(20); Task.OnDataReceived(bytes.Length, bytes, data?.Length ?? 0, data); });
             }
         }
 
@@ -124,6 +128,25 @@ namespace solmetix.Tests
             string saved = _root + @"\" + "photo.bin";
             Assert.Equal(peer.Served, File.ReadAllBytes(saved));
             Assert.Equal(peer.ServedModified, File.GetLastWriteTime(saved));
+        }
+
+        // On a fast link a block's answer can arrive before the send call returns.
+        [Fact]
+        public void Download_WithBlocksAnsweredAtOnce_Finishes()
+        {
+            var peer = new Peer { Served = new byte[150000], ServedModified = new DateTime(2024, 5, 6, 7, 8, 9), BlockAnsweredAtOnce = true };
+            new Random(5).NextBytes(peer.Served);
+            var task = new FTCTaskDownload(peer, new Progress()) { FileID = "10", FileName = "movie.bin", SourceFolder = @"C:\out\", DestFolder = _root + @"\" };
+            peer.Task = task;
+            using (task)
+            {
+                task.Start();
+                Assert.True(peer.Closed.WaitOne(10000));
+                task.Stop();
+                task.Join(2000);
+            }
+
+            Assert.Equal(peer.Served, File.ReadAllBytes(_root + @"\" + "movie.bin"));
         }
 
         [Fact]

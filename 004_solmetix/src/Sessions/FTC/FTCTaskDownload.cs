@@ -90,7 +90,8 @@ namespace solmetix.Sessions.FTC
 
 					CLogger.LOG_DEBUG(ModuleName, "received:{0}", jsonstr);
 
-					JsonElement root = JsonDocument.Parse(jsonstr).RootElement;
+					using JsonDocument doc = JsonDocument.Parse(jsonstr);
+					JsonElement root = doc.RootElement;
 
 					// check good file ID
 					JsonElement fidProp = root.GetProperty("fileID");
@@ -182,7 +183,8 @@ namespace solmetix.Sessions.FTC
 					}
 					// read json file packet
 					string jsonstr = System.Text.Encoding.UTF8.GetString(jsonData);
-					JsonElement root = JsonDocument.Parse(jsonstr).RootElement;
+					using JsonDocument doc = JsonDocument.Parse(jsonstr);
+					JsonElement root = doc.RootElement;
 
 					// check if requested packet is our echo request
 					JsonElement reqProp = root.GetProperty("request");
@@ -219,7 +221,7 @@ namespace solmetix.Sessions.FTC
 					CLogger.LOG_ERR(ModuleName, "failed to load json data, " + ex.Message);
 				}
 
-				_sendRequestCount--;
+				Interlocked.Decrement(ref _sendRequestCount);
 			}
 
 		}//OnDataSentFailed
@@ -463,7 +465,7 @@ namespace solmetix.Sessions.FTC
 				}
 
 				//record _sendRequestCount
-				_sendRequestCount++;
+				Interlocked.Increment(ref _sendRequestCount);
 			}
 
 		}//ProcRequestBlocks
@@ -500,7 +502,7 @@ namespace solmetix.Sessions.FTC
 				}
 
 				//record _sendRequestCount
-				_sendRequestCount++;
+				Interlocked.Increment(ref _sendRequestCount);
 			}
 
 			if (IsAllBlockValid())
@@ -981,7 +983,7 @@ namespace solmetix.Sessions.FTC
 									if (_fileBlocksInfo.ContainsKey(blockID))
 									{
 										// downloaded data, update to block info
-										_sendRequestCount--;
+										Interlocked.Decrement(ref _sendRequestCount);
 
 										if (dataMD5 == blockMD5)
 										{
@@ -1071,12 +1073,17 @@ namespace solmetix.Sessions.FTC
 				return false;
 			}
 
-			// send data
+			// send data; the block is marked SENDING first, so an answer that comes before
+			// SendData returns is not overwritten
+			UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, false, 0);
 			bool ret = _sessionListener.SendData(jsonbytes.Length, jsonbytes, 0, null, this);
 			if (ret)
 			{
 				CLogger.LOG_DEBUG(ModuleName, "[" + FileName + "][" + FileID + "] Send block[" + blockID + "]");
-				UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, false, 0);
+			}
+			else
+			{
+				UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.INVALID, false, 0);
 			}
 
 			return ret;
