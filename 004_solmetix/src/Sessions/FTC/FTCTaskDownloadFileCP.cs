@@ -55,7 +55,8 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
             string resp = Encoding.UTF8.GetString(jsonData);
 
             CLogger.LOG_DEBUG(ModuleName, "received json:\n{0}", resp);
-            JsonElement root = JsonDocument.Parse(resp).RootElement;
+            using JsonDocument doc = JsonDocument.Parse(resp);
+            JsonElement root = doc.RootElement;
             
             //check FileID, if not match then ignore it
             if (root.GetProperty ("fileID").ValueKind != JsonValueKind.String) {
@@ -112,7 +113,8 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
                     throw (new Exception("data is null"));
                 }
 
-                JsonElement root = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData)).RootElement;
+                using JsonDocument doc = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData));
+                JsonElement root = doc.RootElement;
                 if (root.GetProperty ("request").ValueKind != JsonValueKind.String) {
                     throw (new Exception ("\"request\" not string"));
                 }
@@ -134,7 +136,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
                 CLogger.LOG_ERR(ModuleName, "failed to load json data, " + e.Message);
             }
 
-            _sendRequestCount--;
+            Interlocked.Decrement(ref _sendRequestCount);
         }
     }
 
@@ -254,7 +256,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
             string blockId = "";
             if (GetInvalidBlock(out blockId)) {
                 if(PackAndSendDownloadRequest(blockId)) {
-                    _sendRequestCount++;
+                    Interlocked.Increment(ref _sendRequestCount);
                 }
                 else {
                     break;
@@ -278,7 +280,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
             string blockId = "";
             if (GetInvalidBlock(out blockId)) {
                 if(PackAndSendDownloadRequest(blockId)) {
-                    _sendRequestCount++;
+                    Interlocked.Increment(ref _sendRequestCount);
                 }
                 else {
                     break;
@@ -635,7 +637,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
                 LastErrorCode = FTC_ERROR_CODE.MD5_NOT_MATCH;
                 SetTaskStep(TASK_STEP.DOWNLOAD_FILECP_ERROR);
                 bResponseError = false;
-                _sendRequestCount--;
+                Interlocked.Decrement(ref _sendRequestCount);
 
                 break;
             } 
@@ -677,7 +679,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
 
                 if (success) {
                     UpdateBlockStatus (blockID, FTCBlockInfo.BLOCK_STATUS.VALID, true, dataLen);
-                    _sendRequestCount--;
+                    Interlocked.Decrement(ref _sendRequestCount);
                 } 
                 else {
                     CLogger.LOG_ERR(ModuleName, $"[{FileName}] Write mapping file error, block:[{blockID}]");
@@ -685,7 +687,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
                     LastErrorCode = FTC_ERROR_CODE.MD5_NOT_MATCH;
                     SetTaskStep(TASK_STEP.DOWNLOAD_FILECP_ERROR);
                     bResponseError = false;
-                    _sendRequestCount--;
+                    Interlocked.Decrement(ref _sendRequestCount);
                 }
             }
 
@@ -714,12 +716,15 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
             CLogger.LOG_ERR (ModuleName, "[" + FileName + "] Skip to send FTC data BlockID[" + blockID + "] due to thread aborted..");
             return false;
         }
+        // Marked SENDING before the send, so an answer that comes before SendData returns is not
+        // overwritten.
+        UpdateBlockStatus (int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, false, 0);
         if(_sessionListener.SendData (json.Length, json, 0, null, this)) {
             CLogger.LOG_DEBUG (ModuleName, "[" + FileName + "][" + FileID + "] Send block[" + blockID + "]");
-            UpdateBlockStatus (int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, false, 0);
             return true;
         }
 
+        UpdateBlockStatus (int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.INVALID, false, 0);
         return false;
     }
 
