@@ -144,15 +144,18 @@ namespace solmetix.Sessions.FTC
                     return true;
                 }
 
-                // If OnDataReceived throws, the catch below runs without ReleaseMutex, and the
-                // mutex stays held by this thread.
+                // If OnDataReceived throws, the mutex is released before the catch below runs.
                 _taskLock.WaitOne();
-                if (_tasks.ContainsKey(fileID)) {
-                    _tasks[fileID].OnDataReceived(jsonDataLen, jsonData, dataLen, data);
-                } else {
-                    CLogger.LOG_ERR(ModuleName, "can not find [" + fileID + "] obj");
+                try {
+                    if (_tasks.ContainsKey(fileID)) {
+                        _tasks[fileID].OnDataReceived(jsonDataLen, jsonData, dataLen, data);
+                    } else {
+                        CLogger.LOG_ERR(ModuleName, "can not find [" + fileID + "] obj");
+                    }
                 }
-                _taskLock.ReleaseMutex();
+                finally {
+                    _taskLock.ReleaseMutex();
+                }
             }
             catch (Exception ex) {
                 CLogger.LOG_ERR(ModuleName, "failed to parse response data, " + ex.Message);
@@ -186,12 +189,16 @@ namespace solmetix.Sessions.FTC
                 }
 
                 _taskLock.WaitOne();
-                if (_tasks.ContainsKey(fileID)) {
-                    _tasks[fileID].OnDataSentFailed(jsonDataLen, jsonData, dataLen, data);
-                } else {
-                    CLogger.LOG_ERR(ModuleName, "can not find [" + fileID + "] obj for sending failed");
+                try {
+                    if (_tasks.ContainsKey(fileID)) {
+                        _tasks[fileID].OnDataSentFailed(jsonDataLen, jsonData, dataLen, data);
+                    } else {
+                        CLogger.LOG_ERR(ModuleName, "can not find [" + fileID + "] obj for sending failed");
+                    }
                 }
-                _taskLock.ReleaseMutex();
+                finally {
+                    _taskLock.ReleaseMutex();
+                }
             }
             catch (Exception ex) {
                 CLogger.LOG_ERR(ModuleName, "failed to parse response data, " + ex.Message);
@@ -258,12 +265,18 @@ namespace solmetix.Sessions.FTC
             // On exit, every self-closing task is stopped, whether it has finished or not. Tasks
             // added through the public AddTask are left for Destroy or Dispose.
             deleteObjs.Clear();
-            // Reads _tasks without _taskLock, because StopTask takes the lock itself for each
-            // removal.
-            foreach (var item in _tasks) {
-                if (item.Value.SelfClose) {
-                    deleteObjs.Add(item.Key);
+            // Reads _tasks under _taskLock, which is released before StopTask takes the lock
+            // itself for each removal.
+            _taskLock.WaitOne();
+            try {
+                foreach (var item in _tasks) {
+                    if (item.Value.SelfClose) {
+                        deleteObjs.Add(item.Key);
+                    }
                 }
+            }
+            finally {
+                _taskLock.ReleaseMutex();
             }
 
             CLogger.LOG_INFO(ModuleName, "[{0}({1})] CFTCTaskManager::Run stop tasks..", _serverName, _serverUUID);
@@ -554,13 +567,23 @@ namespace solmetix.Sessions.FTC
                     uploader.SelfClose = true;
 
                     uploader.EnableDataCompress(_enableDataCompress);
-                    uploader.Start();
 
                     _taskLock.WaitOne();
-                    // Dictionary.Add throws if this FileID is already a key. The exception is not
-                    // caught in Run and leaves _taskLock held.
-                    _tasks.Add(action.FileID, uploader); //FileID 作为键值
-                    _taskLock.ReleaseMutex();
+                    // If this FileID is already a key, the new task is disposed without being
+                    // started, so the running task keeps its file; otherwise it is started and
+                    // added under the lock, as in AddTask.
+                    try {
+                        if (_tasks.ContainsKey(action.FileID)) {
+                            CLogger.LOG_ERR(ModuleName, "task [" + action.FileID + "] already exists");
+                            uploader.Dispose();
+                        } else {
+                            uploader.Start();
+                            _tasks.Add(action.FileID, uploader); //FileID 作为键值
+                        }
+                    }
+                    finally {
+                        _taskLock.ReleaseMutex();
+                    }
                     break;
 
                 case FTC_TASK_TYPE.DOWNLOAD_FILECP:
@@ -574,11 +597,20 @@ namespace solmetix.Sessions.FTC
                     downloader.SelfClose = true;
 
                     downloader.EnableDataCompress(_enableDataCompress);
-                    downloader.Start();
 
                     _taskLock.WaitOne();
-                    _tasks.Add(action.FileID, downloader); //FileID 作为键值
-                    _taskLock.ReleaseMutex();
+                    try {
+                        if (_tasks.ContainsKey(action.FileID)) {
+                            CLogger.LOG_ERR(ModuleName, "task [" + action.FileID + "] already exists");
+                            downloader.Dispose();
+                        } else {
+                            downloader.Start();
+                            _tasks.Add(action.FileID, downloader); //FileID 作为键值
+                        }
+                    }
+                    finally {
+                        _taskLock.ReleaseMutex();
+                    }
                     break;
                 // Other task types are dequeued and dropped without creating a task.
                 default:
