@@ -45,7 +45,8 @@ namespace solmetix.Sessions.FTC
                     throw new Exception("data is null");
 
                 string jsonStr = System.Text.Encoding.UTF8.GetString(jsonData);
-                var root = JsonDocument.Parse(jsonStr).RootElement;
+                using var doc = JsonDocument.Parse(jsonStr);
+                var root = doc.RootElement;
                 if (root.GetProperty("fileID").ValueKind != JsonValueKind.String)
                     throw new Exception("\"fileID\" not string");
                 var id = root.GetProperty("fileID").GetString();
@@ -119,7 +120,8 @@ namespace solmetix.Sessions.FTC
                     if (jsonData == null)
                         throw new Exception("data is null");
                     string jsonStr = System.Text.Encoding.UTF8.GetString(jsonData);
-                    var root = JsonDocument.Parse(jsonStr).RootElement;
+                    using var doc = JsonDocument.Parse(jsonStr);
+                    var root = doc.RootElement;
                     if (root.GetProperty("request").ValueKind != JsonValueKind.String)
                         throw new Exception("\"request\" not string");
                     var request = root.GetProperty("request").GetString();
@@ -146,7 +148,7 @@ namespace solmetix.Sessions.FTC
                 }
                 // The slot is freed even when the failed payload can't be parsed, so the in-flight
                 // count still drops and the window in ProcWaitBlockResp can refill.
-                _sendRequestCount--;
+                Interlocked.Decrement(ref _sendRequestCount);
             }
         }
 
@@ -517,7 +519,7 @@ namespace solmetix.Sessions.FTC
                 if (GetInvalidBlock(out string blockID) != true ||
                     PackAndSendUploadBlockRequest(blockID) != true)
                     break;
-                _sendRequestCount++;
+                Interlocked.Increment(ref _sendRequestCount);
             }
         }
 
@@ -588,7 +590,7 @@ namespace solmetix.Sessions.FTC
                         }
                         // The slot is freed for any reply that passes the field checks, even for a
                         // block ID not in _fileBlocksInfo or with a mismatched MD5.
-                        _sendRequestCount--;
+                        Interlocked.Decrement(ref _sendRequestCount);
                     }
                     finally
                     {
@@ -617,13 +619,13 @@ namespace solmetix.Sessions.FTC
             // Only the free slots are filled: the session limit minus requests still outstanding.
             // Each reply or send failure frees one slot through _sendRequestCount--. For example,
             // a limit of 4 with 3 in flight sends at most one new block.
-            int maxSession = _sessionListener.GetMaxSessionCount() - _sendRequestCount;
+            int maxSession = _sessionListener.GetMaxSessionCount() - Volatile.Read(ref _sendRequestCount);
             for (int i = 0; i < maxSession; i++)
             {
                 if (GetInvalidBlock(out string blockID) != true ||
                     PackAndSendUploadBlockRequest(blockID) != true)
                     break;
-                _sendRequestCount++;
+                Interlocked.Increment(ref _sendRequestCount);
             }
 
             // The task moves to close only after every block has been confirmed VALID by a
@@ -782,7 +784,7 @@ namespace solmetix.Sessions.FTC
                             {
                                 byte[]? compressedData;
                                 if ((_compressor.CompressData(buff, 0, nBlockSize, out compressedData)) == true &&
-                                    compressedData != null)
+                                    compressedData != null && compressedData.Length <= outData.Length)
                                 {
                                     // Each success cancels out one earlier failure, so only
                                     // failures that outweigh successes lead to dropping
@@ -791,8 +793,7 @@ namespace solmetix.Sessions.FTC
                                         _compressFailTimes--;
                                     CLogger.LOG_DEBUG(ModuleName, $"[{FileName}] block[{blockID}] blockSize:{nBlockSize}, compressedDataSize:{compressedData.Length}");
                                     // The compressed result is copied into a buffer sized for one
-                                    // raw block, so this assumes compression never makes a block
-                                    // larger than _fileBlockSize.
+                                    // raw block; a result larger than that buffer is sent raw.
                                     Array.Copy(compressedData, outData, compressedData.Length);
                                     nBlockSize = compressedData.Length;
                                     dataCompressed = true;
@@ -894,15 +895,16 @@ namespace solmetix.Sessions.FTC
 
             byte[] utf8Bytes = System.Text.Encoding.UTF8.GetBytes(jsonStr);
 
+            // SENDING keeps the block out of GetInvalidBlock until its reply marks it VALID or
+            // a send failure resets it to INVALID.
+            UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, true, sendDataLen);
             if (_sessionListener.SendData(utf8Bytes.Length, utf8Bytes, sendDataLen, _sendDataBuf, this))
             {
                 CLogger.LOG_DEBUG(ModuleName, $"[{FileName}][{FileID}] Send block[{blockID}], MD5[{md5}]");
-                // SENDING keeps the block out of GetInvalidBlock until its reply marks it VALID or
-                // a send failure resets it to INVALID.
-                UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, true, sendDataLen);
                 return true;
             }
 
+            UpdateBlockStatus(Int32.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.INVALID, true, 0);
             return false;
         }
 

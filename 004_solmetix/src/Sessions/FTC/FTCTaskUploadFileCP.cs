@@ -84,7 +84,7 @@ namespace solmetix.Sessions.FTC
                         throw (new Exception("data is null"));
                     }
 
-                    JsonDocument jsDocument = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData));
+                    using JsonDocument jsDocument = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData));
                     JsonElement jsRootElement = jsDocument.RootElement;
 
                     // GetProperty throws when the key is absent, so a missing "fileID" also ends
@@ -177,7 +177,7 @@ namespace solmetix.Sessions.FTC
                         throw (new Exception("data is null"));
                     }
 
-                    JsonDocument jsDocument = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData));
+                    using JsonDocument jsDocument = JsonDocument.Parse(Encoding.UTF8.GetString(jsonData));
                     JsonElement jsRootElement = jsDocument.RootElement;
 
                     if (jsRootElement.GetProperty("request").ValueKind != JsonValueKind.String)
@@ -209,7 +209,7 @@ namespace solmetix.Sessions.FTC
             // Reached on every path of the block branch, including parse errors, so the failed
             // request always frees its slot in _sendRequestCount.
             dataSentFailedEnd:
-                _sendRequestCount--;
+                Interlocked.Decrement(ref _sendRequestCount);
             }
             return;
         }
@@ -621,7 +621,7 @@ namespace solmetix.Sessions.FTC
             {
                 CLogger.LOG_DEBUG(ModuleName, string.Format("[{0}] block[{1}] start to compress, original size: {2} ", FileName, blockID, blockSize));
                 bool compressSucceed = _compressor.CompressData(tmpData, 0, blockSize, out byte[] compressedData);
-                if (compressSucceed && compressedData != null)
+                if (compressSucceed && compressedData != null && compressedData.Length <= outData.Length)
                 {
                     if (_compressFailTimes > 0)
                     {
@@ -743,16 +743,19 @@ namespace solmetix.Sessions.FTC
                 string jsonData = jsRoot.ToJsonString();
                 byte[] dataBuf = Encoding.UTF8.GetBytes(jsonData);
 
+                // Marked SENDING before the send, so GetInvalidBlock does not hand out the same
+                // block twice and an answer that comes before SendData returns is not overwritten.
+                UpdateBlockStatus(int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, true, readLen);
                 if (_sessionListener.SendData(dataBuf.Length, dataBuf, readLen, _sendDataBuf, this))
                 {
                     CLogger.LOG_DEBUG(ModuleName, "[" + FileName + "]["
                         + FileID + "] Send block[" + blockID + "], MD5[" + md5 + "]");
 
-                    // Marked SENDING only after the send is accepted, so GetInvalidBlock does not
-                    // hand out the same block twice.
-                    UpdateBlockStatus(int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.SENDING, true, readLen);
-
                     succeed = true;
+                }
+                else
+                {
+                    UpdateBlockStatus(int.Parse(blockID), FTCBlockInfo.BLOCK_STATUS.INVALID, true, 0);
                 }
             }
 
@@ -872,7 +875,7 @@ namespace solmetix.Sessions.FTC
                     }
                 }
 
-                _sendRequestCount--;
+                Interlocked.Decrement(ref _sendRequestCount);
             }
             finally
             {
@@ -925,7 +928,7 @@ namespace solmetix.Sessions.FTC
                     break;
                 }
 
-                _sendRequestCount++;
+                Interlocked.Increment(ref _sendRequestCount);
             }
         }
 
@@ -955,7 +958,7 @@ namespace solmetix.Sessions.FTC
                     break;
                 }
 
-                _sendRequestCount++;
+                Interlocked.Increment(ref _sendRequestCount);
             }
 
             // Checked after refilling. Completion needs every block confirmed VALID, not just
