@@ -57,10 +57,6 @@ Partial Friend Class mainFormClient
 
     Private Sub mainFormClient_Load(eventSender As Object, eventArgs As EventArgs) Handles MyBase.Load
 
-        If Not Directory.Exists(gDirectory) Then
-            AddMessage(Message10)
-        End If
-
         ' Only clremote.cfg keeps the remote-support controls. Any other config hides them and
         ' renames the window.
         If ConfigFileName = "clremote.cfg" Then
@@ -90,6 +86,10 @@ Partial Friend Class mainFormClient
 
         UpdateRAClient()
         statusBox.Text = "My Client ID is " & gUser & vbNewLine & "Double click to expand this text box" & vbNewLine
+
+        If Not Directory.Exists(gDirectory) Then
+            AddMessage(Message10)
+        End If
 
         SSInitialize()
 
@@ -269,6 +269,10 @@ Partial Friend Class mainFormClient
             WriteFileLog("Sendonly 5")
 
             PutInfoTxt("clientinfo.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             WriteFileLog("Sendonly 6")
 
@@ -427,7 +431,7 @@ Partial Friend Class mainFormClient
         gPassword = password.Text
 
         ' Unlike SRD and RWD, NoClick is not set here.
-        SWDContinue.Show()
+        SWDContinue.ShowDialog()
 
     End Sub
 

@@ -65,9 +65,15 @@ Partial Class mainFormClient
 
             ' We'll just copy the qbw files
             If gFilesToSend = "QBWs only" Then
-                CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.qbw")
+                If CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.qbw") = False Then
+                    AddMessage(Message12)
+                    Exit Sub
+                End If
             Else
-                CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.*")
+                If CopyFilesWithWildCard(gDirectory, gDirectory & "\backup2\", "*.*") = False Then
+                    AddMessage(Message12)
+                    Exit Sub
+                End If
             End If
             ' The local snapshot is marked read-only before the pull can overwrite the transfer
             ' folder.
@@ -305,6 +311,10 @@ Partial Class mainFormClient
 
             ' Begin copying files to the Firm
             DisplayMessage = Message4
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
 
             WriteFileLog("SyncDirectory = " & gDirectory)
             WriteFileLog("PullDirectory = " & gDirectory)
@@ -682,7 +692,7 @@ Partial Class mainFormClient
             Case SyncClientLib.State.stateSendingCopy
                 ' The bar shows a percentage of the current file. For example, 250 of 1000 bytes
                 ' gives 25.
-                FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
+                If e.totalBytes > 0 Then FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
@@ -698,7 +708,7 @@ Partial Class mainFormClient
                 TransferDisconnected = 0
                 VerifyClosed = 0
             Case SyncClientLib.State.stateReceiving
-                FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
+                If e.totalBytes > 0 Then FileProgressBar.Value = CInt((e.bytesTransferred / e.totalBytes) * 100)
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If

@@ -171,7 +171,7 @@ Friend Class mainFormRemote
         Dim DaysOld As Object
         Dim ChosenFolder As String = ReviewDir
         Try
-            NowDate = Date.Now.ToString("MM/dd/yyyy")
+            NowDate = Date.Today
 
             ' The default is gReviewDirectory\gUser, not ReviewDir. The review loop below never
             ' changes it.
@@ -262,6 +262,10 @@ Friend Class mainFormRemote
             ' after it. PutFirmInfoTxt waits on rsyncProcessing itself, so it must not run while a
             ' Pull is in progress.
             PutFirmInfoTxt("firminfo.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
             If SendOnly = 1 Then 'only use this with the addon Firm to Firm
                 AddMessage("Receiving Review Data")
                 AddMessage("Downloading to " & ReviewDir)
@@ -442,6 +446,10 @@ Friend Class mainFormRemote
             End If
             WriteFileLog("FirmTo3")
             PutFirmInfoTxt("firminfo2.txt")
+            rsyncError = False
+            BadPasswordOrLogin = 0
+            TransferDisconnected = 0
+            VerifyClosed = 0
             WriteFileLog("FirmTo4")
 
             UnMarkReadOnly(WorkDir)
@@ -784,7 +792,7 @@ Friend Class mainFormRemote
             If e.state = SyncClientLib.State.stateSendingCopy Then
                 ' This is the percentage of the current file. Example: 2,500,000 of 10,000,000
                 ' bytes gives 25.
-                ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
+                If e.totalBytes > 0 Then ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
                 If bWroteFile = False Then
                     bWroteFile = True
                 End If
@@ -800,7 +808,7 @@ Friend Class mainFormRemote
                     VerifyClosed = 0
                 Else
                     If e.state = SyncClientLib.State.stateReceiving Then
-                        ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
+                        If e.totalBytes > 0 Then ProgressBar2.Value = CInt(CDbl(e.bytesTransferred) / CDbl(e.totalBytes) * CDbl(100))
                         If bWroteFile = False Then
                             bWroteFile = True
                         End If

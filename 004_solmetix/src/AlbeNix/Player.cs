@@ -9,8 +9,8 @@ namespace AlbeNix
     {
         /// <summary>
         /// Compares the running OS version field by field, from the most significant part down. A
-        /// minor, build or revision of zero means "don't care". For example, (6, 1) accepts 6.1 and
-        /// 10.0 but rejects 6.0.
+        /// minor, build or revision of zero is the lowest value of that part. For example, (6, 1)
+        /// accepts 6.1 and 10.0 but rejects 6.0.
         /// </summary>
         public static bool IsWindowsVersionAtLeast(OperatingSystem os, int major, int minor = 0, int build = 0, int revision = 0)
         {
@@ -19,7 +19,7 @@ namespace AlbeNix
             else if (major < os.Version.Major)
                 return true;
 
-            if (minor > 0)
+            if (minor >= 0)
             {
                 if (minor > os.Version.Minor)
                     return false;
@@ -27,7 +27,7 @@ namespace AlbeNix
                     return true;
             }
 
-            if (build > 0)
+            if (build >= 0)
             {
                 if (build > os.Version.Build)
                     return false;
@@ -117,7 +117,7 @@ namespace AlbeNix
 
             // An explicit index must be below the adapter count. For example, with 2 adapters,
             // index 2 is rejected.
-            if ((adapterIndex != 0xFFFE) && (((ulong)l.Count()) <= (ulong)adapterIndex))
+            if ((adapterIndex != 0xFFFE) && (adapterIndex != 0xFFFD) && (((ulong)l.Count()) <= (ulong)adapterIndex))
             {
                 DumpLog("[Player] check 4k h265, invalid index");
                 return rtn;
@@ -155,6 +155,7 @@ namespace AlbeNix
                 }
 
                 DumpLog(string.Format("[PlayerHw] 4k-h265, adapter-{0} support", u));
+                Release(h);
                 rtn = true;
             }
             return rtn;
@@ -237,6 +238,7 @@ namespace AlbeNix
                 }
 
                 DumpLog(string.Format("[PlayerHw] YUV444, adapter-{0} support", u));
+                Release(h);
                 rtn = true;
                 supportAdapterIndex = u;
             }
