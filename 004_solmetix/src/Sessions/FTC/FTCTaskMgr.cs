@@ -568,22 +568,7 @@ namespace solmetix.Sessions.FTC
 
                     uploader.EnableDataCompress(_enableDataCompress);
 
-                    _taskLock.WaitOne();
-                    // If this FileID is already a key, the new task is disposed without being
-                    // started, so the running task keeps its file; otherwise it is started and
-                    // added under the lock, as in AddTask.
-                    try {
-                        if (_tasks.ContainsKey(action.FileID)) {
-                            CLogger.LOG_ERR(ModuleName, "task [" + action.FileID + "] already exists");
-                            uploader.Dispose();
-                        } else {
-                            uploader.Start();
-                            _tasks.Add(action.FileID, uploader); //FileID 作为键值
-                        }
-                    }
-                    finally {
-                        _taskLock.ReleaseMutex();
-                    }
+                    StartActionTask(action.FileID, uploader);
                     break;
 
                 case FTC_TASK_TYPE.DOWNLOAD_FILECP:
@@ -598,23 +583,33 @@ namespace solmetix.Sessions.FTC
 
                     downloader.EnableDataCompress(_enableDataCompress);
 
-                    _taskLock.WaitOne();
-                    try {
-                        if (_tasks.ContainsKey(action.FileID)) {
-                            CLogger.LOG_ERR(ModuleName, "task [" + action.FileID + "] already exists");
-                            downloader.Dispose();
-                        } else {
-                            downloader.Start();
-                            _tasks.Add(action.FileID, downloader); //FileID 作为键值
-                        }
-                    }
-                    finally {
-                        _taskLock.ReleaseMutex();
-                    }
+                    StartActionTask(action.FileID, downloader);
                     break;
                 // Other task types are dequeued and dropped without creating a task.
                 default:
                     break;
+            }
+        }
+
+        /// <summary>
+        /// If this FileID is already a key, the new task is disposed without being started, so the
+        /// running task keeps its file; otherwise it is started and added under the lock, as in
+        /// AddTask.
+        /// </summary>
+        private void StartActionTask(string fileID, FTCTaskBase task)
+        {
+            _taskLock.WaitOne();
+            try {
+                if (_tasks.ContainsKey(fileID)) {
+                    CLogger.LOG_ERR(ModuleName, "task [" + fileID + "] already exists");
+                    task.Dispose();
+                } else {
+                    task.Start();
+                    _tasks.Add(fileID, task); //FileID 作为键值
+                }
+            }
+            finally {
+                _taskLock.ReleaseMutex();
             }
         }
 
