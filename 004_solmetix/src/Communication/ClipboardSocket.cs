@@ -73,14 +73,10 @@ namespace solmetix.Communication
                     //1. receive the TCP header of 12 bytes
                     int tcpHeaderSize = Marshal.SizeOf(typeof(TcpPacketHeader));
 
-                    internalArgs.bytesReceived = ReceiveAll(internalArgs.socket, internalArgs.data, tcpHeaderSize) ? tcpHeaderSize : 0;
-                    if (internalArgs.bytesReceived == 0)
+                    // A peer that closes, even within a header, ends the loop.
+                    if (!ReceiveAll(internalArgs.socket, internalArgs.data, tcpHeaderSize))
                     {
                         break;
-                    }
-                    if (internalArgs.bytesReceived != tcpHeaderSize)
-                    {
-                        continue;
                     }
 
                     TcpPacketHeader respTcpHeader = TcpPacketHeader.FromBytes(internalArgs.data);
