@@ -71,6 +71,17 @@ Module mGlobals
     Public _strPassword As String = ""
 
     ''' <summary>
+    ''' Clears the error flags that the Progress handlers set, so a transfer is judged by its own
+    ''' errors and not by those of a diagnostics send before it.
+    ''' </summary>
+    Sub ClearTransferErrors()
+        rsyncError = False
+        BadPasswordOrLogin = 0
+        TransferDisconnected = 0
+        VerifyClosed = 0
+    End Sub
+
+    ''' <summary>
     ''' getConfig must run before the form is chosen, because it sets gRunType and the folder paths
     ''' the forms use.
     ''' </summary>

@@ -269,10 +269,7 @@ Partial Friend Class mainFormClient
             WriteFileLog("Sendonly 5")
 
             PutInfoTxt("clientinfo.txt")
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
 
             WriteFileLog("Sendonly 6")
 

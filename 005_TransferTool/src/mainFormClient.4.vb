@@ -311,10 +311,7 @@ Partial Class mainFormClient
 
             ' Begin copying files to the Firm
             DisplayMessage = Message4
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
 
             WriteFileLog("SyncDirectory = " & gDirectory)
             WriteFileLog("PullDirectory = " & gDirectory)

@@ -74,10 +74,7 @@ Partial Friend Class mainFormFirm
             DisplayMessage = Message4
 
             PutFirmInfoTxt("firminfo.txt")
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
 
             WriteFileLog("FirmFROM 6")
 
@@ -341,10 +338,7 @@ Partial Friend Class mainFormFirm
                 WriteFileLog("FirmTO 4")
 
                 PutFirmInfoTxt("firminfo2.txt")
-                rsyncError = False
-                BadPasswordOrLogin = 0
-                TransferDisconnected = 0
-                VerifyClosed = 0
+                ClearTransferErrors()
 
                 WriteFileLog("FirmTO 5")
 
@@ -516,10 +510,7 @@ Partial Friend Class mainFormFirm
             End If
 
             PutFirmInfoTxt("firminfo2.txt")
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
 
             DisplayMessage = Message4
             WriteFileLog("SyncDirectory = " & gDirectory & "\" & gUser)

@@ -262,10 +262,7 @@ Friend Class mainFormRemote
             ' after it. PutFirmInfoTxt waits on rsyncProcessing itself, so it must not run while a
             ' Pull is in progress.
             PutFirmInfoTxt("firminfo.txt")
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
             If SendOnly = 1 Then 'only use this with the addon Firm to Firm
                 AddMessage("Receiving Review Data")
                 AddMessage("Downloading to " & ReviewDir)
@@ -446,10 +443,7 @@ Friend Class mainFormRemote
             End If
             WriteFileLog("FirmTo3")
             PutFirmInfoTxt("firminfo2.txt")
-            rsyncError = False
-            BadPasswordOrLogin = 0
-            TransferDisconnected = 0
-            VerifyClosed = 0
+            ClearTransferErrors()
             WriteFileLog("FirmTo4")
 
             UnMarkReadOnly(WorkDir)
