@@ -309,6 +309,16 @@ Module SSModule
 
     End Function
     ''' <summary>
+    ''' The queued item whose text is exactly itemText, case ignored, or Nothing: a prefix search
+    ''' such as FindItemWithText's could return another item that begins with the same path.
+    ''' </summary>
+    Public Function FindSecureSendItem(ByVal lvSecureSend As System.Windows.Forms.ListView, ByVal itemText As String) As ListViewItem
+        For Each item As ListViewItem In lvSecureSend.Items
+            If String.Equals(item.Text, itemText, StringComparison.OrdinalIgnoreCase) Then Return item
+        Next
+        Return Nothing
+    End Function
+    ''' <summary>
     ''' A folder node queues every matching file beneath it. A file node queues one file, and a name
     ''' already in the list opens SSRename. Hidden or system items are ignored.
     ''' </summary>

@@ -30,13 +30,6 @@ Partial Class mainFormClient
         Return False
     End Function
 
-    Private Function FindSecureSendItem(ByVal itemText As String) As ListViewItem
-        For Each item As ListViewItem In lvSecureSend.Items
-            If String.Equals(item.Text, itemText, StringComparison.OrdinalIgnoreCase) Then Return item
-        Next
-        Return Nothing
-    End Function
-
     ''' <summary>
     ''' True if any file in gDirectory matching the wildcard has no copy in gDirectory\backup or is
     ''' newer than that copy. No matching files gives False; any error, such as a missing
@@ -346,7 +339,7 @@ Partial Class mainFormClient
             For Each uploadFile As uploadFilesData In uploadFiles
                 ' The returned s3path is turned back to backslashes to find the list item by its
                 ' Text.
-                Dim item As ListViewItem = FindSecureSendItem(uploadFile.s3path.Replace("/", "\"))
+                Dim item As ListViewItem = FindSecureSendItem(lvSecureSend, uploadFile.s3path.Replace("/", "\"))
                 If GlobalFunctions.IsFileLocked(item.Tag.ToString) Then
                     MyMessageBox.ShowBox("Please close any open documents and try again")
                     sw.Close()
@@ -359,7 +352,7 @@ Partial Class mainFormClient
             swShort.WriteLine("Files sent:")
 
             For Each uploadFile As uploadFilesData In uploadFiles
-                Dim item As ListViewItem = FindSecureSendItem(uploadFile.s3path.Replace("/", "\"))
+                Dim item As ListViewItem = FindSecureSendItem(lvSecureSend, uploadFile.s3path.Replace("/", "\"))
                 ' A failed upload is only logged, and the item is still removed below, so it must
                 ' be queued again to retry.
                 Try

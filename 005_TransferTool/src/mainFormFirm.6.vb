@@ -407,10 +407,7 @@ Partial Class mainFormFirm
 
                 For Each obj As LORVIROLibrary.uploadFilesData In objUploadFilesData
 
-                    Dim objListViewItem As ListViewItem = Nothing
-                    If lvSecureSend.Items.Count > 0 Then
-                        objListViewItem = lvSecureSend.FindItemWithText(obj.s3path.Replace("/", "\"), False, 0, False)
-                    End If
+                    Dim objListViewItem As ListViewItem = FindSecureSendItem(lvSecureSend, obj.s3path.Replace("/", "\"))
                     If objListViewItem Is Nothing Then
                         outputFile.WriteLine("No list item found for: " & obj.s3path)
                         Continue For
