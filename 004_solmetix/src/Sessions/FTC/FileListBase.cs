@@ -267,9 +267,8 @@ namespace solmetix.Sessions.FTC
 			parentInfo.Attribute			= 0x10;
 			parentInfo.IconIdx				= _iconTable.AddIcon(parentInfo.Label);
 
-			// AddInfo returns the raw index, so the first folder entry at index 0 counts as
-			// failure here.
-			return this.AddInfo(parentInfo, (byte)FInfoType.Dir) > 0;
+			// AddInfo returns the raw index, so any index from 0 up counts as success here.
+			return this.AddInfo(parentInfo, (byte)FInfoType.Dir) >= 0;
 		}
 
 		/// <summary>
@@ -386,11 +385,12 @@ namespace solmetix.Sessions.FTC
 					}
 					return false;
 				});
-				// Only a match whose Seq is not 0 counts as found. The found entry is never
+				// Only a match whose Seq is not 0 counts as found. The found entry is
 				// written to returnFileInfo.
 				if (key == null || key.Seq == 0) {
 					return false;
 				}
+				returnFileInfo = key;
 			}
 			return true;
 		}
@@ -485,7 +485,7 @@ namespace solmetix.Sessions.FTC
 		public static string PackFileTimeStr(System.Runtime.InteropServices.ComTypes.FILETIME time)
 		{
 			// A FILETIME where either half is zero is shown as an empty text.
-			if (time.dwLowDateTime > 0 && (time.dwHighDateTime > 0)) {
+			if (time.dwLowDateTime != 0 && (time.dwHighDateTime > 0)) {
 				return solmetix.Utilities.Time.PackDateTimeString(solmetix.Utilities.Time.FromFILETIME(time));
 			}
 			return "";
@@ -495,7 +495,7 @@ namespace solmetix.Sessions.FTC
 		{
 			string fileSize = "";
 			if (size > 0) {
-				string byteLen = "bKMG";
+				string byteLen = "bKMGTPE";
 				int pos = 0;
 				ulong count = size;
 				double lastRemainder = size * 1.0;
@@ -507,8 +507,8 @@ namespace solmetix.Sessions.FTC
 					pos++;
 				}
 				// Example: 1536 bytes loops once, leaving 1.5 and pos 1, so the text is "1.5 KB".
-				// With pos 0 the unit is "b" followed by a space. The table stops at G, so a size
-				// of 1024 GB or more moves pos past "bKMG" and Substring throws.
+				// With pos 0 the unit is "b" followed by a space. The table reaches E, which
+				// covers every UInt64 size.
 				fileSize			= String.Format("{0:f1} {1}{2}", lastRemainder, byteLen.Substring(pos, 1), pos == 0 ? ' ' : 'B');
 			}
 			else {
@@ -539,11 +539,11 @@ namespace solmetix.Sessions.FTC
 			tmpStoreTime = (time / 60);
 			if (tmpStoreTime > 0) {
 				timeSec = String.Format("{0} {1}", time % 60, remainTimeSecStr);
-				// hourCount is whole hours. hourCount % 60 is put into the minute text, while the
+				// hourCount is whole hours. tmpStoreTime % 60 is put into the minute text, as the
 				// whole minutes are in tmpStoreTime.
 				uint hourCount = tmpStoreTime / 60;
 				if (hourCount > 0) {
-					timeMin = String.Format("{0} {1}", hourCount % 60, remainTimeMinStr);
+					timeMin = String.Format("{0} {1}", tmpStoreTime % 60, remainTimeMinStr);
 					// At 24 hours or more, the hour/minute/second texts are dropped and only the
 					// "calculate" resource text is returned.
 					tmpStoreTime = hourCount / 24;
@@ -838,17 +838,19 @@ namespace solmetix.Sessions.FTC
 		{
 			List<KeyValuePair<UInt32, FileListFileInfo>> lstTrs = new List<KeyValuePair<UInt32, FileListFileInfo>>();
 
-			// _lstRawData is read outside _lockObj here, but GetFileSeq takes the lock for each
-			// item.
-			int rawDataCount = _lstRawData.Count;
-			int count		= list.Count;
-			for (int i = 0; i < count; i++) {
-				// Indices that fall outside _lstRawData are skipped without notice. The transfer
-				// starts only if at least one of them was valid.
-				if (list[i] < rawDataCount) {
-					lstTrs.Add(
-						new KeyValuePair<UInt32, FileListFileInfo>
-						(GetFileSeq(list[i]), _lstRawData[(int)list[i]]));
+			// _lstRawData is read under _lockObj here, and GetFileSeq takes the same lock for
+			// each item.
+			lock (_lockObj) {
+				int rawDataCount = _lstRawData.Count;
+				int count		= list.Count;
+				for (int i = 0; i < count; i++) {
+					// Indices that fall outside _lstRawData are skipped without notice. The transfer
+					// starts only if at least one of them was valid.
+					if (list[i] < rawDataCount) {
+						lstTrs.Add(
+							new KeyValuePair<UInt32, FileListFileInfo>
+							(GetFileSeq(list[i]), _lstRawData[(int)list[i]]));
+					}
 				}
 			}
 
