@@ -171,19 +171,20 @@ namespace solmetix.Sessions.FTC
 
             try
             {
-                FileStream wfs = File.OpenWrite(fileName);
-
-                Byte[] buf = new Byte[64];
-                pkt.Header.Read(buf, 0, buf.Length);
-                wfs.Write(buf, 0, buf.Length);
-
-                if(pkt.Header.DataSize > 0 && pkt.Data != null)
+                using (FileStream wfs = File.OpenWrite(fileName))
                 {
-                    int writeLen = pkt.Header.DataSize > (uint)pkt.Data.Length ? pkt.Data.Length : (int)pkt.Header.DataSize;
-                    wfs.Write(pkt.Data, 0, writeLen);
-                }
+                    Byte[] buf = new Byte[64];
+                    pkt.Header.Read(buf, 0, buf.Length);
+                    wfs.Write(buf, 0, buf.Length);
 
-                wfs.Close();
+                    if(pkt.Header.DataSize > 0 && pkt.Data != null)
+                    {
+                        int writeLen = pkt.Header.DataSize > (uint)pkt.Data.Length ? pkt.Data.Length : (int)pkt.Header.DataSize;
+                        wfs.Write(pkt.Data, 0, writeLen);
+                    }
+
+                    wfs.Close();
+                }
                 return true;
             }
             catch (Exception e)
@@ -248,7 +249,7 @@ namespace solmetix.Sessions.FTC
                                     if (colonIdx >= 0)
                                     {
                                         resultFile.ShareFolder = strPath.Substring(0, colonIdx + 1);
-                                        resultFile.FolderPath = strPath.Substring(colonIdx + 2);
+                                        resultFile.FolderPath = colonIdx + 2 <= strPath.Length ? strPath.Substring(colonIdx + 2) : "";
                                     }
                                     else
                                     {
@@ -660,7 +661,7 @@ namespace solmetix.Sessions.FTC
                 entFile.Attribute = entLink.Attribute;
                 entFile.DateModified.dwHighDateTime = (int)entLink.HLLAccessTime.HighValue;
                 entFile.DateModified.dwLowDateTime = (int)entLink.HLLAccessTime.LowValue;
-                entFile.Size = entLink.HLSize.HighValue + entLink.HLSize.LowValue;
+                entFile.Size = ((long)entLink.HLSize.HighValue << 32) + entLink.HLSize.LowValue;
                 entFile.AbsPath = targetPathStr;
 
                 result.FileList.Add(entFile);
@@ -728,7 +729,7 @@ namespace solmetix.Sessions.FTC
                     }
                     else
                     {
-                        CLogger.LOG_ERR(ModuleName, "[ProcIcons] - {0} icon(0x{1:X8}) err({2})", entIcon.Idx, (uint)(int)bitmap.GetHicon(), System.Runtime.InteropServices.Marshal.GetLastWin32Error());
+                        CLogger.LOG_ERR(ModuleName, "[ProcIcons] - {0} icon(0x{1:X8}) err({2})", entIcon.Idx, bitmap != null ? (uint)(int)bitmap.GetHicon() : 0u, System.Runtime.InteropServices.Marshal.GetLastWin32Error());
                         result.FuncResult = ERROR_RESULT.ERROR_FM_UNPACK_ICON;
                     }
                 }
@@ -790,7 +791,11 @@ namespace solmetix.Sessions.FTC
             }
             catch (Exception e)
             {
-                CLogger.LOG_ERR(ModuleName, "{DChIn ][FM] read resource err:{0},{1}", e.HResult, e.Message);
+                CLogger.LOG_ERR(ModuleName, "[DChIn ][FM] read resource err:{0},{1}", e.HResult, e.Message);
+            }
+            finally
+            {
+                rfs?.Close();
             }
 
             return null;
@@ -892,7 +897,7 @@ namespace solmetix.Sessions.FTC
 
             _requestQueue.AddRequest(pkt);
 
-            return false;
+            return true;
         }
 
         public Boolean Cmd_NewFolder(String path, String folder, PushInfo pushInfo, FileAttributes attributes)
@@ -967,7 +972,7 @@ namespace solmetix.Sessions.FTC
 
             _requestQueue.AddRequest(pkt);
 
-            return false;
+            return true;
         }
 
 
@@ -1032,7 +1037,7 @@ namespace solmetix.Sessions.FTC
                 {
                     result = new FileManagerParamNewFolder(null);
                     result.FuncResult = pkt.Header.Trans == (UInt16)FMCommonError.OPERATION_SUCCESS ? ERROR_RESULT.ERROR_SUCCESS :
-                        (pkt.Header.Trans == (UInt16)FMCommonError.OPERATION_HAD_FOLDER ? ERROR_RESULT.ERROR_SUCCESS : ERROR_RESULT.ERROR_FM_NEWFOLDER_FOLDER_EXIST);
+                        (pkt.Header.Trans == (UInt16)FMCommonError.OPERATION_HAD_FOLDER ? ERROR_RESULT.ERROR_SUCCESS : ConvertFileOPTransAckToFMErr(pkt.Header.Trans));
                     break;
                 }
 
@@ -1379,17 +1384,21 @@ namespace solmetix.Sessions.FTC
                 if(!SystemHelper.ImpersonateAction(() =>
                 {
                     File.Delete(resultParam.DestPath);
-                    FileStream fs = File.OpenWrite(resultParam.DestPath);
-                    fs.Write(data, 0, data.Length);
-                    fs.Close();
+                    using (FileStream fs = File.OpenWrite(resultParam.DestPath))
+                    {
+                        fs.Write(data, 0, data.Length);
+                        fs.Close();
+                    }
                 }))
                 {
                     try
                     {
                         File.Delete(resultParam.DestPath);
-                        FileStream fs = File.OpenWrite(resultParam.DestPath);
-                        fs.Write(data, 0, data.Length);
-                        fs.Close();
+                        using (FileStream fs = File.OpenWrite(resultParam.DestPath))
+                        {
+                            fs.Write(data, 0, data.Length);
+                            fs.Close();
+                        }
                     }
                     catch (Exception e)
                     {
@@ -1459,6 +1468,14 @@ namespace solmetix.Sessions.FTC
                 filePath = PackFilePath(_transferingInfo.SrcFolder, _transferingInfo.File, true);
 
                 FileInfo info = new FileInfo(filePath);
+                if (!info.Exists)
+                {
+                    return new FileManagerParamUpload(null)
+                    {
+                        SourcePath = filePath,
+                        FuncResult = ERROR_RESULT.ERROR_FT_FILE_NOT_EXIST
+                    };
+                }
                 UInt64 fileSize = (UInt64)info.Length;
                 _transferingInfo.PktTotal = (uint)(fileSize / 1460) + 1;
                 _transferingInfo.PktTotal += (uint)((fileSize % 1460) != 0 ? 1 : 0);
