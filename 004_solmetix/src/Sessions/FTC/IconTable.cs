@@ -52,7 +52,7 @@ namespace solmetix.Sessions.FTC
         private bool GetFileIcon(string file, out ImageSource imageSource)
         {
             imageSource = null;
-            if (System.IO.File.Exists(file) == false) { return false; }
+            if (System.IO.File.Exists(file) == false && System.IO.Directory.Exists(file) == false) { return false; }
             imageSource = IconReader.GetFileIcon(file, IconReader.IconSize.Small, false);
             return true;
         }
@@ -79,10 +79,13 @@ namespace solmetix.Sessions.FTC
             // attribute argument is all bits set. If the call fails, the key is an empty string,
             // which all such files share.
             if ((uint)(int)solmetix.Utilities.Shell32.SHGetFileInfo(file, (uint)(attribute == null ? -1 : (int)attribute.Value), ref shfi, (uint)Marshal.SizeOf(shfi),
-                ((attribute == null) ? flags : (flags | 0x10u))) >= 0)
+                ((attribute == null) ? flags : (flags | 0x10u))) != 0)
             {
                 keyName = string.Format("{0}|{1}|{2}|{3}",
                     fileExt, shfi.iIcon, shfi.szTypeName, shfi.szDisplayName);
+            }
+            if (shfi.hIcon != IntPtr.Zero) {
+                User32.DestroyIcon(shfi.hIcon);
             }
 
             return keyName;
