@@ -90,6 +90,10 @@ namespace solmetix.Sessions
             {
                 hexString = hexString.Substring(2);
             }
+            if (hexString.Length % 2 != 0)
+            {
+                hexString = "0" + hexString;
+            }
             int length = hexString.Length / 2;
             if (length * 8 < _maxFlags)
             {
@@ -130,7 +134,8 @@ namespace solmetix.Sessions
                 return false;
             }
 
-            _bitMapFlag = BitConverter.GetBytes(value);
+            Array.Clear(_bitMapFlag, 0, _bitMapFlag.Length);
+            Array.Copy(BitConverter.GetBytes(value), _bitMapFlag, 8);
 
             return true;
         }
