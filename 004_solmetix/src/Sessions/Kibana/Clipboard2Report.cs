@@ -45,7 +45,7 @@ namespace solmetix.Sessions.Kibana
             // Only the string fields are URL-encoded in the non-debug form; numbers and enums are
             // written the same in both forms.
             return (dbg == true) ?
-                string.Format("t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
+                string.Format(System.Globalization.CultureInfo.InvariantCulture, "t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
                             (int)KIBANA_REPORT_TYPE.CLIPBOARD2,
                             (int)SrsPlatform,
                             SrsId,
@@ -58,7 +58,7 @@ namespace solmetix.Sessions.Kibana
                             HitHardLimitCount,
                             HitSoftLimitCount)
                 :
-                string.Format("t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
+                string.Format(System.Globalization.CultureInfo.InvariantCulture, "t={0},sp={1},sid={2},sv={3},so={4},csr1={5},csr2={6},tds1={7:f2},tds2={8:f2},hhl={9},hsl={10}",
                             (int)KIBANA_REPORT_TYPE.CLIPBOARD2,
                             (int)SrsPlatform,
                             System.Web.HttpUtility.UrlEncode(SrsId),
