@@ -58,7 +58,8 @@ namespace solmetix.Sessions.Kibana
                             Bandwidth,
                             RelayIP)
                 :
-                string.Format("t={0},sp={1},sv={2},sid={3},sip={4},ct={5},d={6},ping={7},fps={8:f1},bw={9:f3},r={10}",
+                string.Format(System.Globalization.CultureInfo.InvariantCulture,
+                            "t={0},sp={1},sv={2},sid={3},sip={4},ct={5},d={6},ping={7},fps={8:f1},bw={9:f3},r={10}",
                             (int)KIBANA_REPORT_TYPE.HEARTBEAT_DATA,
                             (int)SrsPlatform,
                             System.Web.HttpUtility.UrlEncode(SrsVersion),
