@@ -166,7 +166,7 @@ namespace solmetix.Sessions.Kibana
 
                 debug += string.Format(",{0}", item.PackReport(true));
                 // Each report is appended after a comma; the header comes first.
-                report += string.Format(",{0}", item.PackReport());
+                report += string.Format(",{0}", item.PackReport(false));
             }
 
             CLogger.LOG_DEBUG(ModuleName, " {0}", debug);
