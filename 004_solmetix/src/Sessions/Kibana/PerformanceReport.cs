@@ -214,10 +214,10 @@ namespace solmetix.Sessions.Kibana
             /// </summary>
             public string PackReport(bool dbg = false)
             {
-                return $"fps={FpsAverage:0.00}," +
-                    $"bw={BandwidthAverage:0.00}," +
-                    $"ping={Ping:0.00}," +
-                    $"rt={Rtt:0.00}," +
+                return FormattableString.Invariant($"fps={FpsAverage:0.00},") +
+                    FormattableString.Invariant($"bw={BandwidthAverage:0.00},") +
+                    FormattableString.Invariant($"ping={Ping:0.00},") +
+                    FormattableString.Invariant($"rt={Rtt:0.00},") +
                     $"d={Duration}," +
                     $"ol={Overlap}," +
                     $"w={ResolutionW}," +

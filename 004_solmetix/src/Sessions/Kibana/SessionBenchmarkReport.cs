@@ -24,10 +24,10 @@ namespace solmetix.Sessions.Kibana
         public string PackReport(bool dbg = false)
         {
             return
-                $"fps={FPS:0.00}," +
-                $"rt={RTT:0.00}," +
-                $"ping={PING:0.00}," +
-                $"bw={Bandwidth:0.00}," +
+                FormattableString.Invariant($"fps={FPS:0.00},") +
+                FormattableString.Invariant($"rt={RTT:0.00},") +
+                FormattableString.Invariant($"ping={PING:0.00},") +
+                FormattableString.Invariant($"bw={Bandwidth:0.00},") +
                 $"d={Duration}," +
                 $"rtc={ResultCode}," +
                 $"ssi={SessionId}," +
