@@ -183,7 +183,7 @@ namespace solmetix.Sessions
                 Thread.Sleep(10000);
 
                 String fileName = Path.GetFileName(filePath);
-                while (IsAccessDenied(filePath))
+                if (IsAccessDenied(filePath))
                 {
                     CLogger.LOG_DEBUG(ModuleName, "Task in progress({0})", fileName);
                     Thread.Sleep(100);
@@ -195,6 +195,7 @@ namespace solmetix.Sessions
                     if (!printHandle.HasExited)
                     {
                         printHandle.Kill();
+                        printHandle.WaitForExit();
                     }
                     printHandle.Dispose();
                 }
