@@ -173,7 +173,9 @@ public class SSHProtocolWrapper : ILogSource {
             root["ip"] = OSC.IP;
             root["port"] = OSC.Port;
             root["account"] = OSC.Account;
-            root["password"] = OSC.Password;
+            if (OSC.SaveCredential) {
+                root["password"] = OSC.Password;
+            }
         } else {
             var list = new JsonArray();
             foreach (var cred in _credentials.Values) {
