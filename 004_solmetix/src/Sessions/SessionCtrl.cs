@@ -233,14 +233,14 @@ namespace solmetix.Sessions
             if (_threadConnect == null || !_threadConnect.IsAlive)
             {
                 _threadStop = 0;
-                // The thread body is an async lambda. The thread ends at the first await, so
-                // IsAlive and the Join in Dispose follow only that first part.
+                // The thread body waits for ConnectServerWrapper to complete, so IsAlive and the
+                // Join in Dispose follow the whole connect work.
                 // _evtSessionThreadStopped is set only after ConnectServerWrapper has fully
                 // completed, so WaitUntilStopped is the reliable signal that the session has
                 // ended.
-                _threadConnect = new Thread(async () =>
+                _threadConnect = new Thread(() =>
                 {
-                    await ConnectServerWrapper();
+                    ConnectServerWrapper().GetAwaiter().GetResult();
                     _evtSessionThreadStopped.Set();
                 });
                 // A foreground thread keeps the process alive until the connect thread exits.
@@ -436,8 +436,8 @@ namespace solmetix.Sessions
 
         public ERROR_RESULT SendControlPenMessagee(Iris.ControlPenMsg msg)
         {
-            // This checks _srsSetting, not _socket, before calling _socket.SendData.
-            if (_srsSetting == null)
+            // This checks _srsSetting and _socket before calling _socket.SendData.
+            if (_srsSetting == null || _socket == null)
             {
                 return ERROR_RESULT.ERROR_SOCKET_INVALID_OBJECT;
             }
