@@ -382,9 +382,8 @@ public class SessionEnvData: EnvData {
         // Re-parses on each call while the parse has not produced a valid state, so data that
         // arrives later is still picked up.
         if (!_capabilityExtSRSState.IsValid) {
-            // Extra_Info is dereferenced without a null check: if Info is present but Extra_Info
-            // is null, this throws.
-            _capabilityExtSRSState.ParseHexString(apiSrsInfo?.Info?.Extra_Info.SRSState ?? "");
+            // A missing Extra_Info parses as an empty string, which leaves every flag off.
+            _capabilityExtSRSState.ParseHexString(apiSrsInfo?.Info?.Extra_Info?.SRSState ?? "");
         }
 
         return _capabilityExtSRSState.IsFlagOn((int)flag);
