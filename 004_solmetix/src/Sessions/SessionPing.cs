@@ -108,8 +108,8 @@ public class VideoPerformanceFrameInfo {
             switch (i) {
                 case 0: timestamp = BitConverter.ToUInt32(tmp_buf, 0); break;
                 case 1:
-                    // Reads only the low 2 of the 4 copied bytes, but the offset still moves by 4.
-                    CacheFrameNum = BitConverter.ToUInt16(tmp_buf, 0); break;
+                    // Reads all 4 copied bytes, and the offset moves by 4.
+                    CacheFrameNum = BitConverter.ToUInt32(tmp_buf, 0); break;
                 case 2: FrameSize = BitConverter.ToUInt32(tmp_buf, 0); break;
                 case 3: EncodedTime = BitConverter.ToUInt32(tmp_buf, 0); break;
                 case 4: FilterTime = BitConverter.ToUInt32(tmp_buf, 0); break;
