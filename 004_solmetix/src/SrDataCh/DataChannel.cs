@@ -131,6 +131,9 @@ namespace solmetix.SrDataCh
                 _trnsLog.Dispose();
                 _trnsLog = null;
             }
+            _mutex.Dispose();
+            _mutexPlugIdPath.Dispose();
+            _mutexCommand.Dispose();
         }
 
         public void SetFileFolder(string path)
@@ -139,15 +142,13 @@ namespace solmetix.SrDataCh
             if (path.Length <= 0) return;
             _rootPath = path;
             if (_rootPath[_rootPath.Length - 1] != '\\')
-            {
                 _rootPath += @"\";
-                WindowsIdentity.RunImpersonated(WindowsIdentity.GetCurrent().AccessToken,
-                    () =>
-                    {
-                        if (!Directory.Exists(_rootPath))
-                            Directory.CreateDirectory(_rootPath);
-                    });
-            }
+            WindowsIdentity.RunImpersonated(WindowsIdentity.GetCurrent().AccessToken,
+                () =>
+                {
+                    if (!Directory.Exists(_rootPath))
+                        Directory.CreateDirectory(_rootPath);
+                });
             if (!FindPlugIdFolder(_plugID).Equals(_rootPath))
                 AddPlugIdAndFolder(_plugID, _rootPath);
         }
@@ -226,7 +227,7 @@ namespace solmetix.SrDataCh
                 item.SetAutoDel(autoDel);
                 item.ReportProgress = cbProgress;
                 _containerSend[item.DataPkt.Pkt.Header.Timestamp] = item;
-                InQueueProcess(_byItemSending, _containerSend, item);
+                InQueueProcess(ref _byItemSending, _containerSend, item);
             }
             finally
             {
@@ -244,6 +245,7 @@ namespace solmetix.SrDataCh
             if (data == null || dataLen <= 0) return -1;
             if (_cbSend == null) return -1;
             DataPacketOtm dataPkt = new DataPacketOtm();
+            dataPkt.Pkt.Header.PluginID = plugID;
             dataPkt.Pkt.Header.FMT = sendType;
             dataPkt.Pkt.Header.Trans = transType;
             dataPkt.Pkt.Header.Timestamp = GetTimeStamp();
@@ -452,6 +454,7 @@ namespace solmetix.SrDataCh
                         arrStamp[i] = BitConverter.ToUInt32(data.Pkt.Data, 2 + i * 4);
                     for (ushort nStampindex = 0; nStampindex < stampCnt; nStampindex++)
                     {
+                        uint stamp = arrStamp[nStampindex];
                         if (!curContainer.ContainsKey(arrStamp[nStampindex]))
                         {
                             if (!_cancelTimeStamp.ContainsKey(arrStamp[nStampindex]))
@@ -464,8 +467,9 @@ namespace solmetix.SrDataCh
                             bool notfind = curContainer.ContainsKey(_cancelTimeStamp[arrStamp[nStampindex]]) ? false : true;
                             solmetix.Log.CLogger.LOG_INFO(ModuleName, "2-3 ClearData req time:{0}  real time:{1}   {2}", arrStamp[nStampindex], _cancelTimeStamp[arrStamp[nStampindex]], notfind ? "not find" : "find");
                             if (notfind) continue;
+                            stamp = _cancelTimeStamp[arrStamp[nStampindex]];
                         }
-                        ItemTransfer item = curContainer[arrStamp[nStampindex]];
+                        ItemTransfer item = curContainer[stamp];
                         if (item == null || item.DataPkt.Pkt.Header.PluginID != data.Pkt.Header.PluginID)
                             continue;
                         if (byInProcFlag > 0)
@@ -473,7 +477,7 @@ namespace solmetix.SrDataCh
                         fileName = item.FileName;
                         currFpPos = item.GetCurrFpPos();
                         TerminateItem(item, keepTmpFile: false);
-                        curContainer.Remove(arrStamp[nStampindex]);
+                        curContainer.Remove(stamp);
                         solmetix.Log.CLogger.LOG_INFO(ModuleName, "2-1 ClearData type:{0} mapsize:{1}  count:{2}  nStampindex:{3}  name:{4} fppos:{5}",
                             send ? "send" : "recv", curContainer.Count, byInProcFlag, nStampindex, fileName != null ? fileName : "", currFpPos);
                     }
@@ -528,7 +532,7 @@ namespace solmetix.SrDataCh
             data.Pkt.Header.PluginID = plugID;
             ClearData(in data, false, bKeepTmpFile, ref fileName, ref fpPos);
             data.Pkt.Header.Trans = TS_FILE_CANCEL_SND;
-            ClearData(in data, false, bKeepTmpFile, ref fileName, ref fpPos);
+            ClearData(in data, true, bKeepTmpFile, ref fileName, ref fpPos);
             RemovePlugIdAndFolder(plugID);
             solmetix.Log.CLogger.LOG_INFO(ModuleName, "CleanupPlugIn({0})..end", plugID);
         }
@@ -974,7 +978,7 @@ namespace solmetix.SrDataCh
                     item.FileName = fpName;
                     item.FilePath = fp;
                     _containerRecv[item.DataPkt.Pkt.Header.Timestamp] = item;
-                    InQueueProcess(_byItemRecving, _containerRecv, item);
+                    InQueueProcess(ref _byItemRecving, _containerRecv, item);
                 }
                 finally
                 {
@@ -1079,7 +1083,7 @@ namespace solmetix.SrDataCh
             }
         }
 
-        private void InQueueProcess(byte inProcFlag, Dictionary<uint, ItemTransfer> container = null, ItemTransfer item = null)
+        private void InQueueProcess(ref byte inProcFlag, Dictionary<uint, ItemTransfer> container = null, ItemTransfer item = null)
         {
             if (container == null) return;
             if (inProcFlag >= MAX_ITEMPROC)
@@ -1107,7 +1111,7 @@ namespace solmetix.SrDataCh
                 {
                     item.Start();
                     inProcFlag++;
-                    return;
+                        return;
                 }
                 foreach (var pair in container)
                 {
@@ -1115,7 +1119,7 @@ namespace solmetix.SrDataCh
                     {
                         pair.Value.Start();
                         inProcFlag++;
-                        return;
+                                return;
                     }
                 }
             }
@@ -1192,7 +1196,8 @@ namespace solmetix.SrDataCh
                         if (procTsDone)
                             item.ProcTsDone();
                         _cancelTimeStamp.Remove(header.Timestamp);
-                        byInProcFlag--;
+                        if (byInProcFlag > 0)
+                            byInProcFlag--;
                         TerminateItem(item);
                         container.Remove(header.Timestamp);
                     }
@@ -1202,7 +1207,7 @@ namespace solmetix.SrDataCh
                     solmetix.Log.CLogger.LOG_INFO(ModuleName, "[{0}]  RemoveItem - Que({1}) not found", header.Timestamp, byInProcFlag);
                 }
                 if (container.Count > 0)
-                    InQueueProcess(byInProcFlag, container);
+                    InQueueProcess(ref byInProcFlag, container);
                 else
                     byInProcFlag = 0;
             }
