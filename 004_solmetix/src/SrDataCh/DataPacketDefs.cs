@@ -292,7 +292,7 @@ namespace solmetix.SrDataCh
                 switch (i)
                 {
                     case 0:
-                        data = BitConverter.GetBytes((short)this.SrcID);
+                        data = new byte[] { this.SrcID };
                         break;
                     case 1:
                         data = this.Reserve;
