@@ -642,7 +642,7 @@ namespace solmetix.SrDataCh
         {
             try
             {
-                return new StreamReader(path, Encoding.ASCII, false);
+                return new StreamReader(path, Encoding.UTF8, false);
             }
             catch (Exception e)
             {

@@ -126,12 +126,12 @@ namespace solmetix.SrDataCh
 
         public ItemTransLog(string infoPath, Action<string> cbLog = null)
         {
-            _infoPath = infoPath;
+            _infoPath = infoPath ?? "";
             _cbLog = cbLog;
 
             // check exist "TransLog*.dat" log of files
             for (byte plugID = 0; plugID < 255; plugID ++) {
-                string transLog = string.Format(string.Format(_transLogFmt, plugID));
+                string transLog = System.IO.Path.Combine(_infoPath, string.Format(_transLogFmt, plugID));
                 if (System.IO.File.Exists(transLog)) {
                     LoadTblInfo(plugID, transLog);
                 }
@@ -366,7 +366,7 @@ namespace solmetix.SrDataCh
                             fs.Write(buff, 0, buff.Length);
 
                             // write file name
-                            buff = System.Text.Encoding.ASCII.GetBytes(ItemTransfer.TRSLOG_KEY_FNAME + "=" + item.Value.File + "\n");
+                            buff = System.Text.Encoding.UTF8.GetBytes(ItemTransfer.TRSLOG_KEY_FNAME + "=" + item.Value.File + "\n");
                             fs.Write(buff, 0, buff.Length);
 
                             // write size
@@ -374,7 +374,7 @@ namespace solmetix.SrDataCh
                             fs.Write(buff, 0, buff.Length);
 
                             // write path : destination path, source path
-                            buff = System.Text.Encoding.ASCII.GetBytes(ItemTransfer.TRSLOG_KEY_PATH + "=" + item.Value.DestPath + "," + item.Value.SrcPath + "\n");
+                            buff = System.Text.Encoding.UTF8.GetBytes(ItemTransfer.TRSLOG_KEY_PATH + "=" + item.Value.DestPath + "," + item.Value.SrcPath + "\n");
                             fs.Write(buff, 0, buff.Length);
 
                             // write md5
@@ -515,7 +515,7 @@ namespace solmetix.SrDataCh
             }
             // Names the per-item file by the 8-digit hex timestamp plus the extension, matching
             // the TransItemInfo overload so saving and loading find the same file.
-            filePath = string.Format(string.Format(_transInfoFmt, item.DataPkt.Pkt.Header.Timestamp, ItemTransfer.FN_TRSINFOFILE_EXT));
+            filePath = System.IO.Path.Combine(_infoPath, string.Format(_transInfoFmt, item.DataPkt.Pkt.Header.Timestamp, ItemTransfer.FN_TRSINFOFILE_EXT));
             return true;
         }
         private bool GenTransInfoFilePath(TransItemInfo info, out string filePath)
@@ -524,12 +524,12 @@ namespace solmetix.SrDataCh
             if (info == null) {
                 return false;
             }
-            filePath = string.Format(string.Format(_transInfoFmt, info.ItemId, ItemTransfer.FN_TRSINFOFILE_EXT));
+            filePath = System.IO.Path.Combine(_infoPath, string.Format(_transInfoFmt, info.ItemId, ItemTransfer.FN_TRSINFOFILE_EXT));
             return true;
         }
         private void GenTransInfoLogPath(uint plugID, out string logPath)
         {
-            logPath = string.Format(string.Format(_transLogFmt, plugID));
+            logPath = System.IO.Path.Combine(_infoPath, string.Format(_transLogFmt, plugID));
         }
         private bool GenMD5Str(byte[] md5, out string md5Str)
         {
