@@ -86,9 +86,9 @@ namespace solmetix.URIOperation
                 break;
             }
 
-            // A '/' in the device name would be read as a directory separator, so it is replaced
+            // A '/' or any other character not allowed in a file name is replaced with '_'
             // to keep the file on the desktop itself.
-            string validname = name.Replace('/', '_');
+            string validname = string.Join("_", name.Split(System.IO.Path.GetInvalidFileNameChars()));
 
             // For example, name "Office/PC" with a remote session gives "<desktop>\Office_PC
             // (<remote label>).url".
