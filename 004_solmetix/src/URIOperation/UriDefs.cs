@@ -83,7 +83,7 @@ namespace solmetix.URIOperation
                             key = item.Substring(1);
                     }
                     else if (!string.IsNullOrEmpty(key))                                                     //value
-                        Params.Add(key, item);
+                        Params[key] = Params.ContainsKey(key) ? Params[key] + " " + item : item;
                 }
                 return;
             }
