@@ -63,7 +63,7 @@ namespace solmetix.Utilities
             }
             else
             {
-                if (null != actionToDo)
+                if (doIt && null != actionToDo)
                 {
                     await actionToDo();
                 }
@@ -98,15 +98,16 @@ namespace solmetix.Utilities
                 _ctsSingleClickHandler.Dispose();
             }
 
-            _ctsSingleClickHandler = new CancellationTokenSource();
+            CancellationTokenSource cts = new CancellationTokenSource();
+            _ctsSingleClickHandler = cts;
             Task.Run(async () =>
             {
                 await Task.Delay(200);
-                if (!_ctsSingleClickHandler.IsCancellationRequested)
+                if (!cts.IsCancellationRequested)
                 {
                     RunInUIThread(() => { action?.Invoke(); });
                 }
-            }, _ctsSingleClickHandler.Token);
+            }, cts.Token);
         }
 
         public static void DoubleClickDispatcher(Action action)
