@@ -165,6 +165,7 @@ namespace solmetix.Utilities
                 {
                     _bitmap = new byte[byteCount];
                 }
+                Array.Clear(_bitmap, 0, _bitmap.Length);
                 Array.Copy(bytes, _bitmap, byteCount);
             }
 
