@@ -60,13 +60,17 @@ namespace solmetix.Utilities
         public bool SetRootPath(string path, bool create)
         {
             this.path = path;
-            bool exist = (reg.OpenSubKey(path, false) != null);
+            bool exist;
+            using (RegistryKey existing = reg.OpenSubKey(path, false))
+            {
+                exist = (existing != null);
+            }
 
             if (!exist && create)
             {
                 try
                 {
-                    reg.CreateSubKey(path);
+                    reg.CreateSubKey(path)?.Dispose();
                     exist = true;
                 }
                 catch (Exception ex)
@@ -102,7 +106,7 @@ namespace solmetix.Utilities
                         throw new Exception("can't open sub key");
                     }
 
-                    regRoot.CreateSubKey(key, true);
+                    regRoot.CreateSubKey(key, true)?.Dispose();
                     path += "\\" + key;
                     ret = true;
                 }
