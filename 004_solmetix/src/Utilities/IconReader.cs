@@ -67,7 +67,10 @@ namespace solmetix.Utilities
             // Delete the handle to the icon.
             User32.DestroyIcon(shfi.hIcon);
 
-            return ToImageSource(icon1);
+            using (icon1)
+            {
+                return ToImageSource(icon1);
+            }
         }
 
         public static ImageSource GetFolderIcon(String Path, IconReader.IconSize size = IconReader.IconSize.Small, IconReader.FolderType folderType = IconReader.FolderType.Open)
@@ -104,7 +107,10 @@ namespace solmetix.Utilities
                 System.Drawing.Icon icon1 = (System.Drawing.Icon)System.Drawing.Icon.FromHandle(shfi.hIcon).Clone();
                 User32.DestroyIcon(shfi.hIcon);
 
-                return ToImageSource(icon1);
+                using (icon1)
+                {
+                    return ToImageSource(icon1);
+                }
             }
 
             return null;
@@ -114,7 +120,11 @@ namespace solmetix.Utilities
         {
             try
             {
-                var hIcon = icon.ToBitmap().GetHbitmap();
+                IntPtr hIcon;
+                using (var bmp = icon.ToBitmap())
+                {
+                    hIcon = bmp.GetHbitmap();
+                }
                 var ret = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
                     hIcon,
                     IntPtr.Zero,
