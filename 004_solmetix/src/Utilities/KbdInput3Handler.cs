@@ -86,7 +86,7 @@ namespace solmetix.Utilities
         {
             CLogger.DEBUG_KBD(ModuleName, "key:{0:X8},down:{1}", new object[] { (uint)key, (isDown?1:0) });
             bool ret = false;
-            // A letter is matched on both key down and key up, so a bound action runs for each.
+            // A letter is matched on both key down and key up; a bound action runs only on key down.
             if(key >= Key.A && key <= Key.Z)
             {
                 // Matches against the modifiers currently held, so an action runs only when
@@ -96,7 +96,8 @@ namespace solmetix.Utilities
                 if(_hotkeyMapping.TryGetValue(hotkey,out var action))
                 {
                     ret = true;
-                    action?.Invoke();
+                    if(isDown)
+                        action?.Invoke();
                 }
             }
             else
