@@ -35,10 +35,12 @@ namespace solmetix.Utilities
                 long current = 0;
                 Win32.QueryPerformanceCounter(ref current);
 
-                // Ticks are multiplied by 1,000,000 before dividing so sub-tick precision
-                // survives. For example, 30,000 ticks at a frequency of 10,000,000 Hz give 3,000
+                // Whole seconds and leftover ticks are scaled separately; the leftover is
+                // multiplied by 1,000,000 before dividing so sub-second precision survives.
+                // For example, 30,000 ticks at a frequency of 10,000,000 Hz give 3,000
                 // µs.
-                return (ulong)((current - StartTime) * 1000 * 1000 / Frequency);
+                long elapsed = current - StartTime;
+                return (ulong)(elapsed / Frequency * 1000 * 1000 + elapsed % Frequency * 1000 * 1000 / Frequency);
             }
         }
 
