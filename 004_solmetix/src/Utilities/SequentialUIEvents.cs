@@ -53,7 +53,7 @@ namespace solmetix.Utilities
 
 						if (_dispatcherObj is not null)
 							await _dispatcherObj.Dispatcher.BeginInvoke(handler);
-					});
+					}).Unwrap();
 				}
 			}
 		}
