@@ -26,8 +26,10 @@ namespace solmetix.Utilities
         {
             try
             {
-                var wi = WindowsIdentity.GetCurrent();
-                WindowsIdentity.RunImpersonated(wi.AccessToken, action);
+                using (var wi = WindowsIdentity.GetCurrent())
+                {
+                    WindowsIdentity.RunImpersonated(wi.AccessToken, action);
+                }
                 return true;
             }
             catch (Exception)
