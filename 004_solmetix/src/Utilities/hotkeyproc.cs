@@ -95,7 +95,7 @@ namespace solmetix.Utilities
 
             for (i = 0; i < count; ++i)
             {
-                System.IntPtr data = new System.IntPtr(map.ToInt32() + (i * size));
+                System.IntPtr data = new System.IntPtr(map.ToInt64() + ((long)i * size));
                 keys[i] = (KEYMAP)Marshal.PtrToStructure(data, typeof(KEYMAP));
             }
 
