@@ -40,9 +40,12 @@ namespace solmetix.ViewModel
                 {
                     SetProperty(ref _searchText, value);
                     // Reassigning the filter makes the view re-run RootFilter over every item.
-                    // ItemsView stays null until ImportGroups runs, so setting a different search
-                    // text earlier throws.
-                    ItemsView.Filter = RootFilter;
+                    // ItemsView stays null until ImportGroups runs, which attaches the filter with
+                    // the current search text.
+                    if (ItemsView != null)
+                    {
+                        ItemsView.Filter = RootFilter;
+                    }
                 }
             }
         }
