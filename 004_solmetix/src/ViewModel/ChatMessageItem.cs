@@ -105,10 +105,14 @@ namespace solmetix.ViewModel
         public bool FromSelf
         {
             get => _fromSelf;
-            // Only MessageHorizontalAlignment is announced on change; the other properties that
+            // Only ViewHorizontalAlignment is announced alongside FromSelf on change; the other properties that
             // depend on FromSelf raise no notification, so bindings to them don't update if it is
             // changed after binding.
-            set => SetProperty(ref _fromSelf, value, @"MessageHorizontalAlignment");
+            set
+            {
+                if (SetProperty(ref _fromSelf, value))
+                    OnPropertyChanged(nameof(ViewHorizontalAlignment));
+            }
         }
 
         /// <summary>
