@@ -397,60 +397,62 @@ namespace solmetix.ViewModel
 
         private void InitSPID(string subKey = "")
         {
-            CRegistry r = new CRegistry(Microsoft.Win32.RegistryHive.CurrentUser, Consts.REG_KEY_PATH);
-            // If a non-empty subKey cannot be opened, every field keeps its current value.
-            if (subKey != "" && !r.SetSubKey(subKey))
-                return;
-
-            // account
-            object v = null;
-            bool ret = r.GetValue("SPTName", out v);
-            // A value of any type other than string is read as an empty account.
-            LoginInformation.Account = (!ret || v == null) ? "" : (v.GetType() == typeof(string) ? (string)v : "");
-
-            // password
-            ret = r.GetValue("SPTPWEX", out v);
-            byte[] pw = null;
-            if (ret && v != null)
+            using (CRegistry r = new CRegistry(Microsoft.Win32.RegistryHive.CurrentUser, Consts.REG_KEY_PATH))
             {
-                pw = IRISUtil.DpapiDecryptData(v as byte[], IRISUtil.VerKey.Ver.DEFAULT, 1);
-            }
-            else
-            {
-                ret = r.GetValue("SPTPW", out v);
+                // If a non-empty subKey cannot be opened, every field keeps its current value.
+                if (subKey != "" && !r.SetSubKey(subKey))
+                    return;
+
+                // account
+                object v = null;
+                bool ret = r.GetValue("SPTName", out v);
+                // A value of any type other than string is read as an empty account.
+                LoginInformation.Account = (!ret || v == null) ? "" : (v.GetType() == typeof(string) ? (string)v : "");
+
+                // password
+                ret = r.GetValue("SPTPWEX", out v);
+                byte[] pw = null;
                 if (ret && v != null)
                 {
-                    pw = AesApiCrypto.AesApiDecrypt(v as byte[], IRISUtil.VerKey.GetKey(IRISUtil.VerKey.Ver.DEFAULT));
+                    pw = IRISUtil.DpapiDecryptData(v as byte[], IRISUtil.VerKey.Ver.DEFAULT, 1);
                 }
+                else
+                {
+                    ret = r.GetValue("SPTPW", out v);
+                    if (ret && v != null)
+                    {
+                        pw = AesApiCrypto.AesApiDecrypt(v as byte[], IRISUtil.VerKey.GetKey(IRISUtil.VerKey.Ver.DEFAULT));
+                    }
+                }
+                // A failed decryption leaves Password at its earlier value (empty after construction)
+                // rather than clearing it.
+                if (pw != null)
+                    LoginInformation.Password = System.Text.Encoding.UTF8.GetString(pw);
+
+                // When SPTAM is absent the method defaults to EmailOrAccount, not the Unknown that
+                // LoginInfo.Reset uses.
+                LoginInformation.AuthMethod = (CloudAuthMethod)(r.GetDWordValue("SPTAM", (int)CloudAuthMethod.EmailOrAccount));
+                ClientFlagsObj.LoginMode = r.GetDWordValue("LoginMode", 0);
+
+                LoginInformation.Region = r.GetStringValue("SPTRegion");
+
+                // A missing value gives -1, meaning no team stored. This is why DeleteGlobalTeamInfo
+                // makes the next load report no team.
+                TeamListInformation.STBTeam = (r.ExistValue("SPTSTBTeam")) ? r.GetDWordValue("SPTSTBTeam", 0) : -1;
+                TeamListInformation.SOSTeam = (r.ExistValue("SPTSOSTeam")) ? r.GetDWordValue("SPTSOSTeam", 0) : -1;
+                TeamListInformation.STATeam = (r.ExistValue("SPTSTATeam")) ? r.GetDWordValue("SPTSTATeam", 0) : -1;
+
+                // A CloudServerID of 241 selects the test backend and tracking hosts. The early return
+                // keeps the live pair below from overwriting them.
+                if (r.GetDWordValue("CloudServerID", 0) == 241)
+                {
+                    LoginInformation.Host = "https://beta.api.example";
+                    LoginInformation.HostTrackingCas = "https://cas-test.example/survey";
+                    return;
+                }
+                LoginInformation.Host = "https://internal.api.example";
+                LoginInformation.HostTrackingCas = "https://cas.example/survey";
             }
-            // A failed decryption leaves Password at its earlier value (empty after construction)
-            // rather than clearing it.
-            if (pw != null)
-                LoginInformation.Password = System.Text.Encoding.UTF8.GetString(pw);
-
-            // When SPTAM is absent the method defaults to EmailOrAccount, not the Unknown that
-            // LoginInfo.Reset uses.
-            LoginInformation.AuthMethod = (CloudAuthMethod)(r.GetDWordValue("SPTAM", (int)CloudAuthMethod.EmailOrAccount));
-            ClientFlagsObj.LoginMode = r.GetDWordValue("LoginMode", 0);
-
-            LoginInformation.Region = r.GetStringValue("SPTRegion");
-
-            // A missing value gives -1, meaning no team stored. This is why DeleteGlobalTeamInfo
-            // makes the next load report no team.
-            TeamListInformation.STBTeam = (r.ExistValue("SPTSTBTeam")) ? r.GetDWordValue("SPTSTBTeam", 0) : -1;
-            TeamListInformation.SOSTeam = (r.ExistValue("SPTSOSTeam")) ? r.GetDWordValue("SPTSOSTeam", 0) : -1;
-            TeamListInformation.STATeam = (r.ExistValue("SPTSTATeam")) ? r.GetDWordValue("SPTSTATeam", 0) : -1;
-
-            // A CloudServerID of 241 selects the test backend and tracking hosts. The early return
-            // keeps the live pair below from overwriting them.
-            if (r.GetDWordValue("CloudServerID", 0) == 241)
-            {
-                LoginInformation.Host = "https://beta.api.example";
-                LoginInformation.HostTrackingCas = "https://cas-test.example/survey";
-                return;
-            }
-            LoginInformation.Host = "https://internal.api.example";
-            LoginInformation.HostTrackingCas = "https://cas.example/survey";
         }
 
         private bool ChangeRegionFQDN(string regionCode)
