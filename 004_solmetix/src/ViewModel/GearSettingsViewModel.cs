@@ -1349,7 +1349,7 @@ public class GearSettingsViewModel : ObservableObject, IThemeAware, ILogSource
         {
             ScaleOptionList = new ObservableCollection<string>();
         }
-        else if (ScaleOptionList.Count == 0)
+        if (ScaleOptionList.Count == 0)
         {
             string[] array2 = array;
             foreach (string item2 in array2)
@@ -1367,7 +1367,7 @@ public class GearSettingsViewModel : ObservableObject, IThemeAware, ILogSource
         {
             QuicOptionList = new ObservableCollection<string>();
         }
-        else if (QuicOptionList.Count == 0)
+        if (QuicOptionList.Count == 0)
         {
             string[] array4 = array3;
             foreach (string item3 in array4)
@@ -1380,7 +1380,7 @@ public class GearSettingsViewModel : ObservableObject, IThemeAware, ILogSource
         {
             LegacyModeOptionList = new ObservableCollection<string>();
         }
-        else if (LegacyModeOptionList.Count == 0)
+        if (LegacyModeOptionList.Count == 0)
         {
             string[] array5 = array3;
             foreach (string item4 in array5)
