@@ -189,9 +189,9 @@ namespace solmetix.ViewModel
             int count = 0;
             lock (_lockTaskSource)
             {
-                // At most one task is created per popup; a second call reuses it and only returns
-                // the count.
-                if (this.ClickTask == null)
+                // At most one pending task is kept per popup; a second call reuses it and only
+                // returns the count.
+                if (this.ClickTask == null || this.ClickTask.Task.IsCompleted)
                 {
                     this.ClickTask = new TaskCompletionSource<string>();
                     TasksWaiting4Completion.Add(ClickTask);
