@@ -107,6 +107,7 @@ namespace solmetix.ViewModel
         {
             // A new loop is started only when none is running, so quick hide-then-show keeps the
             // old loop and just clears the stop flag.
+            _stopAnimation = false;
             if( ( _animationTask?.IsCompleted) ?? true )
             {
                 // The theme is inferred from the first merged dictionary's source path; the images
