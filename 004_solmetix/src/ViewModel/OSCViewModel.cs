@@ -719,6 +719,7 @@ namespace solmetix.ViewModel
                 SetProperty(ref _os, value);
                 SetOSIcon();
                 SetTips();
+                OnPropertyChanged(nameof(IsConfirmEnabled));
             }
         }
 
