@@ -108,8 +108,9 @@ namespace solmetix.ViewModel
 
                 if (IsPanelBackgroundTransparent)
                 {
-                    // changes the brush opacity or other properties
-                    colorBrush.Opacity = 1;
+                    // changes the opacity of a copy, leaving the shared brush as it is
+                    colorBrush = colorBrush.Clone();
+                    colorBrush.Opacity = 0;
                 }
                 return colorBrush;
             }
