@@ -323,9 +323,9 @@ namespace solmetix.ViewModel
                                     NextStepUrl = result.Data.RunTaskInfo.NextStepUrl;
 
                                     // Save the executed task(s) info in session
-                                    foreach (var task in currentTaskList)
+                                    foreach (var task in currentTaskList.Where(t => taskIds.Contains(t.Id)))
                                     {
-                                        // One session record per selected row, all sharing the
+                                        // One session record per task sent, all sharing the
                                         // same next-step URL.
                                         var info = new ScriptTaskInSession()
                                         {
