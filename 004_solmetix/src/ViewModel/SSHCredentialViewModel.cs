@@ -28,13 +28,14 @@ namespace solmetix.ViewModel
         }
 
         /// <summary>
-        /// With no users the method returns early, so the existing list and its visibility stay
-        /// exactly as they were.
+        /// With no users the method clears the list, hides it and returns early.
         /// </summary>
         public void RegenUserList()
         {
             if (Users.Count == 0)
             {
+                UserList.Clear();
+                ShowUserList = false;
                 return;
             }
 
