@@ -1484,14 +1484,14 @@ namespace solmetix.ViewModel
             }
 
             // An "http" prefix check also matches "https", so the second test on its own decides
-            // the upgrade. Replace changes every "http" in the string, not only the scheme.
+            // the upgrade. Only the leading scheme is changed, not the rest of the string.
             if (!url.StartsWith("http") && !url.StartsWith("https"))
             {
-                url = url.Insert(0, "https");
+                url = url.Insert(0, "https://");
             }
             else if (!url.StartsWith("https"))
             {
-                url = url.Replace("http", "https");
+                url = "https" + url.Substring(4);
             }
         }
 
@@ -1538,6 +1538,7 @@ namespace solmetix.ViewModel
                 BaseSetting.TeamListInformation.SOSTeam = baseReg.GetDWordValue("SPTSOSTeam", -1);
                 BaseSetting.TeamListInformation.STATeam = baseReg.GetDWordValue("SPTSTATeam", -1);
                 BaseSetting.LoginInformation.AuthMethod = (Common.CloudAuthMethod)baseReg.GetDWordValue("SPTAM", 0);
+                baseReg.Dispose();
             }
             stbTeam = BaseSetting.TeamListInformation.STBTeam;
             sosTeam = BaseSetting.TeamListInformation.SOSTeam;
