@@ -336,6 +336,10 @@ namespace solmetix.ViewModel
                         // A default with Id 0 has no backend record, so it gets no menu entry.
                         if (template.Id == 0)//Built-in default
                         {
+                            if (AllowCustomization == false)
+                            {
+                                break;
+                            }
                             continue;
                         }
 
@@ -819,11 +823,11 @@ namespace solmetix.ViewModel
             set
             {
                 SetProperty(ref _modified, value);
-                // Any edit on a selected template while customization is allowed turns both the
-                // menu root and delete back on, including for the default at index 0.
+                // Any edit on a selected template while customization is allowed turns the menu
+                // root back on, and delete too unless the default at index 0 is selected.
                 if(_modified != ModifiedFlag.None && _allowCustomization && _selectedTemplateIndex >= 0)
                 {
-                    SetMenuMore(true, true);
+                    SetMenuMore(true, _selectedTemplateIndex > 0);
                 }
                 OnPropertyChanged(nameof(CanSave));
                 OnPropertyChanged(nameof(CanSend));
