@@ -633,11 +633,11 @@ namespace solmetix.ViewModel
             get
             {
                 // CloudGateway rows use different permission and capability bits for file
-                // transfer. This branch reads both flag sets without null checks, so both must be
+                // transfer. This branch reads CapabilityFlags without a null check, so it must be
                 // set before this is read.
                 if(SrsType == (int)BackendSrsType.CloudGateway)
                 {
-                    if(CapabilityFlags.IsFlagOn(181) && AccessPermissionFlags.IsFlagOn(16))
+                    if(CapabilityFlags.IsFlagOn(181) && AccessPermissionFlags?.IsFlagOn(16) == true)
                     {
                         return Visibility.Visible;
                     }
@@ -1310,10 +1310,8 @@ namespace solmetix.ViewModel
                         }
                         else
                         {
-                            // Run task is not part of this check, so a row whose only tool is run
-                            // task has its system tools entry hidden here, even though
-                            // ConstructSystemToolMenu stored a menu for it.
-                            if (ShowTaskManager || ShowServiceManager || ShowRegistryEditor || ShowDeviceManager)
+                            // Run task is part of this check, matching ConstructSystemToolMenu.
+                            if (ShowTaskManager || ShowServiceManager || ShowRegistryEditor || ShowDeviceManager || ShowRunTask)
                             {
                                 children.IsVisible = Visibility.Visible;
                             }
@@ -1509,8 +1507,8 @@ namespace solmetix.ViewModel
                         break;
                     case "Cmpt2Menu":
                         // Copies actions from the Cmpt2 menu built earlier by RefreshCmpt2Menu, so
-                        // that refresh must run first. Each matching child overwrites item.Action,
-                        // so the last match wins.
+                        // that refresh must run first. Each child takes the action of the entry
+                        // with the same title.
                         if (Cmpt2MenuItems == null || Cmpt2MenuItems.Count <= 0)
                         {
                             // "continue" skips the rest of this item and moves on to the next one.
@@ -1521,7 +1519,7 @@ namespace solmetix.ViewModel
                             var menu = ToolMenuItem.FindWithTitle(Cmpt2MenuItems[0].Children, children.Title);
                             if(menu != null)
                             {
-                                item.Action = menu.Action;
+                                children.Action = menu.Action;
                             }
                         }
                         break;
@@ -1533,14 +1531,14 @@ namespace solmetix.ViewModel
                         {
                             continue;
                         }
-                        // Same as Cmpt2Menu: the actions come from RefreshSystemToolMenu, and the
-                        // last matching title wins.
+                        // Same as Cmpt2Menu: the actions come from RefreshSystemToolMenu, and each
+                        // child takes the action of its matching title.
                         foreach (ToolMenuItem children in item.Children)
                         {
                             var menu = ToolMenuItem.FindWithTitle(SystemToolMenuItems[0].Children, children.Title);
                             if (menu != null)
                             {
-                                item.Action = menu.Action;
+                                children.Action = menu.Action;
                             }
                         }
                         break;
@@ -1651,9 +1649,9 @@ namespace solmetix.ViewModel
                         break;
                 }
                 var access = AccessPermissionFlags?.IsFlagOn(accessIndex) == true;
-                // Read unconditionally even when it is unused, so a null CapabilityFlags throws
-                // here even when checkSrsCapability is false.
-                var capability = CapabilityFlags.IsFlagOn(capabilityIndex);
+                // Read unconditionally even when it is unused; a null CapabilityFlags counts as
+                // no capability.
+                var capability = CapabilityFlags?.IsFlagOn(capabilityIndex) == true;
                 // Returns false whenever TeamFeaturesInfo is null.
                 isSupport = access && isTeamSupport;
                 if (checkSrsCapability)
