@@ -55,8 +55,8 @@ namespace solmetix.ViewModel
                     if (item.Item2 != value)
                     {
                         StreamerGroupExpandState[GroupKeyName] = new(GroupId, value);
-                        // Uses the id from the stored entry, read before the write above.
-                        var cmd = $"SaveGroupExpandState``{gi}``{(value ? 1 : 0)}";
+                        // Uses the current group id, which the write above also stores.
+                        var cmd = $"SaveGroupExpandState``{GroupId}``{(value ? 1 : 0)}";
                         AsyncHelper.RunAsync(() => CommandAction.Execute(cmd));
 
                         Parent?.ExpandGroup(this, value);
