@@ -297,7 +297,7 @@ namespace solmetix.ViewModel
             // A change raised by a child model is prefixed with that child's ModelName, so a name
             // from a nested model arrives as "ModelName.name=value" and can be told apart from the
             // parent's own properties.
-            if (sender != this) propName = ModelName + '.' + propName;
+            if (sender != this) propName = ((TabBase)sender).ModelName + '.' + propName;
 
             // While the parent has a ModelName, the change climbs to it and only the topmost model
             // reaches PropChangedCommandExecute, so each change is reported once.
@@ -544,12 +544,11 @@ namespace solmetix.ViewModel
                     _ = SaveChat();
                     return true;
                 case "SaveAndCloseChat":
-                    // The close request is queued on the dispatcher and does not wait for the save
-                    // to finish.
-                    _ = SaveChat();
-
+                    // The close request is queued on the dispatcher and waits for the save to
+                    // finish.
                     _ = Application.Current.Dispatcher.BeginInvoke(new Func<Task>(async () =>
                     {
+                        await SaveChat();
                         if (this is ITabContentTask tc)
                         {
                             // BackgroundTask must be set before this command arrives, or this call
@@ -682,22 +681,29 @@ namespace solmetix.ViewModel
             // Process save file dialog box results
             if (result == true)
             {
-                string FilePath = dlg.FileName;
-                string row = "";
-                FileStream fs = File.Create(FilePath);
-                StreamWriter sw = new StreamWriter(fs);
-                foreach (var item in Messages)
+                try
                 {
-                    // Each row is written as "[HH:mm] Name: message"; a name that is empty after
-                    // trimming leaves out the "Name: " part. A null Name throws here.
-                    row = string.Format("[{0}] {1}{2}\n", item.ArrivedTime.ToString("HH:mm"), string.IsNullOrEmpty(item.Name.Trim()) ? "" : item.Name + ": ", item.Message);
-                    await sw.WriteAsync(row);
+                    string FilePath = dlg.FileName;
+                    string row = "";
+                    using FileStream fs = File.Create(FilePath);
+                    using StreamWriter sw = new StreamWriter(fs);
+                    foreach (var item in Messages)
+                    {
+                        // Each row is written as "[HH:mm] Name: message"; a name that is empty after
+                        // trimming leaves out the "Name: " part. A null Name throws here.
+                        row = string.Format("[{0}] {1}{2}\n", item.ArrivedTime.ToString("HH:mm"), string.IsNullOrEmpty(item.Name.Trim()) ? "" : item.Name + ": ", item.Message);
+                        await sw.WriteAsync(row);
+                    }
+                    // The flush has to finish before the writer and stream are closed so that the last
+                    // rows reach the file.
+                    await sw.FlushAsync();
+                    sw.Close();
+                    fs.Close();
                 }
-                // The flush has to finish before the writer and stream are closed so that the last
-                // rows reach the file.
-                await sw.FlushAsync();
-                sw.Close();
-                fs.Close();
+                catch (Exception ex)
+                {
+                    MessageBox.Show(ex.Message);
+                }
             }
         }
     }
