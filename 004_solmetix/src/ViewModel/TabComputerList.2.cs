@@ -905,6 +905,8 @@ namespace solmetix.ViewModel
                     CLogger.LOG_INFO(ModuleName, "[{0}({1})] start updating SRS", gsvm.Name, gsvm.UUID);
                     SequentialUIEvents uiEvents = new SequentialUIEvents();
                     uiEvents.Push(() => { gsvm.OnShowUpgradeLoading?.Invoke(true); });
+                    try
+                    {
 
                     string cmd = $"UpdateSrs{CmdSeparator}{gsvm.UUID}";
                     int iret = await dt.HandleUpgradeStreamer(cmd, this);
@@ -949,6 +951,13 @@ namespace solmetix.ViewModel
                             }
                         }
                     }
+                    }
+                    catch (Exception ex)
+                    {
+                        CLogger.LOG_ERR(ModuleName, $"[{gsvm.UUID}] updating SRS failed: {ex.Message}");
+                    }
+                    finally
+                    {
                     // Runs on every path after the upgrade command, success or failure, so the
                     // spinner always clears and polling can start again.
                     uiEvents.Push(() =>
@@ -956,6 +965,7 @@ namespace solmetix.ViewModel
                         gsvm.OnShowUpgradeLoading?.Invoke(false);
                         gsvm.IsSrsUpgradePolling = false;
                     });
+                    }
                 }
             }
         }
