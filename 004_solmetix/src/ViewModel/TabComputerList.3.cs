@@ -118,9 +118,9 @@ namespace solmetix.ViewModel
                     if (response is ApiResultServer serverDetial)
                     {
                         // Missing data or server info falls back to offline instead of throwing.
-                        sd.IsOnline = serverDetial?.Data?.ServerInfo.Online ?? false;
+                        sd.IsOnline = serverDetial?.Data?.ServerInfo?.Online ?? false;
                         // Connected means the server reports a non-empty ConnectedBy value.
-                        sd.IsConnected = !string.IsNullOrEmpty(serverDetial?.Data?.ServerInfo.ConnectedBy);
+                        sd.IsConnected = !string.IsNullOrEmpty(serverDetial?.Data?.ServerInfo?.ConnectedBy);
                     }
                 }
             }
