@@ -375,6 +375,7 @@ namespace solmetix.ViewModel
                         {
                             column.Width = _columnWidthCategory;
                         }
+                        column.Visible = ViewSettings.ShowCategory;
                         break;
                     case ComputerListViewConfig.LOGON_USER_COLUMN_ID:
                         if (ColumnWidthLogonUser > defaultWidth)
@@ -510,9 +511,10 @@ namespace solmetix.ViewModel
             GearSettings.InvalidateMenuIcons();
             // Streamer icons are invalidated on a worker thread, and this method returns before
             // that finishes. The toolbar menus above are handled synchronously.
+            var streamers = CurrentStreamerCollection.ToList();
             Task.Run(() =>
             {
-                foreach (var streamerInStreamerCollection in CurrentStreamerCollection)
+                foreach (var streamerInStreamerCollection in streamers)
                 {
                     streamerInStreamerCollection.InvalidateMenuIcons();
                 }
