@@ -862,7 +862,7 @@ namespace solmetix.ViewModel
                 SetSortingMenu(sortingColumns[1], sortingDirections[1]);
 
                 // update header icons
-                AsyncHelper.RunInUIThread(() => { OnUpdateHeaderSortIcon?.Invoke(SortingColumnIndex.Name, sortingDirections[1]); });
+                AsyncHelper.RunInUIThread(() => { OnUpdateHeaderSortIcon?.Invoke(sortingColumns[1], sortingDirections[1]); });
             }
 
             if (hasSortingRule[2])
