@@ -1222,7 +1222,7 @@ namespace solmetix.ViewModel
                     {
                         result = lastResult;
                     }
-                    else
+                    else if (result != 1)
                     {
                         lastResult = result;
                     }
