@@ -865,6 +865,7 @@ namespace solmetix.ViewModel
                             _cancellationTokenSourceLogin.Dispose();
                         }
                         _cancellationTokenSourceLogin = new CancellationTokenSource();
+                        CancellationToken loginToken = _cancellationTokenSourceLogin.Token;
                         Task.Run(async () =>
                         {
                             // "us" is only a starting value. The only later reads follow
@@ -895,7 +896,7 @@ namespace solmetix.ViewModel
                                 CLogger.LOG_DEBUG(ModuleName, "determine region--");
                                 // Cancellation is checked only after region lookup. Once
                                 // verification has started, this token no longer stops it.
-                                if (_cancellationTokenSourceLogin != null && _cancellationTokenSourceLogin.IsCancellationRequested)
+                                if (loginToken.IsCancellationRequested)
                                 {
                                     CLogger.LOG_INFO(ModuleName, "login cancelled");
                                     return;
