@@ -612,12 +612,14 @@ namespace solmetix.ViewModel
         }
 
         /// <summary>
-        /// Appends to _teams without clearing it, so calling this again repeats every entry.
-        /// SingleTeam ends up holding the last team's name.
+        /// Clears _teams and refills it from the new list, so calling this again does not repeat
+        /// entries. SingleTeam ends up holding the last team's name.
         /// </summary>
         public void UpdateAccountTeamComboBox(List<ApiResultTeamInfo> teamlist)
         {
             _teamlist = teamlist;
+            _teams.Clear();
+            CurrentTeamIdx = -1;
             SessionData.GetAccountTeam(ref _stbTeam, ref _sosTeam, ref _staTeam, true, string.Empty);
             int index = 0, def = 0;
             foreach (var i in _teamlist)
@@ -625,17 +627,15 @@ namespace solmetix.ViewModel
                 string name = i.PackTeamNameString(true);
                 SingleTeam = name;
                 _teams.Add(new ComboBoxItem(index, name));
-                // A team marked Default only becomes the selection when none of the teams checked
-                // so far matches the saved account team. Because the fallback runs inside the
-                // loop, once it has picked a team, a saved-team match found later still replaces
-                // it.
+                // A team marked Default only becomes the selection when none of the teams
+                // matches the saved account team. The fallback runs after the loop.
                 if (i.Default) def = index;
                 if (i.CheckSameTeamID(ref _stbTeam, ref _sosTeam, ref _staTeam))
                     CurrentTeamIdx = index;
-                if (CurrentTeamIdx < 0)
-                    CurrentTeamIdx = def;
                 ++index;
             }
+            if (CurrentTeamIdx < 0)
+                CurrentTeamIdx = def;
             TeamOptionId = CurrentTeamIdx;
             // The callback is cleared before it is invoked, so it runs at most once, even if the
             // callback starts another team load.
@@ -1069,12 +1069,11 @@ namespace solmetix.ViewModel
                         SessionData.Preference.VideoDataFormat = 0;
                         break;
                 }
-                // Both options are saved with the UI index, not the stored DisplayMethod and
-                // VideoDataFormat values. For example, index 3 keeps DisplayMethod 1 in memory but
-                // saves 3 for both options. Indexes outside 0 to 3 change nothing in memory but
-                // are still saved.
-                SessionData.Preference.SaveOption(SessionPreference.PreferenceOptionId.DisplayMethod, value);
-                SessionData.Preference.SaveOption(SessionPreference.PreferenceOptionId.VideoDataFormat, value);
+                // Both options are saved with the stored DisplayMethod and VideoDataFormat values.
+                // Indexes outside 0 to 3 change nothing in memory, and the current values are
+                // saved again.
+                SessionData.Preference.SaveOption(SessionPreference.PreferenceOptionId.DisplayMethod, SessionData.Preference.DisplayMethod);
+                SessionData.Preference.SaveOption(SessionPreference.PreferenceOptionId.VideoDataFormat, SessionData.Preference.VideoDataFormat);
             }
         }
 
@@ -1243,8 +1242,8 @@ namespace solmetix.ViewModel
             SearchResults.Clear();
             // Each label is matched against its English text and its text in the current UI
             // language, so a query typed in either language finds it. When the UI culture is
-            // en-US, both passes run over the same text, so every match is added twice.
-            string[] language = new string[] { "en-US", CultureInfo.CurrentUICulture.Name };
+            // en-US, only one pass runs.
+            string[] language = new string[] { "en-US", CultureInfo.CurrentUICulture.Name }.Distinct().ToArray();
             var resourceManager = new System.Resources.ResourceManager(typeof(Properties.Resources));
             foreach (var local in language)
             {
