@@ -51,7 +51,17 @@ namespace solmetix.ViewModel
             {
                 monitorList.Add(id);
             }
-            _monitorList = monitorList;
+            lock (_lockObj)
+            {
+                var rebuild = _tmmMode == 1 && null == _monitorList;
+                _monitorList = monitorList;
+                if (rebuild)
+                {
+                    var mode = _tmmMode;
+                    _tmmMode = -1;
+                    OnSwitchTMMMode((uint)mode);
+                }
+            }
         }
 
         public void OnUpdateResolution(uint uiIdx, System.Drawing.Size resolution)
@@ -78,10 +88,10 @@ namespace solmetix.ViewModel
                 return;
             }
 
-            _tmmMode = (int)tmmMode;
-
             lock (_lockObj)
             {
+                _tmmMode = (int)tmmMode;
+
                 // Strips the per-monitor rows before AppendTMMItems rebuilds them: FPS and video
                 // rows from the front, resolution rows from the back. The check uses Contains
                 // because per-monitor rows have a monitor suffix added to the base label. The
@@ -101,10 +111,11 @@ namespace solmetix.ViewModel
 
                     break;
                 } while (Items.Count > 0);
+
+                // Rebuilds the rows for the new mode. The mode must already be stored, because
+                // SetItemValue reads it to compute positions.
+                AppendTMMItems();
             }
-            // Rebuilds the rows for the new mode. The mode must already be stored, because
-            // SetItemValue reads it to compute positions.
-            AppendTMMItems();
         }
 
         public void OnUpdatePerformanceProfile(uint profile)
@@ -290,14 +301,14 @@ namespace solmetix.ViewModel
 
         /// <summary>
         /// In mode 1 it adds one FPS, video and resolution row per monitor. In any other mode it
-        /// adds a single row of each. If mode 1 is set before any display id list arrives, nothing
-        /// is added.
+        /// adds a single row of each. If mode 1 is set before any display id list arrives, a single
+        /// row of each is added.
         /// </summary>
         private void AppendTMMItems()
         {
             lock (_lockObj)
             {
-                if (_tmmMode == 1)
+                if (_tmmMode == 1 && null != _monitorList)
                 {
                     if (null == _monitorList)
                     {
@@ -342,47 +353,47 @@ namespace solmetix.ViewModel
                 return;
             }
 
-            // tmms is how many rows each of FPS, video and resolution has. It is the monitor count
-            // only in mode 1 with a known list, and 1 otherwise.
-            var tmms = (1 == _tmmMode && _monitorList != null) ? _monitorList.Count : 1;
-            if (offset < 0 || offset >= tmms)
-            {
-                offset = 0;
-            }
-
-            var idxItem = 0;
-            var automationIdValue = _performanceAttributes[(int)idx][1] + "Value";
-
-            switch (idx)
-            {
-                case ItemIndex.Fps:
-                    // FPS rows come first, so the monitor index is the row index.
-                    idxItem = offset;
-                    automationIdValue += (offset + 1).ToString();
-                    break;
-                case ItemIndex.VideoBps:
-                    // Video rows follow the tmms FPS rows.
-                    idxItem = tmms + +offset;
-                    automationIdValue += (offset + 1).ToString();
-                    break;
-                case ItemIndex.Resolution:
-                    // Resolution rows come after the FPS and video blocks and the ten single rows.
-                    // For example, with 3 monitors, monitor 2 is at 3*2+10+1 = 17.
-                    idxItem = (tmms * 2) + 10 + offset;
-                    automationIdValue += (offset + 1).ToString();
-                    break;
-                default:
-                    // Single rows begin after both per-monitor blocks. The enum value minus 2
-                    // gives the position within them. For example, with 3 monitors, Ping (3) is at
-                    // 6+1 = 7.
-                    idxItem = (tmms * 2) + ((int)idx - 2);
-                    break;
-            }
             lock (_lockObj)
             {
+                // tmms is how many rows each of FPS, video and resolution has. It is the monitor count
+                // only in mode 1 with a known list, and 1 otherwise.
+                var tmms = (1 == _tmmMode && _monitorList != null) ? _monitorList.Count : 1;
+                if (offset < 0 || offset >= tmms)
+                {
+                    offset = 0;
+                }
+
+                var idxItem = 0;
+                var automationIdValue = _performanceAttributes[(int)idx][1] + "Value";
+
+                switch (idx)
+                {
+                    case ItemIndex.Fps:
+                        // FPS rows come first, so the monitor index is the row index.
+                        idxItem = offset;
+                        automationIdValue += (offset + 1).ToString();
+                        break;
+                    case ItemIndex.VideoBps:
+                        // Video rows follow the tmms FPS rows.
+                        idxItem = tmms + +offset;
+                        automationIdValue += (offset + 1).ToString();
+                        break;
+                    case ItemIndex.Resolution:
+                        // Resolution rows come after the FPS and video blocks and the ten single rows.
+                        // For example, with 3 monitors, monitor 2 is at 3*2+10+1 = 17.
+                        idxItem = (tmms * 2) + 10 + offset;
+                        automationIdValue += (offset + 1).ToString();
+                        break;
+                    default:
+                        // Single rows begin after both per-monitor blocks. The enum value minus 2
+                        // gives the position within them. For example, with 3 monitors, Ping (3) is at
+                        // 6+1 = 7.
+                        idxItem = (tmms * 2) + ((int)idx - 2);
+                        break;
+                }
+
                 // Updates that land past the current row count are dropped. This happens for
-                // resolution before any mode switch, and for any row while the list is being
-                // rebuilt.
+                // resolution before any mode switch.
                 if (idxItem < Items.Count)
                 {
                     Items[idxItem].Value = value;
