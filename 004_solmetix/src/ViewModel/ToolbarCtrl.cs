@@ -269,9 +269,10 @@ namespace solmetix.ViewModel
                 }
                 else
                 {
-                    // Closing runs the "IsMenuClosed" handler before _isOpened is set to false.
-                    // That handler's Icon branch therefore still sees IsOpened as true and skips
-                    // the icon reset.
+                    // Closing stores _isOpened as false before running the "IsMenuClosed" handler.
+                    // That handler's Icon branch therefore sees IsOpened as false and resets the
+                    // icon.
+                    SetProperty(ref _isOpened, value);
                     PreUICommandHandle("IsMenuClosed");
                 }
                 SetProperty(ref _isOpened, value);
