@@ -209,6 +209,10 @@ namespace solmetix.ViewModel
         void CloseTabCommandAction(ITabBase vm){ 
             if (vm == null)
                 return;
+            if (vm.TerminateMeAfterClose && !vm.UIKey.StartsWith("ASpecialKeyForDraggingWindow") && uiTask != null) {
+                uiTask.InformBgToClose(vm, UIClosingType.ByTab, false);
+                return;
+            }
             ItemCollection.Remove(vm);
             OnItemRemoved?.Invoke(vm);
          }
@@ -221,10 +225,8 @@ namespace solmetix.ViewModel
             // asking the background.
             if ((vm != null && vm.UIKey.StartsWith("ASpecialKeyForDraggingWindow")) || uiTask == null)
                 return true;
-            // Otherwise the background session is told to close and the command returns false. A
-            // null vm reaches this point too.
-            uiTask?.InformBgToClose(vm, UIClosingType.ByTab, false);
-            return false;
+            // Otherwise the background session is told to close when the command runs.
+            return vm != null;
          }
         void PinTabCommandAction(ITabBase vm)
         {
@@ -235,7 +237,7 @@ namespace solmetix.ViewModel
             var from = 0;
             var to = -1;
             int currentIndex = 0;
-            int maxPinnedIndex = 0;
+            int maxPinnedIndex = -1;
             // Pinning moves the tab to just after the highest-numbered pinned tab, or to rank 0
             // when none are pinned. A TabNumber is used here as a target rank, which holds only
             // while numbers run 0..n-1.
@@ -245,8 +247,8 @@ namespace solmetix.ViewModel
                         from = currentIndex;
                     }
                     if (tab.IsPinned) {
-                        // A pinned tab at number 0 never raises maxPinnedIndex above its start of
-                        // 0, so to stays -1 and becomes 0.
+                        // A pinned tab at number 0 raises maxPinnedIndex from its start of -1, so
+                        // to becomes 1.
                         if (tab.TabNumber > maxPinnedIndex) {
                             maxPinnedIndex = tab.TabNumber;
                             to = maxPinnedIndex + 1;
