@@ -443,11 +443,10 @@ namespace solmetix
                     switch (index)
                     {
                         case 0:
-                            // Left and Top are divided by DpiScale, but Width and Height are
-                            // applied as stored.
-                            this.Left = dbl / DpiScale; break;
+                            // All four values are stored in DIPs and are applied as stored.
+                            this.Left = dbl; break;
                         case 1:
-                            this.Top = dbl / DpiScale; break;
+                            this.Top = dbl; break;
                         case 2:
                             this.Width = dbl; break;
                         case 3:
