@@ -44,6 +44,7 @@ namespace solmetix.Tests
             public int BlockSize;
             public byte[] Served;                 // the streamer's file, for a download
             public bool BlockAnsweredAtOnce;      // a block's answer comes before SendData returns
+            public int RequestsFailed;            // file requests taken, then reported as not sent
             public DateTime ServedModified;
             public readonly ManualResetEvent Closed = new ManualResetEvent(false);
 
@@ -55,7 +56,12 @@ namespace solmetix.Tests
             {
                 JsonNode root = JsonNode.Parse(Encoding.UTF8.GetString(json, 0, jsonLen));
                 string request = (string)root["request"];
-                if (request == "downloadFile")
+                if (request == "downloadFile" && Served == null)
+                {
+                    Interlocked.Increment(ref RequestsFailed);
+                    ThreadPool.QueueUserWorkItem(_ => { Thread.Sleep(20); Task.OnDataSentFailed(jsonLen, json, 0, null); });
+                }
+                else if (request == "downloadFile")
                 {
                     Request = root;
                     BlockSize = 64 * 1024;
@@ -149,12 +155,32 @@ namespace solmetix.Tests
             Assert.Equal(peer.Served, File.ReadAllBytes(_root + @"\" + "movie.bin"));
         }
 
+        // The session takes each file request and then reports that it could not be sent.
+        [Fact]
+        public void Download_WhoseRequestKeepsFailing_StopsAfterFiveRetries()
+        {
+            var peer = new Peer();
+            var progress = new Progress();
+            var task = new FTCTaskDownload(peer, progress) { FileID = "11", FileName = "lost.bin", SourceFolder = @"C:\out\", DestFolder = _root + @"\" };
+
+            Assert.Equal(FTC_TASK_STATUS.ERROR, FirstStatus(peer, progress, task));
+            Assert.Equal(6, peer.RequestsFailed);
+        }
+
         [Fact]
         public void Upload_OfMissingFile_ReportsError()
         {
             var peer = new Peer();
             var progress = new Progress();
             var task = new FTCTaskUpload(peer, progress) { FileID = "7", FileName = "gone.bin", SourceFolder = _root, DestFolder = @"C:\in\" };
+
+            Assert.Equal(FTC_TASK_STATUS.ERROR, FirstStatus(peer, progress, task));
+            Assert.Null(peer.Request);
+        }
+
+        // Runs the task until it reports its first status, then stops it.
+        private static FTC_TASK_STATUS FirstStatus(Peer peer, Progress progress, FTCTaskBase task)
+        {
             peer.Task = task;
             using (task)
             {
@@ -162,9 +188,8 @@ namespace solmetix.Tests
                 Assert.True(progress.Status.TryTake(out FTC_TASK_STATUS status, 10000));
                 task.Stop();
                 task.Join(2000);
-                Assert.Equal(FTC_TASK_STATUS.ERROR, status);
+                return status;
             }
-            Assert.Null(peer.Request);
         }
     }
 }

@@ -409,7 +409,6 @@ namespace solmetix.Sessions.FTC
 
 			if (ret)
 			{
-				_stepRetryCount = 0;
 				SetTaskStep(TASK_STEP.DOWNLOAD_WAIT_REQUEST_RESP);
 			}
 

@@ -400,7 +400,6 @@ namespace solmetix.Sessions.FTC
 
             if (_sessionListener.SendData(utf8Bytes.Length, utf8Bytes, 0, null, this))
             {
-                _stepRetryCount = 0;
                 SetTaskStep(TASK_STEP.UPLOAD_WAIT_REQUEST_RESP);
             }
         }

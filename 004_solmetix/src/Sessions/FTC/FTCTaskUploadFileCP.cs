@@ -449,7 +449,6 @@ namespace solmetix.Sessions.FTC
 
             if (_sessionListener.SendData(dataBuf.Length, dataBuf, NON_COMPRESSED, null, this))
             {
-                _stepRetryCount = 0;
                 SetTaskStep(TASK_STEP.UPLOAD_FILECP_WAIT_REQUEST_RESP);
             }
 
@@ -493,6 +492,7 @@ namespace solmetix.Sessions.FTC
                                 }
                             }
                         }
+                        _stepRetryCount = 0;
                         UpdateStatusToListener(FTC_TASK_STATUS.START);
                         SetTaskStep(TASK_STEP.UPLOAD_FILECP_UPLOAD_BLOCKS);
                         break;
