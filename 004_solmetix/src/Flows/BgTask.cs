@@ -202,6 +202,62 @@ namespace solmetix.Flows
         }
 
         /// <summary>
+        /// A tab window event from the hub (UIReqTag.TabWinEvent) applied to the tab it names.
+        /// </summary>
+        protected void ApplyTabWinEvent(byte[] data)
+        {
+            Utf8JsonReader reader = new Utf8JsonReader(data);
+            JsonNode winEvent = JsonNode.Parse(ref reader);
+
+            // The event fields are cast directly, so a missing "WindowState", "TabWinHwnd"
+            // or "UIKey" throws here instead of being skipped.
+            WinState winState = (WinState)(int)winEvent["WindowState"];
+            // The handle travels as a JSON number and is narrowed to int before it becomes
+            // an IntPtr, so only 32-bit handle values survive the round trip.
+            IntPtr hwndTabWin = new IntPtr((int)winEvent["TabWinHwnd"]);
+            string uiKey = (string)winEvent["UIKey"];
+            // Events for a key that is not in Tabs, or whose tab has no view model yet,
+            // are dropped without logging.
+            if (Tabs.ContainsKey(uiKey) && Tabs[uiKey].ViewModel != null)
+            {
+                ITabBase tabBase = Tabs[uiKey].ViewModel;
+                switch (winState)
+                {
+                    // Moves are accepted but need no state change on the tab.
+                    case WinState.LocationChanged:
+                        break;
+
+                    case WinState.Activated:
+                        tabBase.IsActivated = true;
+                        break;
+
+                    case WinState.Deactivated:
+                        tabBase.IsActivated = false;
+                        break;
+
+                    case WinState.Selected:
+                        tabBase.IsSelected = true;
+                        // Callback when there is the deferral block case.
+                        if (tabBase is IStandAloneWndModel stabBase && stabBase.ParentWindow is IBlockingViewNotification bViewNotification)
+                        {
+                            bViewNotification.ShowDeferralLayers();
+                        }
+                        break;
+
+                    case WinState.UnSelected:
+                        tabBase.IsSelected = false;
+                        break;
+
+                    case WinState.TabHwndChanged:
+                        // Only this event carries a meaningful handle; the other states
+                        // ignore hwndTabWin.
+                        tabBase.HWNDTabWin = hwndTabWin;
+                        break;
+                }
+            }
+        }
+
+        /// <summary>
         /// A socket logger is set up only in the client role. Its name is keyed by process id, so
         /// several background processes can log through the same main. Returning false tells the
         /// base to stop.

@@ -75,34 +75,14 @@ namespace solmetix.Flows
         }
 
         /// <summary>
-        /// The hub's window events of a tab, as DashboardTask takes them: a selected tab shows the
-        /// layers its window held back, and TabHwndChanged brings the tab window's handle.
+        /// The hub's window events of a tab, applied as DashboardTask applies them: a selected tab
+        /// shows the layers its window held back, and TabHwndChanged brings the tab window's handle.
         /// </summary>
         protected override void OnReceiveRaw(UIReqTag tag, byte[] data, int bytesReceived, int socketId = 0)
         {
             base.OnReceiveRaw(tag, data, bytesReceived, socketId);
-            if (tag != UIReqTag.TabWinEvent)
-                return;
-
-            JsonNode winEvent = JsonNode.Parse(data);
-            if (Tabs.TryGetValue((string)winEvent["UIKey"], out TabInfo tabInfo) && tabInfo.ViewModel != null)
-            {
-                ITabBase tabBase = tabInfo.ViewModel;
-                switch ((WinState)(int)winEvent["WindowState"])
-                {
-                    case WinState.Selected:
-                        tabBase.IsSelected = true;
-                        if (tabBase is IStandAloneWndModel swVM && swVM.ParentWindow is IBlockingViewNotification bViewNotification)
-                            bViewNotification.ShowDeferralLayers();
-                        break;
-                    case WinState.UnSelected:
-                        tabBase.IsSelected = false;
-                        break;
-                    case WinState.TabHwndChanged:
-                        tabBase.HWNDTabWin = new IntPtr((int)winEvent["TabWinHwnd"]);
-                        break;
-                }
-            }
+            if (tag == UIReqTag.TabWinEvent)
+                ApplyTabWinEvent(data);
         }
 
         protected void TabVM_CommandRelay(ITabBase tabBase, string param)
