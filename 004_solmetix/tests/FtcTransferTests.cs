@@ -119,16 +119,7 @@ namespace solmetix.Tests
             new Random(3).NextBytes(peer.Served);
             for (int i = 0; i < 100000; i++)
                 peer.Served[i] = (byte)(i % 13);
-            var progress = new Progress();
-            var task = new FTCTaskDownload(peer, progress) { FileID = "8", FileName = "photo.bin", SourceFolder = @"C:\out\", DestFolder = _root + @"\" };
-            peer.Task = task;
-            using (task)
-            {
-                task.Start();
-                Assert.True(peer.Closed.WaitOne(30000));
-                task.Stop();
-                task.Join(2000);
-            }
+            Download(peer, "8", "photo.bin", 30000);
 
             Assert.Equal(@"C:\out\photo.bin", (string)peer.Request["fullPath"]);
             string saved = _root + @"\" + "photo.bin";
@@ -142,15 +133,7 @@ namespace solmetix.Tests
         {
             var peer = new Peer { Served = new byte[150000], ServedModified = new DateTime(2024, 5, 6, 7, 8, 9), BlockAnsweredAtOnce = true };
             new Random(5).NextBytes(peer.Served);
-            var task = new FTCTaskDownload(peer, new Progress()) { FileID = "10", FileName = "movie.bin", SourceFolder = @"C:\out\", DestFolder = _root + @"\" };
-            peer.Task = task;
-            using (task)
-            {
-                task.Start();
-                Assert.True(peer.Closed.WaitOne(10000));
-                task.Stop();
-                task.Join(2000);
-            }
+            Download(peer, "10", "movie.bin", 10000);
 
             Assert.Equal(peer.Served, File.ReadAllBytes(_root + @"\" + "movie.bin"));
         }
@@ -176,6 +159,20 @@ namespace solmetix.Tests
 
             Assert.Equal(FTC_TASK_STATUS.ERROR, FirstStatus(peer, progress, task));
             Assert.Null(peer.Request);
+        }
+
+        // Downloads C:\out\<fileName> from the peer into _root, until the task closes the file.
+        private void Download(Peer peer, string fileID, string fileName, int timeout)
+        {
+            var task = new FTCTaskDownload(peer, new Progress()) { FileID = fileID, FileName = fileName, SourceFolder = @"C:\out\", DestFolder = _root + @"\" };
+            peer.Task = task;
+            using (task)
+            {
+                task.Start();
+                Assert.True(peer.Closed.WaitOne(timeout));
+                task.Stop();
+                task.Join(2000);
+            }
         }
 
         // Runs the task until it reports its first status, then stops it.
