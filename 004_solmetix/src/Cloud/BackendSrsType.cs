@@ -1,7 +1,7 @@
 namespace solmetix.Common
 {
     /// <summary>
-    /// The backend's "srs_type" of a server. SSH is 7 (DashboardTask.6); the other numbers can't be
+    /// The backend's "srs_type" of a server. SSH is 7 (DashboardTask.CloudAndSessions.cs); the other numbers can't be
     /// read from the callers and are numbered plainly.
     /// </summary>
     public enum BackendSrsType

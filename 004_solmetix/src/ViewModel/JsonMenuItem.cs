@@ -7,7 +7,7 @@ namespace solmetix.ViewModel
 {
     /// <summary>
     /// One item of the menu JSON a background task sends the hub (MenuItemsForTab / ForHome /
-    /// ForAccount, built in DashboardTask.2): "description", "action", "foreground_action", "icon",
+    /// ForAccount, built in DashboardTask.PagesAndMenus.cs): "description", "action", "foreground_action", "icon",
     /// "pure_icon", "checked" and "submenu" (an array of the same).
     /// </summary>
     public class JsonMenuItem : JsonInfoExt

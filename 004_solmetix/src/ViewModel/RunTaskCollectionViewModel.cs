@@ -70,7 +70,7 @@ namespace solmetix.ViewModel
 
         /// <summary>
         /// The session and sub-session numbers of a script task's launch: the home process opens
-        /// it as the web view's premium function RunScriptTask (DashboardTask.10).
+        /// it as the web view's premium function RunScriptTask (DashboardTask.CommandLoop.cs).
         /// </summary>
         public enum SessionType
         {

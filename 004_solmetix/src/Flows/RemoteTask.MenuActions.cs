@@ -67,7 +67,7 @@ namespace solmetix.Flows
         const TimerId IDT_KEYBOARD_TIMER = TimerId.SyncKeyboardLockStatus;
         const int TIMEOUT_TO_WAIT_MONITOR_INFO = 3000;
 
-        #region In-session commands (RemoteTask.16's dispatcher)
+        #region In-session commands (the dispatcher of RemoteTask.Commands.cs)
         /// <summary>
         /// "RSSwitchFrameRate``fps": the frame rate for this connection kind (relay or LAN).
         /// </summary>
