@@ -708,7 +708,7 @@ namespace solmetix.ViewModel
         }
     }
 
-    public class TabClass1 : TabBase, ITabContentTask, IStandAloneWndModel
+    public class TabSample : TabBase, ITabContentTask, IStandAloneWndModel
     {
         private bool _isSelected;
         public bool IsSelected // from ITabContentTask
@@ -716,7 +716,7 @@ namespace solmetix.ViewModel
             get { return _isSelected; }
             set => SetProperty(ref _isSelected, value);
         }
-        public TabClass1()
+        public TabSample()
         {
             HWndVideo = IntPtr.Zero;
         }

@@ -285,13 +285,13 @@ namespace solmetix.ViewModel
         }
         void AddTabCommandAction()
         {
-            var item = CreateTab1();
+            var item = CreateSampleTab();
             ItemCollection.Add(item);
         }
 
-        protected TabClass1 CreateTab1()
+        protected TabSample CreateSampleTab()
         {
-            return new TabClass1()
+            return new TabSample()
             {
                 TabName = $"Connecting",
                 MyStringContent = $"Try drag the tab from left to right...",

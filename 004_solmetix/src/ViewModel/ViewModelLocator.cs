@@ -40,7 +40,7 @@ namespace solmetix.ViewModel
             tabServicesFactory.AddTemplate<TabOptionConfig>(UITemplate.OptionConfig, false);
             tabServicesFactory.AddTemplate<TabFeedback>(UITemplate.Feedback, false);
             tabServicesFactory.AddTemplate<TabTwoStepVerification>(UITemplate.TwoStepVerification, false);
-            tabServicesFactory.AddTemplate<TabClass1>(UITemplate.Sample, false);
+            tabServicesFactory.AddTemplate<TabSample>(UITemplate.Sample, false);
             return tabServicesFactory;
         }
 

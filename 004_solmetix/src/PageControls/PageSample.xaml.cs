@@ -27,9 +27,9 @@ namespace solmetix.PageControls
     }
 
     /// <summary>
-    /// Interaction logic for PageControl1.xaml
+    /// Interaction logic for PageSample.xaml
     /// </summary>
-    public partial class PageControl1 : UserControl, IPagePropChange, ILogSource
+    public partial class PageSample : UserControl, IPagePropChange, ILogSource
     {
         /// <summary>
         /// Win32 message and command used to restore the embedded window from a minimized or
@@ -53,7 +53,7 @@ namespace solmetix.PageControls
         private int nThemeSwitch = 1;
         public OnPropChanged PropChanged { get; set; }
 
-        public string ModuleName { get { return "PageControl1"; } }
+        public string ModuleName { get { return "PageSample"; } }
         public string UIKey { get; set; }
 
         Storyboard _sbRightPane = new Storyboard();
@@ -84,7 +84,7 @@ namespace solmetix.PageControls
         WndContainer? _wndContainer = null;
         #endregion //UI Objects
 
-        public PageControl1()
+        public PageSample()
         {
             InitializeComponent();
             ID.Text = Guid.NewGuid().ToString();
@@ -99,7 +99,7 @@ namespace solmetix.PageControls
 
         void OnLoaded(object sender, RoutedEventArgs args)
         {
-            if (this.DataContext is TabClass1 viewModel)
+            if (this.DataContext is TabSample viewModel)
             {
                 // Gives the view model the video surface handle so video output can target it.
                 viewModel.HWndVideo = this.renderingPlane.HWndVideo;
@@ -118,11 +118,11 @@ namespace solmetix.PageControls
         }
         private void Tab1_PropertyChanged(object? sender, PropertyChangedEventArgs args)
         {
-            if (sender is not TabClass1 tbClass1)
+            if (sender is not TabSample tabSample)
                 return;
-            CLogger.LOG_INFO(ModuleName, "PropertyChanged()=>Tab {0}, prop {1},", tbClass1.TabName, args.PropertyName);
+            CLogger.LOG_INFO(ModuleName, "PropertyChanged()=>Tab {0}, prop {1},", tabSample.TabName, args.PropertyName);
             if (PropChanged != null)
-                PropChanged(tbClass1, args);
+                PropChanged(tabSample, args);
         }
 
         private void Button1_Click(object sender, RoutedEventArgs args)
@@ -158,7 +158,7 @@ namespace solmetix.PageControls
 
         private void ButtonCommandTest_Click(object sender, RoutedEventArgs arga)
         {
-            if (this.DataContext is not TabClass1 tbClass1)
+            if (this.DataContext is not TabSample tabSample)
                 return;
 
             // Unknown text leaves the command name empty, and that empty name is still executed.
@@ -189,7 +189,7 @@ namespace solmetix.PageControls
                     break;
             }
 
-            tbClass1.CommandAction.Execute(cmd_name);
+            tabSample.CommandAction.Execute(cmd_name);
         }
 
         private void ButtonEmbedWnd_Click(object sender, RoutedEventArgs arga)
