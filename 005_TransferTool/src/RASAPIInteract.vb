@@ -1,4 +1,4 @@
-Public Class Class1
+Public Class RASAPIData
     Public Class loginDta
         Public Property tokenString As String
     End Class
@@ -21,14 +21,14 @@ End Class
 ''' Transport or Json.NET, so they reach the caller.
 ''' </summary>
 Public Class RASAPIInteract
-    Public Function APILogin(ByVal strUsername As String, strPassword As String) As Class1.loginDta
+    Public Function APILogin(ByVal strUsername As String, strPassword As String) As RASAPIData.loginDta
         Dim tx As New Transport
 
         Dim url As String = "https://api.example/app/api/auth/login"
 
         Dim postData As String
 
-        Dim loginData As Class1.loginDta
+        Dim loginData As RASAPIData.loginDta
 
         ' The anonymous type takes its JSON keys from the variable names, giving strUsername and
         ' strPassword; renaming these parameters changes the body sent.
@@ -37,35 +37,35 @@ Public Class RASAPIInteract
         Dim response As String = tx.loginPOST(url, postData)
 
         ' Only tokenString is mapped; a response without it leaves the property Nothing.
-        loginData = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Class1.loginDta)(response)
+        loginData = Newtonsoft.Json.JsonConvert.DeserializeObject(Of RASAPIData.loginDta)(response)
 
         Return loginData
     End Function
-    Public Function ClientRetrieves(ByVal strToken As String) As List(Of Class1.clientData)
+    Public Function ClientRetrieves(ByVal strToken As String) As List(Of RASAPIData.clientData)
         Dim tx As New Transport
 
         Dim url As String = "https://api.example/app/api/toolflags/retrieves"
 
         Dim clientString As String = tx.httpGET(url, strToken)
 
-        Dim listClients As New List(Of Class1.clientData)
+        Dim listClients As New List(Of RASAPIData.clientData)
 
         ' The body must be a JSON array of client objects; a body of null returns Nothing, not an
         ' empty list.
-        listClients = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of Class1.clientData))(clientString)
+        listClients = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of RASAPIData.clientData))(clientString)
 
         Return listClients
     End Function
-    Public Function ClientSends(ByVal strToken As String) As List(Of Class1.clientData)
+    Public Function ClientSends(ByVal strToken As String) As List(Of RASAPIData.clientData)
         Dim tx As New Transport
 
         Dim url As String = "https://api.example/app/api/toolflags/sends"
 
         Dim clientString As String = tx.httpGET(url, strToken)
 
-        Dim listClients As New List(Of Class1.clientData)
+        Dim listClients As New List(Of RASAPIData.clientData)
 
-        listClients = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of Class1.clientData))(clientString)
+        listClients = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of RASAPIData.clientData))(clientString)
 
         Return listClients
     End Function

@@ -36,8 +36,8 @@ Partial Friend Class mainFormFirm
 
     Private RASAPI_LoggedIn As Boolean = False   'used to keep track of if logged into RASAPI or not
     Private SS_LoggedIn As Boolean = False       'used to keep track of if logged into SpeedSuite Web Service or not
-    Private RetrieveList As New List(Of Class1.clientData)
-    Private SendList As New List(Of Class1.clientData)
+    Private RetrieveList As New List(Of RASAPIData.clientData)
+    Private SendList As New List(Of RASAPIData.clientData)
     ''' <summary>
     ''' Set once when the form is built, before InitializeComponent runs. If TEMP is not defined,
     ''' Environ returns an empty string and the path becomes "\FileSyncClient" at the root of the

@@ -140,12 +140,12 @@ Partial Class mainFormFirm
 
     Private Sub RASAPI_Login()
         Dim ra As RASAPIInteract
-        Dim l As Class1.loginDta
+        Dim l As RASAPIData.loginDta
 
         Try
             ra = New RASAPIInteract
             If LoginToken = "" Then
-                l = New Class1.loginDta
+                l = New RASAPIData.loginDta
                 l = ra.APILogin(_strUsername, _strPassword)
                 LoginToken = l.tokenString
                 RASAPI_LoggedIn = True
@@ -262,13 +262,13 @@ Partial Class mainFormFirm
 
     Private Sub RefreshcbSends()
         Dim ra As RASAPIInteract
-        Dim l As Class1.loginDta
+        Dim l As RASAPIData.loginDta
 
         Try
             Cursor.Current = Cursors.WaitCursor
             ra = New RASAPIInteract
             If LoginToken = "" Then
-                l = New Class1.loginDta
+                l = New RASAPIData.loginDta
                 l = ra.APILogin(_strUsername, _strPassword)
                 LoginToken = l.tokenString
             End If
