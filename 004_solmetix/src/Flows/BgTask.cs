@@ -996,7 +996,7 @@ namespace solmetix.Flows
                     jAry.Add(y);
                     jAry.Add(width);
                     jAry.Add(height);
-                    jAry.Add((int)0);   // do not care state
+                    jAry.Add(0);   // do not care state
 
                     jNode["Dimension"] = jAry;
                 }

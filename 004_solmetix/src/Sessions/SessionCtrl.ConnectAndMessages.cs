@@ -571,7 +571,7 @@ namespace solmetix.Sessions
             }
         }
 
-        private ERROR_RESULT SendVideoRequestToken(uint reqType, uint dispID = (uint)0)
+        private ERROR_RESULT SendVideoRequestToken(uint reqType, uint dispID = 0)
         {
             if (_socket == null)
             {

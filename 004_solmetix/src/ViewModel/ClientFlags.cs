@@ -26,17 +26,17 @@ namespace solmetix.ViewModel
 
         }
 
-        public int ForceInfraGen { get; set; } = (int)-1;
+        public int ForceInfraGen { get; set; } = -1;
 
-        public int SupportHwH265Yuv420 { get; set; } = (int)-1;
+        public int SupportHwH265Yuv420 { get; set; } = -1;
 
-        public int SupportHwH265Yuv444 { get; set; } = (int)-1;
+        public int SupportHwH265Yuv444 { get; set; } = -1;
 
-        public int IsSupportPenMode { get; set; } = (int)-1;
+        public int IsSupportPenMode { get; set; } = -1;
 
-        public int VideoPerformanceMaxFolderSize { get; set; } = (int)300;
+        public int VideoPerformanceMaxFolderSize { get; set; } = 300;
 
-        public int PerformanceOptFPS { get; set; } = (int)2;
+        public int PerformanceOptFPS { get; set; } = 2;
 
         /// <summary>
         /// Check SRC feature capability flags
