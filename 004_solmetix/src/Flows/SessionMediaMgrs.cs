@@ -201,12 +201,12 @@ namespace solmetix.Flows
 
         public void Start()
         {
-            if (_source != null && _source.Start(new AudioSourceParam { CaptorType = CAPTOR_TYPE.AEC, DeviceId = string.Empty, SampleRate = (SAMPLE_RATE_TYPE)48000, Channel = CHANNEL_TYPE.MONO, Codec = CODEC_TYPE.OPUS }) != PelreRia.RESULT.OK)
+            if (_source != null && _source.Start(new AudioSourceParam { CaptorType = CAPTOR_TYPE.AEC, DeviceId = string.Empty, SampleRate = SAMPLE_RATE_TYPE.RATE_48000, Channel = CHANNEL_TYPE.MONO, Codec = CODEC_TYPE.OPUS }) != PelreRia.RESULT.OK)
             {
                 _source.Dispose();
                 _source = null;
             }
-            if (_player != null && _player.Start(new AudioPlayerParam { RendererType = RENDERER_TYPE.CORE_AUDIO, DeviceId = string.Empty, SampleRate = (SAMPLE_RATE_TYPE)48000, Channel = CHANNEL_TYPE.MONO, Codec = CODEC_TYPE.OPUS }) != PelreRia.RESULT.OK)
+            if (_player != null && _player.Start(new AudioPlayerParam { RendererType = RENDERER_TYPE.CORE_AUDIO, DeviceId = string.Empty, SampleRate = SAMPLE_RATE_TYPE.RATE_48000, Channel = CHANNEL_TYPE.MONO, Codec = CODEC_TYPE.OPUS }) != PelreRia.RESULT.OK)
             {
                 _player.Dispose();
                 _player = null;
