@@ -103,7 +103,7 @@ namespace solmetix.Cloud
         /// The id of the template the backend saved (the template it answers with); 0 when it
         /// gives none, -1 when the call failed.
         /// </summary>
-        public int TemplateId => Result == 20200 ? (UpdatedOrNewTemplate?.ID ?? 0) : -1;
+        public int TemplateId => Result == (int)Flows.ServerResponseCode.BE_SUCCESS ? (UpdatedOrNewTemplate?.ID ?? 0) : -1;
 
         public class ApiResultSosInvitationData : JsonInfoExt
         {

@@ -764,7 +764,7 @@ namespace solmetix.Flows
                     if (Tabs.FindFirst(out TabSos tabSosInvite))
                     {
                         var list = await SosInvitationTemplatesOperation(Cloud.ApiSosInvitation.Function.Get, null);
-                        if (list?.Result == 20200)
+                        if (list?.Result == (int)ServerResponseCode.BE_SUCCESS)
                             tabSosInvite.InvitationViewModel.Import(list);
                     }
                     break;
@@ -779,7 +779,7 @@ namespace solmetix.Flows
                         Tabs.FindFirst(out tab);
                         tab?.OnTeamList?.Invoke(teamList);
                         // this version's reader: the options' team combo (OptionAccount)
-                        if (teamList?.Result == 20200)
+                        if (teamList?.Result == (int)ServerResponseCode.BE_SUCCESS)
                             UpdateOptionConfigTeamList(teamList);
                     });
 
