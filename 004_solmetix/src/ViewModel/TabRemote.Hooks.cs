@@ -7,9 +7,9 @@ using static solmetix.Controls.SOSARList;
 namespace solmetix.ViewModel
 {
     /// <summary>
-    /// The members RemoteTask calls on a remote tab that the tree's TabRemote lacks (they came with
-    /// RemoteTask's other files). They keep state the session view binds to, or hand a request on
-    /// to the view through an Action it sets; with no view attached a request does nothing.
+    /// Members RemoteTask calls on a remote tab. They keep state the session view binds to, or hand
+    /// a request on to the view through an Action it sets; with no view attached a request does
+    /// nothing.
     /// </summary>
     public partial class TabRemote
     {
