@@ -36,7 +36,7 @@ namespace solmetix.Iris
             public UInt32 PointerFlag;
         }
 
-        public struct PenInfo
+        public unsafe struct PenInfo
         {
             public UInt32 PenFlag;
             public UInt32 Pressure;
@@ -46,8 +46,7 @@ namespace solmetix.Iris
             public UInt32 PointerFlag;
             public UInt32 KeyStates;
             public UInt16 ButtonChangeType;
-            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 8)]
-            public UInt32[] Reserved;
+            public fixed UInt32 Reserved[8];
         }
 
         /// <summary>
