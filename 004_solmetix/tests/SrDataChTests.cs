@@ -43,6 +43,12 @@ namespace solmetix.Tests
             Assert.Equal(pkt.Pkt.Header.Reserve, back.Pkt.Header.Reserve);
             Assert.Equal(pkt.Pkt.Data, back.Pkt.Data);
             Assert.Equal(9, back.Info.SrcID);
+
+            // A buffer shorter than LEN holds the header and the start of the payload.
+            DataPacketOtm part = DataPacketOtm.FromByteArray(image.Take(100).ToArray());
+            Assert.Equal(pkt.Pkt.Header.PluginID, part.Pkt.Header.PluginID);
+            Assert.Equal(0xAB, part.Pkt.Data[0]);
+            Assert.Equal(0, part.Pkt.Data[part.Pkt.Data.Length - 1]);
         }
 
         [Fact]

@@ -123,10 +123,9 @@ namespace solmetix.SrDataCh
             DataPacketHeaderEx t_hd = MemoryOperation.BytesToStruct<DataPacketHeaderEx>(buffer);
             this.Header = new DataPacketHeader(t_hd);
 
-            // The payload starts right after the marshalled header size and always fills the whole
-            // Data array. For example, with a 24-byte header, bytes 24..1459 go into Data. The
-            // buffer must therefore hold at least LEN bytes.
-            Array.Copy(buffer, Marshal.SizeOf(typeof(DataPacketHeaderEx)), this.Data, 0, this.Data.Length);
+            // The payload starts right after the marshalled header size. For example, with a
+            // 24-byte header, bytes 24..1459 go into Data; a shorter buffer fills only its start.
+            Array.Copy(buffer, Marshal.SizeOf(typeof(DataPacketHeaderEx)), this.Data, 0, Math.Min(this.Data.Length, nCount - Marshal.SizeOf(typeof(DataPacketHeaderEx))));
         }
 
         /// <summary>   Reads. </summary>
