@@ -78,6 +78,10 @@ namespace solmetix.Tests
             Assert.True(diag.ParseUri("st-business-v4:uuid=abc&sessiontype=diag"));
             Assert.Equal(BgActionCmd.RunDiagTool, diag.ActionCommand);
 
+            var sftp = new AppLaunchInfo();
+            Assert.True(sftp.ParseUri("st-business-v4:uuid=abc&sessiontype=sftp"));
+            Assert.Equal(SessionTypeDefs.SFTP, sftp.ShortcutSessionType);
+
             // the encrypted shortcut blob needs the session key, which this build does not hold
             var blob = new AppLaunchInfo();
             Assert.False(blob.ParseUri("st-business://com.selrono.business?shortcut=00112233445566778899AABBCCDDEEFF"));

@@ -143,8 +143,7 @@ namespace solmetix.URIOperation
         public URIInfoSTB(string uri = "") : base(uri) { }
 
         /// <summary>
-        /// Returns Max when the parameter is missing or unknown; "sftp" has no case here and also
-        /// gives Max.
+        /// Returns Max when the parameter is missing or unknown.
         /// </summary>
         public SessionTypeDefs GetSessionType()
         {
@@ -162,6 +161,7 @@ namespace solmetix.URIOperation
                     case UriDefs.URI_PARAM_SESSION_TYPE_VAL_DIAG: retval = SessionTypeDefs.Diagnostic; break;
                     case UriDefs.URI_PARAM_SESSION_TYPE_VAL_CMPT_POWERSHELL: retval = SessionTypeDefs.CmptV2PowerShellX64; break;
                     case UriDefs.URI_PARAM_SESSION_TYPE_VAL_SSH: retval = SessionTypeDefs.Ssh; break;
+                    case UriDefs.URI_PARAM_SESSION_TYPE_VAL_SFTP: retval = SessionTypeDefs.SFTP; break;
                 }
             }
 
