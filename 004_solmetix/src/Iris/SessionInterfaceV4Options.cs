@@ -61,7 +61,7 @@ namespace solmetix.Iris
 		{
 			get
 			{
-				string val = GetStringValue(this._jsonNode["default_theme"]);
+				string val = GetStringValue(this._jsonNode["default_theme"], string.Empty);
 				if (val.ToLower().Equals("light", StringComparison.OrdinalIgnoreCase))
 				{
 					return 1;
@@ -81,9 +81,8 @@ namespace solmetix.Iris
 			}
 			set
 			{
-				// The setter stores the integer, while the getter expects text, so a value written
-				// here reads back as -1.
-				this._jsonNode["default_theme"] = value;
+				// Stored as the text the getter reads; any other number clears it.
+				this._jsonNode["default_theme"] = value switch { 1 => "light", 2 => "dark", 3 => "auto", _ => null };
 			}
 		}
 
@@ -93,7 +92,7 @@ namespace solmetix.Iris
 			{
 				// Matching ignores case. "window" gives 1, "tab" gives 2, and anything else gives
 				// -1.
-				string val = GetStringValue(this._jsonNode["default_view"]);
+				string val = GetStringValue(this._jsonNode["default_view"], string.Empty);
 				if (val.ToLower().Equals("window", StringComparison.OrdinalIgnoreCase))
 				{
 					return 1;
@@ -109,7 +108,7 @@ namespace solmetix.Iris
 			}
 			set
 			{
-				this._jsonNode["default_view"] = value;
+				this._jsonNode["default_view"] = value switch { 1 => "window", 2 => "tab", _ => null };
 			}
 		}
 	}
