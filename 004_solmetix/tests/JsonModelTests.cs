@@ -41,6 +41,29 @@ namespace solmetix.Tests
             Assert.False(copy.ShowPremiumToolBubble);
         }
 
+        [Fact]
+        public void SessionInterfaceV4Options_ThemeAndViewReadBackWhatIsSet()
+        {
+            var options = new SessionInterfaceV4Options("{}");
+            options.Theme = 2;
+            options.View = 2;
+
+            var copy = new SessionInterfaceV4Options(options.ToJsonString());
+            Assert.Equal(2, copy.Theme);    // dark
+            Assert.Equal(2, copy.View);     // tab
+        }
+
+        // A session recording edit made through the security section reaches the whole document.
+        [Fact]
+        public void PolicySrcInfo_WritesBackTheSessionRecordingEdits()
+        {
+            var policy = new PolicySrcInfo("{\"security_control\":{\"force_session_recording\":{\"max_size_mb\":10}}}");
+            policy.SecurityControl.GetSessionRecordingPolicy(false).MaxSizeMb = 50;
+
+            var copy = new PolicySrcInfo(policy.ToJsonString());
+            Assert.Equal(50, copy.SecurityControl.GetSessionRecordingPolicy(false).MaxSizeMb);
+        }
+
         // The account menu's items as DashboardTask.ConstructAccountMenuJson writes them, read as
         // the hub reads the home process's request (UITask.HandleAccountMenuItems).
         [Fact]

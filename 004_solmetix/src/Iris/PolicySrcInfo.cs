@@ -47,7 +47,8 @@ namespace solmetix.Iris {
         public override string ToJsonString()
         {
             _jsonNode["feature_control"] = FeatureControl.GetRoot();
-            _jsonNode["security_control"] = SecurityControl.GetRoot();
+            // The security section writes its own session-recording edits back as it serializes.
+            _jsonNode["security_control"] = JsonNode.Parse(SecurityControl.ToJsonString());
             _jsonNode["ui_control"] = UIControl.GetRoot();
             _jsonNode["waterfall_control"] = WaterfallControl.GetRoot();
             _jsonNode["websocket"] = WebSocket.GetRoot();
