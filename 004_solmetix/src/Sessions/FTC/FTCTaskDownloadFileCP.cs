@@ -406,7 +406,7 @@ public class FTCTaskDownloadFileCP : FTCTaskBase {
                 CLogger.LOG_ERR(ModuleName, "[" + FileName + "] Wrong lastAccessTime");
                 break;
             }
-            _lastWriteTime = DateTime.FromFileTime(accessDate);
+            _lastAccessTime = DateTime.FromFileTime(accessDate);
 
             /// check file size
             JsonElement fileSizeElement;
