@@ -50,8 +50,9 @@ namespace solmetix.ViewModel
         public void UpdateTransferSpeed(FileTransferStatus ftStatus, int filesTransferred, string path, bool isDownload)
         {
             FileTransferred = filesTransferred;
-            CurrentFile = path;
+            // The direction is set first, as the change that CurrentFile raises shows it.
             IsDownload = isDownload;
+            CurrentFile = path;
         }
 
         public void UpdateSpeedMessage(string msg)
