@@ -24,8 +24,8 @@ namespace solmetix.Controls
 			this.Loaded += OnLoaded;
 		}
 		/// <summary>
-		/// The empty-list state is shown on load whatever the collection holds; it is corrected
-		/// only on the next collection change.
+		/// The list or its empty state is shown on load as the collection holds, and again on each
+		/// collection change.
 		/// </summary>
 		void OnLoaded(object sender, RoutedEventArgs args)
 		{
@@ -39,9 +39,10 @@ namespace solmetix.Controls
 			}
 			// Parentheses are stripped from the empty-list text.
 			ArListEmpty.Text = ArListEmpty.Text.Replace("(", "").Replace(")", "");
-			ArListEmpty.Visibility = Visibility.Visible;
-			ArListView.Visibility = Visibility.Collapsed;
-			btnEraseAll.IsEnabled = false;
+			bool Empty = (_DataContext == null || _DataContext.ArObjects.Count == 0);
+			ArListEmpty.Visibility = Empty ? Visibility.Visible : Visibility.Collapsed;
+			ArListView.Visibility = Empty ? Visibility.Collapsed : Visibility.Visible;
+			btnEraseAll.IsEnabled = !Empty;
 		}
 		/// <summary>
 		/// One row of the annotation list: the id, type and index it was created with stay fixed,
