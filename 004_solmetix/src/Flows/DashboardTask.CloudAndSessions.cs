@@ -737,7 +737,8 @@ namespace solmetix.Flows
             if (resultCode == 20200 /* ok */)
             {
                 // sync with cache, __remote_server_view__
-                ClientDataObj.FavoriteSrs.AddOrUpdate(srsUuid, (isFavorite ? 1 : 0));
+                foreach (var uuid in srsList)
+                    ClientDataObj.FavoriteSrs.AddOrUpdate(uuid, (isFavorite ? 1 : 0));
 
                 // set streamer.fav
                 if (Tabs.FindFirst<TabComputerList>(out var tabCl))
