@@ -101,10 +101,6 @@ namespace solmetix.JalbeLio
 
                         Marshal.FreeHGlobal(privateKeyPtr);
                         Marshal.FreeHGlobal(publicKeyPtr);
-                        // Once key output was attempted, the method reports success even if
-                        // RsaOutputKey failed; the out strings then stay empty, so callers should
-                        // check them rather than rely on the return value alone.
-                        ret = true;
                     }
                 }
                 // The native key-generation state is cleaned whenever the module is valid,
