@@ -137,9 +137,8 @@ namespace solmetix.RemoteUsb
 
             if (!bAsync)
             {
-                // Waits at most 1 second and then returns whether the service is running; the
-                // script may still be running at that point.
-                process.WaitForExit(1000);
+                // Waits for the install script to end, then returns whether the service is running.
+                process.WaitForExit();
                 return IsUsbServiceRunning();
             }
 
@@ -166,8 +165,8 @@ namespace solmetix.RemoteUsb
 
             if (!bAsync)
             {
-                process.WaitForExit(1000);
-                // Returns whether the service is no longer running after up to 1 second, so a
+                process.WaitForExit();
+                // Returns whether the service is no longer running once the script has ended, so a
                 // completed uninstall returns true.
                 return !IsUsbServiceRunning();
             }
