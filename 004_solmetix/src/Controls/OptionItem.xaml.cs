@@ -30,12 +30,8 @@ namespace solmetix.Controls
             }
         }
 
-        /// <summary>
-        /// Registered under the name "Text" while the wrapper is TitleText, so bindings must use
-        /// the registered name for the change to go through the property system.
-        /// </summary>
         public static readonly DependencyProperty TitleTextProperty =
-            DependencyProperty.Register("Text", typeof(string), typeof(OptionItem), new PropertyMetadata(""));
+            DependencyProperty.Register("TitleText", typeof(string), typeof(OptionItem), new PropertyMetadata(""));
 
         public static readonly DependencyProperty StandardBtnTextProperty =
             DependencyProperty.Register("StandardBtnText", typeof(string), typeof(OptionItem));
