@@ -402,10 +402,8 @@ namespace solmetix.Flows
                     {
                         Tabs.IterateTabAndDo<TabRemote>((tabVM) =>
                         {
-                            // The limit message is put on the local clipboard inside the per-tab
-                            // callback, so it is set once for each remote tab.
-                            Clipboard.SetText(msg);
-                            tabVM.RequestSearchNext(TabRemote.SearchNextMode.kFindAgain);
+                            // The limit message is shown on the warning bar of each remote tab's window.
+                            (tabVM.ParentWindow as INonBlockingViewNotification)?.ShowWarningBar(msg);
                         });
                     }
                     break;
