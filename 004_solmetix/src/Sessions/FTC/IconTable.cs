@@ -30,6 +30,9 @@ namespace solmetix.Sessions.FTC
 
         public int AddIcon(string file, FileAttributes? attribute = null)
         {
+            // With no attribute given, the key needs the file's own attributes, so a missing file
+            // gives -1 before GetIconKey reads them.
+            if (attribute == null && System.IO.File.Exists(file) == false && System.IO.Directory.Exists(file) == false) { return -1; }
             string keyName = GetIconKey(file, attribute);
             int idx = -1;
             // One image is stored per key, so files with the same extension, shell icon, type name
