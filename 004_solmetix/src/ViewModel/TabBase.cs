@@ -567,10 +567,12 @@ namespace solmetix.ViewModel
         public override bool BgCommandAction(string Action)
         {
             bool ret = false;
-            // Rebuilding the toolbar here lets the background process ask for it again; this
-            // always reports false, so the caller is not told it was handled.
+            // Rebuilding the toolbar here lets the background process ask for it again; the items
+            // are cleared first, so each request leaves one set. This always reports false, so the
+            // caller is not told it was handled.
             if (Action == "SyncRemoteSessionToolBar")
             {
+                ToolMenu.Clear();
                 SetupToolbar();
             }
             else
