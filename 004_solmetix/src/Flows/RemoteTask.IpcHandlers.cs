@@ -678,9 +678,9 @@ namespace solmetix.Flows
         }
         private void Handle_SRS_RELAY_RECORDING_START()
         {
-            // The begin notice depends on the flag state before this call, and the flag is set
-            // afterwards. Because of this, a first start with the flag off shows no notice.
-            if (_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRSFLAG6Client.SRS_FLAG6_CLIENT_PERMISSION_RELAY_RECORDING))
+            // The begin notice is shown only if the flag was off, so a repeated start shows it
+            // once. The flag is set afterwards either way.
+            if (!_sessionDataModel.BaseSetting.ClientFlagsObj.AggregatePermissionObj.IsFlagOn((uint)SRSFLAG6Client.SRS_FLAG6_CLIENT_PERMISSION_RELAY_RECORDING))
             {
                 NotifySessionRelayRecording(NotificationObjInfo.SessionRelayRecordingBegin);
             }
