@@ -578,7 +578,7 @@ Partial Class mainFormFirm
     End Sub
     Private Sub btnSupportTicket_Click(sender As Object, e As EventArgs) Handles btnSupportTicket.Click
         If RASAPI_LoggedIn Then
-            Process.Start("https://firms.portal.example/ClientsAndFirms/Firms/LoginPage/" & _strUsername & "/" & _strPassword & "/OpenTicket")
+            Process.Start("https://firms.portal.example/ClientsAndFirms/Firms/LoginPage/" & Uri.EscapeDataString(_strUsername) & "/" & Uri.EscapeDataString(_strPassword) & "/OpenTicket")
         Else
             MyMessageBox.ShowBox("Click Login button above")
         End If

@@ -68,7 +68,7 @@ Partial Class mainFormFirm
 
     Private Sub btnLORVIROMgmt_Click(sender As Object, e As EventArgs) Handles btnRASMgmt.Click
         If RASAPI_LoggedIn Then
-            Process.Start("https://firms.vendorhost.example/ClientsAndFirms/Firms/LoginPage/" & _strUsername & "/" & _strPassword & "/Home")
+            Process.Start("https://firms.vendorhost.example/ClientsAndFirms/Firms/LoginPage/" & Uri.EscapeDataString(_strUsername) & "/" & Uri.EscapeDataString(_strPassword) & "/Home")
         Else
             MyMessageBox.ShowBox("Click Login button above")
         End If
