@@ -1,4 +1,3 @@
-using System;
 using System.Windows;
 using System.Windows.Controls;
 using solmetix.ViewModel;
@@ -27,7 +26,6 @@ namespace solmetix.PageControls
                 _dataContext = tabRemote;
                 tabRemote.ArTextSendRequested = () => ButtonArText_Click(ButtonArText, new RoutedEventArgs());
                 tabRemote.AutoLoginRequested = ShowAutoLogin;
-                tabRemote.SearchNextRequested = SearchNext;
                 tabRemote.OnRefreshSQI = () => ImageSqi.Visibility = tabRemote.SQIVisibility;
                 tabRemote.OnRenderSizeRetrieval = () => Dispatcher.Invoke(() => new System.Drawing.Size((int)Plane.ActualWidth, (int)Plane.ActualHeight));
                 // zoom in, out, to fit and to original, and a new remote resolution: the plane sizes
@@ -65,24 +63,6 @@ namespace solmetix.PageControls
         {
             _dataContext.OSCAccountName = accountName;
             _dataContext.ShowAutoLogin = Visibility.Visible;
-        }
-
-        /// <summary>
-        /// kFindAgain takes the text that the caller has just put on the clipboard into the find
-        /// bar; kFindFirst opens the bar empty.
-        /// </summary>
-        private void SearchNext(TabRemote.SearchNextMode mode)
-        {
-            Dispatcher.BeginInvoke(new Action(() =>
-            {
-                TextBoxFind.Text = (mode == TabRemote.SearchNextMode.kFindAgain && Clipboard.ContainsText()) ? Clipboard.GetText() : string.Empty;
-                FindBar.Visibility = Visibility.Visible;
-            }));
-        }
-
-        private void ButtonFindClose_Click(object sender, RoutedEventArgs args)
-        {
-            FindBar.Visibility = Visibility.Collapsed;
         }
     }
 }

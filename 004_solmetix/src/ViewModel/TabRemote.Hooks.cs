@@ -13,9 +13,6 @@ namespace solmetix.ViewModel
     /// </summary>
     public partial class TabRemote
     {
-        /// <summary>How the view's find bar searches: from the start, or the next match.</summary>
-        public enum SearchNextMode { kFindFirst, kFindAgain }
-
         private bool _isViewOnlyModeRestricted;
         /// <summary>True while a trial limits the session to view only (MB_PARAM_TRIAL_CLOSE closes such tabs).</summary>
         public bool IsViewOnlyModeRestricted
@@ -68,10 +65,6 @@ namespace solmetix.ViewModel
         /// <summary>Set by the view: offers auto-login with the account name of the remote logon screen.</summary>
         public Action<string> AutoLoginRequested { get; set; }
         public void RequestAutoLogin(string accountName) => AutoLoginRequested?.Invoke(accountName);
-
-        /// <summary>Set by the view: opens its find bar, again with the clipboard's text (kFindAgain).</summary>
-        public Action<SearchNextMode> SearchNextRequested { get; set; }
-        public void RequestSearchNext(SearchNextMode mode) => SearchNextRequested?.Invoke(mode);
 
         /// <summary>The keyboard mapping menu follows the preference (map 2 or the default map).</summary>
         public void OnSwitchKeyboardMap(bool useMapping2) => SetKeyboardInput2Menu(AlternativeMappingMenuItem?.IsEnabled ?? true, useMapping2);
