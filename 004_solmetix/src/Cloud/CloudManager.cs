@@ -92,23 +92,21 @@ namespace solmetix.Cloud
 
                 CloudSettings.TrackingAPI = string.IsNullOrEmpty(trackingAPI) ? tracking_api : trackingAPI;
                 CloudSettings.TrackingCas = string.IsNullOrEmpty(trackingCas) ? tracking_cas : trackingCas;
-                CloudSettings.TrackingAPI = WithHttpsProtocol(CloudSettings.TrackingAPI);
-                CloudSettings.TrackingCas = WithHttpsProtocol(CloudSettings.TrackingCas);
+                CloudSettings.TrackingAPI = VerifyServerProtocol(CloudSettings.TrackingAPI);
+                CloudSettings.TrackingCas = VerifyServerProtocol(CloudSettings.TrackingCas);
             }
         }
 
-        public void VerifyServerProtocol(string url)
+        public string VerifyServerProtocol(string url)
         {
             // if no protocol, default use https
             if (!url.StartsWith("http://") && !url.StartsWith("https://"))
             {
-                url = "https://" + url;
-                return;
+                return "https://" + url;
             }
 
             // otherwise, http->https
-            url = url.Replace("http://", "https://");
-            return;
+            return url.Replace("http://", "https://");
         }
         #endregion
 
@@ -198,13 +196,6 @@ namespace solmetix.Cloud
                                                 CloudSettings.BackendTimeout, CloudSettings.BackendTimeoutConnect, CloudSettings.BackendTimeoutServers);
 
             CheckAutoIgnoredSSLCertFlag(CloudSettings.FullCloudServerUrl);
-        }
-
-        private static string WithHttpsProtocol(string url)
-        {
-            if (!url.StartsWith("http://") && !url.StartsWith("https://"))
-                return "https://" + url;
-            return url.Replace("http://", "https://");
         }
 
         private void DestroyCloudServerObject()
