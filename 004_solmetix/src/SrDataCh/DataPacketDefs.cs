@@ -125,7 +125,8 @@ namespace solmetix.SrDataCh
 
             // The payload starts right after the marshalled header size. For example, with a
             // 24-byte header, bytes 24..1459 go into Data; a shorter buffer fills only its start.
-            Array.Copy(buffer, Marshal.SizeOf(typeof(DataPacketHeaderEx)), this.Data, 0, Math.Min(this.Data.Length, nCount - Marshal.SizeOf(typeof(DataPacketHeaderEx))));
+            int headerSize = Marshal.SizeOf(typeof(DataPacketHeaderEx));
+            Array.Copy(buffer, headerSize, this.Data, 0, Math.Min(this.Data.Length, nCount - headerSize));
         }
 
         /// <summary>   Reads. </summary>
