@@ -310,11 +310,6 @@ namespace solmetix.ViewModel
             {
                 if (_tmmMode == 1 && null != _monitorList)
                 {
-                    if (null == _monitorList)
-                    {
-                        return;
-                    }
-
                     var no = 1;
                     int last = 0;
                     foreach (var tmm in _monitorList)
