@@ -1111,7 +1111,7 @@ namespace solmetix.SrDataCh
                 {
                     item.Start();
                     inProcFlag++;
-                        return;
+                    return;
                 }
                 foreach (var pair in container)
                 {
@@ -1119,7 +1119,7 @@ namespace solmetix.SrDataCh
                     {
                         pair.Value.Start();
                         inProcFlag++;
-                                return;
+                        return;
                     }
                 }
             }
